@@ -66,7 +66,6 @@ Namespace DevExpress.XtraBars.Docking2010
 
         Friend Image As Image
         Friend Style As ButtonStyle
-        Friend ToolTip As String
         Friend Width As Integer
         Friend Enabled As Boolean
         Friend Visible As Boolean
@@ -75,7 +74,7 @@ Namespace DevExpress.XtraBars.Docking2010
         ''' The designer's argument order: caption, image, imageIndex, imageLocation, style (CheckButton for
         ''' buttons that stay pressed and raise ButtonChecked), toolTip, useCaption, width (0 = fit the
         ''' caption), enabled, superTip, visible, checked, isLeft, tag, groupKey, visibleIndex, useImage,
-        ''' isSeparator. Only caption, image, style, toolTip, width, enabled, visible, checked and tag are used.
+        ''' isSeparator. Only caption, image, style, width, enabled, visible, checked and tag are used.
         ''' </summary>
         Public Sub New(caption As String, image As Image, imageIndex As Integer, imageLocation As ImageLocation,
                        style As ButtonStyle, toolTip As String, useCaption As Boolean, width As Integer,
@@ -86,7 +85,6 @@ Namespace DevExpress.XtraBars.Docking2010
             Properties.Tag = tag
             Me.Image = image
             Me.Style = style
-            Me.ToolTip = toolTip
             Me.Width = width
             Me.Enabled = enabled
             Me.Visible = visible
@@ -109,8 +107,6 @@ Namespace DevExpress.XtraBars.Docking2010
     ''' </summary>
     Public Class WindowsUIButtonPanel
         Inherits Control
-
-        Private ReadOnly mTip As New ToolTip
 
         Public Sub New()
             SetStyle(ControlStyles.SupportsTransparentBackColor Or ControlStyles.UserPaint Or
@@ -180,13 +176,6 @@ Namespace DevExpress.XtraBars.Docking2010
             b.Checked = Not b.Checked
             If b.Checked Then RaiseEvent ButtonChecked(Me, New ButtonEventArgs(b))
             Invalidate()
-        End Sub
-
-        Protected Overrides Sub OnMouseMove(e As MouseEventArgs)
-            MyBase.OnMouseMove(e)
-            Dim b As WindowsUIButton = ButtonAt(e.Location)
-            Dim tip As String = If(b Is Nothing, "", b.ToolTip)
-            If mTip.GetToolTip(Me) <> tip Then mTip.SetToolTip(Me, tip)
         End Sub
     End Class
 
