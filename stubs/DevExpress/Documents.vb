@@ -312,6 +312,11 @@ Namespace DevExpress.XtraBars.Docking2010.Views.Tabbed
         Public Sub Move(document As BaseDocument, index As Integer)
             View.MovePage(document, index)
         End Sub
+
+        ''' <summary>Selects a docked document's tab.</summary>
+        Public Sub Activate(document As BaseDocument)
+            View.ActivatePage(document)
+        End Sub
     End Class
 
     ''' <summary>
@@ -426,6 +431,10 @@ Namespace DevExpress.XtraBars.Docking2010.Views.Tabbed
             Finally
                 mMoving = False
             End Try
+        End Sub
+
+        Friend Sub ActivatePage(d As BaseDocument)
+            If d.Page IsNot Nothing AndAlso Tabs IsNot Nothing Then Tabs.SelectedTab = d.Page
         End Sub
 
         Friend Sub OnDocumentActivate(d As BaseDocument)

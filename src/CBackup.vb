@@ -1,0 +1,5 @@
+''' <summary>
+''' The backup copy of objects being edited (ObjectBackup).
+''' </summary>
+Public Class CBackup
+End Class

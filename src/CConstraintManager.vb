@@ -1,0 +1,16 @@
+''' <summary>
+''' The design-requirement (constraint) sets for one kind of object.
+''' </summary>
+Public Class CConstraintManager
+
+    Private mvarObjectType As Integer
+
+    ''' <summary>
+    ''' ObjectType: -1 pipes, 0 junctions, otherwise the junction type (9 control valves, 17
+    ''' compressors/fans) the constraints apply to.
+    ''' </summary>
+    Public Sub InitializeConstraintTypes(ByVal ObjectType As Integer)
+        mvarObjectType = ObjectType
+    End Sub
+
+End Class

@@ -1,0 +1,5 @@
+''' <summary>
+''' A fluid of the model.
+''' </summary>
+Public Class CFluid
+End Class

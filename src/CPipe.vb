@@ -1,0 +1,7 @@
+''' <summary>
+''' A pipe of the model.
+''' </summary>
+Public Class CPipe
+    Public ThisIsATempObj As Boolean
+    Public Number As Integer
+End Class

@@ -1,0 +1,13 @@
+''' <summary>
+''' Texts of the program's standard dialogs.
+''' </summary>
+Public Module Dialog
+
+    ''' <summary>
+    ''' The licence state shown on the splash: this edition has no licence and no module.
+    ''' </summary>
+    Public Function GetCopyProtectionText(ByVal ModuleID As ModuleEnum) As String
+        Return "No licence found: running as a demo."
+    End Function
+
+End Module

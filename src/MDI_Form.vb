@@ -1,0 +1,146 @@
+''' <summary>
+''' The main window: the menu bar and the dock layer that holds the five primary windows as tabs
+''' and the Scenario Manager panel.
+''' </summary>
+Public Class MDI_Form
+    Inherits Form
+
+    Friend MainMenu As New MenuStrip
+    Friend tb_File As New ToolStripMenuItem("&File")
+    Friend tb_File_SmartPlant As New ToolStripMenuItem("Import Smart&Plant...")
+    Friend WithEvents tb_File_Exit As New ToolStripMenuItem("E&xit")
+    Friend tb_Edit As New ToolStripMenuItem("&Edit")
+    Friend tb_View As New ToolStripMenuItem("&View")
+    Friend tb_Analysis As New ToolStripMenuItem("&Analysis")
+    Friend tb_Analysis_OptimizationControl As New ToolStripMenuItem("&Optimization Control...")
+    Friend tb_Analysis_CostSettings As New ToolStripMenuItem("&Cost Settings...")
+    Friend tb_Tools As New ToolStripMenuItem("&Tools")
+    Friend TB_DEVELOPER_SOLVERERRORTRAPPING As New ToolStripMenuItem("Solver Error Trapping")
+    Friend tb_Help As New ToolStripMenuItem("&Help")
+    Friend WithEvents tb_Help_Overview As New ToolStripMenuItem("&Overview...")
+    Friend WithEvents tb_Help_ChangeDemoOption As New ToolStripMenuItem("Change &Demo Option...")
+    Friend tb_Help_HowtoOrder As New ToolStripMenuItem("&How to Order...")
+    Friend tb_Help_WebLatest_Release As New ToolStripMenuItem("Internet: &Latest Release...")
+    Friend WithEvents tb_Help_About As New ToolStripMenuItem("&About...")
+
+    Friend DockLayer As MDIFormDockLayer
+    Friend MDIBackColor As Color = SystemColors.AppWorkspace
+    Friend MDIBackColorLight As Color = SystemColors.ControlLight
+    Friend PrimaryWindowActive As PrimaryWindowEnum = PrimaryWindowEnum.WORKSPACE_WINDOW
+
+    Friend ReadOnly Property ScenarioMgrControl1() As ScenarioMgrControl
+        Get
+            Return FORMMDIControls.ScenarioMgrControl1
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Builds the menu bar and the dock layer.
+    ''' </summary>
+    Friend Sub Initiialize()
+        Size = New Size(1100, 760)
+        StartPosition = FormStartPosition.CenterScreen
+        tb_File.DropDownItems.AddRange(New ToolStripItem() {tb_File_SmartPlant, New ToolStripSeparator, tb_File_Exit})
+        tb_Analysis.DropDownItems.AddRange(New ToolStripItem() {tb_Analysis_OptimizationControl, tb_Analysis_CostSettings})
+        tb_Tools.DropDownItems.Add(TB_DEVELOPER_SOLVERERRORTRAPPING)
+        TB_DEVELOPER_SOLVERERRORTRAPPING.Visible = Not EXE_Mode
+        tb_Help.DropDownItems.AddRange(New ToolStripItem() {tb_Help_Overview, tb_Help_ChangeDemoOption, tb_Help_HowtoOrder, tb_Help_WebLatest_Release, New ToolStripSeparator, tb_Help_About})
+        MainMenu.Items.AddRange(New ToolStripItem() {tb_File, tb_Edit, tb_View, tb_Analysis, tb_Tools, tb_Help})
+        DockLayer = New MDIFormDockLayer With {.Dock = DockStyle.Fill}
+        Controls.Add(DockLayer)
+        Controls.Add(MainMenu)
+        MainMenuStrip = MainMenu
+    End Sub
+
+    ''' <summary>
+    ''' Creates the five primary windows and the Scenario Manager's form and hosts each in its
+    ''' panel of the dock layer.
+    ''' </summary>
+    Friend Sub ShowMainForms()
+        FORMWorkspace = New WorkspaceForm
+        FORMInput = New InputForm
+        FORMOutput = New OutputForm
+        FormGraphTabber = New GraphTabberForm
+        FORMGraph = New GraphForm
+        FormGraphTabber.AddGraph(FORMGraph, "Graph 1")
+        FORMVisual = New VisualForm
+        FORMMDIControls = New MDIControlsForm
+        With DockLayer
+            HostForm(FORMWorkspace, .DockPanel1_Container)
+            HostForm(FORMInput, .DockPanel2_Container)
+            HostForm(FORMOutput, .DockPanel3_Container)
+            HostForm(FormGraphTabber, .DockPanel4_Container)
+            HostForm(FORMVisual, .DockPanel5_Container)
+            HostForm(FORMMDIControls, .DockPanel6_Container)
+        End With
+    End Sub
+
+    Private Sub HostForm(ByVal frm As Form, ByVal Container As Control)
+        frm.TopLevel = False
+        frm.FormBorderStyle = FormBorderStyle.None
+        frm.Dock = DockStyle.Fill
+        Container.Controls.Add(frm)
+        frm.Show()
+    End Sub
+
+    ''' <summary>
+    ''' Brings the tab that hosts frm to the front.
+    ''' </summary>
+    Friend Sub SetActiveForm(ByVal frm As Form)
+        For Each window As PrimaryWindowEnum In [Enum].GetValues(GetType(PrimaryWindowEnum))
+            If PrimaryForm(window) Is frm Then
+                DockLayer.TabbedView1.Controller.Activate(DockLayer.GetDocument(window))
+                ActiveContentChanged(frm)
+            End If
+        Next
+    End Sub
+
+    Private Function PrimaryForm(ByVal window As PrimaryWindowEnum) As Form
+        Select Case window
+            Case PrimaryWindowEnum.WORKSPACE_WINDOW
+                Return FORMWorkspace
+            Case PrimaryWindowEnum.MODEL_DATA_WINDOW
+                Return FORMInput
+            Case PrimaryWindowEnum.OUTPUT_WINDOW
+                Return FORMOutput
+            Case PrimaryWindowEnum.GRAPH_RESULTS_WINDOW
+                Return FormGraphTabber
+            Case Else
+                Return FORMVisual
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Records which primary window is now active.
+    ''' </summary>
+    Friend Sub ActiveContentChanged(ByVal ChildForm As Form)
+        For Each window As PrimaryWindowEnum In [Enum].GetValues(GetType(PrimaryWindowEnum))
+            If PrimaryForm(window) Is ChildForm Then PrimaryWindowActive = window
+        Next
+    End Sub
+
+    Friend Sub MNU_HelpQuickStartGuide(ByVal UnitSystem As unitsystemEnum)
+        LaunchApp(BuildFilePath(If(UnitSystem = unitsystemEnum.unitsystemSI, "QuickStartSI.pdf", "QuickStart.pdf"), 1, 0), 1, False, Nothing)
+    End Sub
+
+    Friend Sub MNU_HelpOverview()
+        LaunchApp(HelpFilePath, 1, False, Nothing)
+    End Sub
+
+    Private Sub tb_Help_Overview_Click(sender As Object, e As EventArgs) Handles tb_Help_Overview.Click
+        MNU_HelpOverview()
+    End Sub
+
+    Private Sub tb_Help_ChangeDemoOption_Click(sender As Object, e As EventArgs) Handles tb_Help_ChangeDemoOption.Click
+        VERSION.SetupDemo()
+    End Sub
+
+    Private Sub tb_Help_About_Click(sender As Object, e As EventArgs) Handles tb_Help_About.Click
+        MsgBox(VERSION.GetAppVersionString(6) & " (Demo)" & vbCrLf & VERSION.GetCopyrightInfo(True), MsgBoxStyle.Information, AFTAppName)
+    End Sub
+
+    Private Sub tb_File_Exit_Click(sender As Object, e As EventArgs) Handles tb_File_Exit.Click
+        Close()
+    End Sub
+
+End Class

@@ -1,0 +1,5 @@
+''' <summary>
+''' String services of the program (StringObj).
+''' </summary>
+Public Class clsString
+End Class
