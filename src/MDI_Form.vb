@@ -139,6 +139,15 @@ Public Class MDI_Form
         MsgBox(VERSION.GetAppVersionString(6) & " (Demo)" & vbCrLf & VERSION.GetCopyrightInfo(True), MsgBoxStyle.Information, AFTAppName)
     End Sub
 
+    ''' <summary>
+    ''' Closing the main window ends the program: the primary windows hosted in it are forms too, and
+    ''' would otherwise keep the application running.
+    ''' </summary>
+    Protected Overrides Sub OnFormClosed(e As FormClosedEventArgs)
+        MyBase.OnFormClosed(e)
+        If My.Application.ApplicationContext IsNot Nothing Then My.Application.ApplicationContext.ExitThread()
+    End Sub
+
     Private Sub tb_File_Exit_Click(sender As Object, e As EventArgs) Handles tb_File_Exit.Click
         Close()
     End Sub
