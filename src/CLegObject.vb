@@ -160,6 +160,13 @@ Public Class CLegObject
         Return mvarPipeIndexSigned(Index)
     End Function
 
+    ''' <summary>+1 when the leg runs along pipe PipeIndex (sign ignored), -1 against it, 0 when the pipe is not in the leg.</summary>
+    Default Public ReadOnly Property PipeSignInLeg(ByVal PipeIndex As Integer) As Integer
+        Get
+            Return Math.Sign(PipeIndexSigned(LocationInLeg(PipeIndex)))
+        End Get
+    End Property
+
     Public Function PipeIndex(ByVal Index As Integer) As Integer
         Return Math.Abs(PipeIndexSigned(Index))
     End Function

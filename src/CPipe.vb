@@ -84,10 +84,11 @@ Public Class CPipe
     Private mvarDuctHeightFeet(2) As Double
 
     ' Friction and losses
-    ''' <summary>Roughness type: 2 smooth, 4 friction factor entered, 7 hydraulically smooth, 8 Miller, 9 HCF.</summary>
+    ''' <summary>Roughness type: 0 and 10 absolute roughness, 1 relative (eps/D), 2 smooth, 3 Hazen-Williams C, 4 friction factor entered, 7 frictionless, 8 Weymouth, 9 Panhandle.</summary>
     Public RoughnessType As Integer
     Private mvarEpsFeet(2) As Double
     Private mvarRoughnessSelect(2) As Double
+    Private mvarRoughnessUnitsSelect(2) As String
     Private mvarDesignFactor(2) As Double
     Public DesignFactorLosses As Double = 1
     Public DesignFactorHeatTransfer As Double = 1
@@ -117,6 +118,10 @@ Public Class CPipe
     Public InternalConvectionCoefUser As Double
     Public PipeHeatFluxWithConvection As Double
     Public HTAreaRatio As Double = 1
+    ''' <summary>Heat flux into the fluid through the wall (Btu/s-ft2) for the constant flux model.</summary>
+    Public PipeHeatFlux As Double
+    ''' <summary>Heat rate into the fluid (Btu/s) over the whole pipe for the constant rate model.</summary>
+    Public PipeHeatRate As Double
     ''' <summary>0 cylindrical wall layers, 1 plane layers.</summary>
     Public ResistanceGeometry As Integer
     Public HTResistance(6) As CPipeHTResistance
@@ -352,10 +357,17 @@ Public Class CPipe
         End Set
     End Property
 
-    ''' <summary>Absolute roughness in feet.</summary>
+    ''' <summary>Absolute roughness in feet (from the relative roughness for type 1, 0 for smooth types).</summary>
     Public Property eps(Optional ByVal DiaChange As diaChangeEnum = diaChangeEnum.diaSolver) As Double
         Get
-            Return mvarEpsFeet(DiaChange)
+            Select Case RoughnessType
+                Case 1
+                    Return RoughnessSelect(DiaChange) * IDFeet(diaChangeEnum.diaSolverReduced)
+                Case 2, 7
+                    Return 0
+                Case Else
+                    Return mvarEpsFeet(DiaChange)
+            End Select
         End Get
         Set(ByVal value As Double)
             mvarEpsFeet(DiaChange) = value
@@ -376,6 +388,19 @@ Public Class CPipe
             If DiaChange = diaChangeEnum.diaInput Then
                 mvarRoughnessSelect(diaChangeEnum.diaSolver) = value
                 mvarRoughnessSelect(diaChangeEnum.diaSolverReduced) = value
+            End If
+        End Set
+    End Property
+
+    Public Property RoughnessUnitsSelect(Optional ByVal DiaChange As diaChangeEnum = diaChangeEnum.diaSolver) As String
+        Get
+            Return mvarRoughnessUnitsSelect(DiaChange) & ""
+        End Get
+        Set(ByVal value As String)
+            mvarRoughnessUnitsSelect(DiaChange) = value
+            If DiaChange = diaChangeEnum.diaInput Then
+                mvarRoughnessUnitsSelect(diaChangeEnum.diaSolver) = value
+                mvarRoughnessUnitsSelect(diaChangeEnum.diaSolverReduced) = value
             End If
         End Set
     End Property
