@@ -58,6 +58,42 @@ Public Module GlobalMod
         jctControlValve = 9
         jctPumpCompressor = 17
         jctReliefValve = 21
+        ' The same types under the solver's other names (numbers as in JUNCTION); names of types
+        ' this program does not have get numbers of 40 and above
+        BRANCH = 1
+        Boundary = 1
+        JBranch = 1
+        JUNCTION_TYPE_SPECIFIC_JUNCTION = 1
+        TANK = 2
+        JTank = 2
+        Reservoir_Jct_Type = 2
+        JUNCTION_TYPE_TANK = 2
+        WellPoint = 2
+        Source = 3
+        JFlowKnown = 3
+        JFlowBdy = 3
+        JSource = 3
+        [Exit] = 4
+        JPresKnown = 4
+        Fixed_Jct_Type = 4
+        VALVE = 8
+        JValve = 8
+        Control = 9
+        JControlValve = 9
+        JCheckValve = 10
+        Spray = 16
+        PUMP = 17
+        Compression_Jct_Type = 17
+        ReliefValve = 21
+        Relief = 21
+        JRelief = 21
+        Junction = 40
+        WYE = 41
+        Capillary = 42
+        JRigContactLiq = 43
+        JUNCTION_TYPE_FAN = 44
+        JUNCTION_TYPE_HORSESHOE = 45
+        JUNCTION_TYPE_FLARE_STACK = 46
     End Enum
 
     ' Application

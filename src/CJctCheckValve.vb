@@ -1,0 +1,14 @@
+''' <summary>
+''' A check valve junction: closes against reverse flow, or below a closing velocity or pressure.
+''' </summary>
+Public Class CJctCheckValve
+    Inherits CJctTypeData
+
+    Public CloseVelocity As Double
+    Public CloseVelocityUnits As String = ""
+    Public CloseFlowrateSolver As Double
+    Public DeltaPressureSolver As Double
+    Public ValveInertiaModel As Integer
+    Public SwingCheckValveClosedOnTorque As Boolean
+
+End Class

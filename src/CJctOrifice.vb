@@ -1,0 +1,7 @@
+''' <summary>
+''' An orifice junction.
+''' </summary>
+Public Class CJctOrifice
+    Inherits CJctTypeData
+
+End Class

@@ -1,0 +1,153 @@
+''' <summary>
+''' A compressor or fan junction: PumpType 0 runs on its curve (configurations PumpConfig(1 to
+''' NumConfigs), the current one CurrentConfig), 1 gives a fixed volumetric flow, 2 a fixed mass
+''' flow. It may control its discharge or suction pressure or its flow (ControlType).
+''' </summary>
+Public Class CJctPump
+    Inherits CJctTypeData
+
+    ' What PumpCtrlState reports: up to 3 running on its curve, 4 controlling flow, 5 and above
+    ' controlling a pressure
+    Public Enum PumpCtrlStateEnum
+        pumpCtrlStateNotPump = 0
+        pumpCtrlStateCurve = 1
+        pumpCtrlStateControlFlowRate = 4
+        pumpCtrlStateControlPressure = 5
+    End Enum
+
+    Public PumpType As Integer
+    Public PumpState As Integer
+    Public PumpConfig(0) As CPumpConfiguration
+    Public CurrentConfig As Integer
+    Public PowerType As Integer
+    Public PowerUnits As String = ""
+    Public SpeedSolver As Double = 1.0#
+    Public NumberParallelPumps As Integer = 1
+    Public SubmergedPump As Boolean
+    Public IntegralCheckValve As Boolean
+    Public DesignFlowHead As Double
+    Public DesignFlowHeadUnits As String = ""
+    Public PumpControlPressure As Double
+    Public ControlPressureStagnation As Boolean
+    Public ControlIfExceeded As Integer
+    Public IsPumpControlling As Boolean
+    Public CompressorBaseDensity As Double
+    Public PolytropicConstant As Double
+    Public ThermalEffType As Integer
+    Public ThermalPercentage As Double
+    Public NominalEfficiencyDecimal As Double = 1.0#
+    Public EfficiencyDecimal As Double = 1.0#
+    Public IdealPower As Double
+    Public IdealStagEnthalpyRise As Double
+    Public PowerBtups As Double
+    Public OutputIdealPowerAcc As Double
+    Public OutputShaftPowerAcc As Double
+    Public OutputMotorPowerAcc As Double
+    Public OutputOverallPowerAcc As Double
+
+    Public Function get_PumpConfig(ByVal Index As Integer) As CPumpConfiguration
+        Return PumpConfig(Index)
+    End Function
+
+    Public Function NumConfigs() As Integer
+        Return UBound(PumpConfig)
+    End Function
+
+    Public Sub ClearConfigs()
+        ReDim PumpConfig(0)
+        CurrentConfig = 0
+    End Sub
+
+    Public Sub AddPumpConfig()
+        ReDim Preserve PumpConfig(UBound(PumpConfig) + 1)
+        PumpConfig(UBound(PumpConfig)) = New CPumpConfiguration
+    End Sub
+
+    ' The control kinds: ControlType 1 volumetric flow, 2 mass flow, 3 discharge pressure,
+    ' 4 suction pressure (0 none)
+    Public Function IsFixedFlowPump() As Boolean
+        Return PumpType = 1 Or PumpType = 2
+    End Function
+
+    Public Function IsControlFlowPump() As Boolean
+        Return PumpType = 0 And (ControlType = 1 Or ControlType = 2)
+    End Function
+
+    Public Function IsControlDischargePressurePump() As Boolean
+        Return PumpType = 0 And ControlType = 3
+    End Function
+
+    Public Function IsControlSuctionPressurePump() As Boolean
+        Return PumpType = 0 And ControlType = 4
+    End Function
+
+    ''' <summary>
+    ''' Copies the type data of another junction's compressor, with fresh copies of its
+    ''' configurations.
+    ''' </summary>
+    Public Sub CopyJctTypeFrom(ByVal Source As CJctCommon, ByVal Unused As Integer)
+        Dim s As CJctPump = Source.JPump
+        Dim i As Integer
+        PumpType = s.PumpType
+        PowerType = s.PowerType
+        PowerUnits = s.PowerUnits
+        FlowType = s.FlowType
+        FlowUnits = s.FlowUnits
+        PressureType = s.PressureType
+        PressureUnits = s.PressureUnits
+        ControlType = s.ControlType
+        ControlValue = s.ControlValue
+        ControlUnits = s.ControlUnits
+        CurrentConfig = s.CurrentConfig
+        ReDim PumpConfig(UBound(s.PumpConfig))
+        For i = 1 To UBound(s.PumpConfig)
+            PumpConfig(i) = s.PumpConfig(i).Copy()
+        Next i
+    End Sub
+
+    ''' <summary>
+    ''' The efficiency in percent of configuration Config at flow Flow (in the curve's flow
+    ''' units), from its efficiency polynomial or its raw data (column 3).
+    ''' </summary>
+    Public Function CalcEfficiency(ByVal Config As Integer, ByVal Flow As Double, ByVal Density As Double, ByVal b1 As Boolean, ByVal b2 As Boolean, ByVal b3 As Boolean) As Double
+        Return CurveValue(Config, Flow, 3)
+    End Function
+
+    ''' <summary>
+    ''' The power of configuration Config at flow Flow (in the power units), from the same curve
+    ''' as the efficiency when the power is given instead of the efficiency.
+    ''' </summary>
+    Public Function CalcPower(ByVal Config As Integer, ByVal Flow As Double, ByVal Density As Double) As Double
+        Return CurveValue(Config, Flow, 3)
+    End Function
+
+    Private Function CurveValue(ByVal Config As Integer, ByVal Flow As Double, ByVal Column As Integer) As Double
+        If Config < 1 Or Config > UBound(PumpConfig) Then Return 0.0#
+        With PumpConfig(Config)
+            If .EffCurveFitType = PumpCurveTypeEnum.RawData Then
+                Dim r As Integer = COMPDATA.RawDataManager.GetDataSetIndex(.RawDataFileName)
+                If r < 1 Then Return 0.0#
+                Return COMPDATA.RawDataManager(r).GetInterpolatedValue(Flow, Column, True, False)
+            End If
+            Dim i As Integer, v As Double
+            For i = 4 To 0 Step -1
+                v = v * Flow + .EffCurveFitConstant(i)
+            Next i
+            Return v
+        End With
+    End Function
+
+    ''' <summary>
+    ''' The solved efficiency (as a decimal, when IsEfficiency) or power (Btu/s) the output asks
+    ''' for: ideal, shaft or overall power; the motor is taken as ideal.
+    ''' </summary>
+    Public Function GetPowerEffValueAt(ByVal OutType As Integer, ByVal PipeIndex As Integer, ByVal ViscDataExist As Boolean, ByVal b1 As Boolean, ByVal IsEfficiency As Boolean, ByVal b3 As Boolean) As Double
+        If IsEfficiency Then
+            If OutType = pumpsumOutputEnum.pumpsumPumpEff Or OutType = pumpsumOutputEnum.pumpsumOverallEff Then Return EfficiencyDecimal
+            Return 1.0#
+        End If
+        If OutType = pumpsumOutputEnum.pumpsumIdealPower Then Return IdealPower
+        Return PowerBtups
+    End Function
+
+End Class

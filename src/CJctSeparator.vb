@@ -1,0 +1,7 @@
+''' <summary>
+''' A separator junction.
+''' </summary>
+Public Class CJctSeparator
+    Inherits CJctTypeData
+
+End Class

@@ -1,0 +1,31 @@
+''' <summary>
+''' The junction enums the solver also names as GlobalMod.X.
+''' </summary>
+Partial Public Module GlobalMod
+
+    ' A junction's state as the solver sees it
+    Public Enum jctstatusEnum
+        jctstatusOpen = 0
+        jctstatusClosed = 1
+        jctstatusInadequate = 2
+    End Enum
+
+    ' Model status of a control valve: 2 held fully closed, 6 held fully open (0 controlling)
+    Public Enum ModelingStatus
+        FULLY_CLOSED = 2
+        FULLY_OPEN = 6
+    End Enum
+
+    ' Why a control valve could not control (JControlValve.SolverFailureState, 0 none)
+    Public Enum CVFailedCause
+        CVFailedNone = 0
+        CVFailedInletAddPressureNeeded = 1
+        CVFailedOutletAddPressureNeeded = 2
+        CVFailedInletBacklowPressureDrops = 3
+        CVFailedInletBacklowAddPressureNeeded = 4
+        CVFailedOutletBackflowPressureDrops = 5
+        CVFailedOutletBackflowAddPressureNeeded = 6
+        CVFailedSonicWhenFullyOpen = 7
+    End Enum
+
+End Module
