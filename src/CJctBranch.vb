@@ -13,4 +13,7 @@ Public Class CJctBranch
     Public SteadyFlow As Single
     Public TransientExists As Boolean
 
+    Public BoundaryTemperature As Double
+    Public BoundaryTemperatureUnits As String = ""
+
 End Class

@@ -11,4 +11,9 @@ Public Class CJctCheckValve
     Public ValveInertiaModel As Integer
     Public SwingCheckValveClosedOnTorque As Boolean
 
+    Public Enum checkvalveInertiaType
+        NoInertia = 0
+        SwingCheck = 1
+    End Enum
+
 End Class

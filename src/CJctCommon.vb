@@ -117,7 +117,7 @@ Public Class CJctCommon
     Public JctEqnNumber As Integer
     Public JctInWhichLeg As Integer
     Public LegPositionIndex As Integer
-    Public NumLegsAtJct As Integer
+    Private mvarNumLegsAtJct As Integer
     Public NumOpenLegsAtJct As Integer
     Private mvarLegsAtJctSigned(0) As Integer
     Private mvarJctState As Integer
@@ -158,6 +158,10 @@ Public Class CJctCommon
     Public EventFirstObjectIndex(2) As Integer
     Public EventFirstLocation(2) As Integer
     Public EventParameter(2) As Integer
+    Public EventOperator(2) As Integer
+    Public EventValueSolver(2) As Double
+    Public EventSecondObjectIndex(2) As Integer
+    Public EventSecondLocation(2) As Integer
     Private mvarTransientMessages As New List(Of String)
 
     ' The data of each junction type
@@ -182,6 +186,12 @@ Public Class CJctCommon
     Public JReliefValve As New CJctReliefValve
     Private mvarNoTypeData As New CJctTypeData
 
+    Public Sub New()
+        For Each d As CJctTypeData In New CJctTypeData() {JBranch, JTank, JFlowKnown, JPresKnown, JElbow, JTeeWye, JValve, JControlValve, JCheckValve, JOrifice, JVenturi, JScreen, JHeatExch, JSpray, JPump, JThreeWayValve, JSeparator, JGenComp, JReliefValve, mvarNoTypeData}
+            d.Parent = Me
+        Next
+    End Sub
+
     ''' <summary>
     ''' Makes this object carry the data of every junction type (the program-wide template).
     ''' </summary>
@@ -196,7 +206,15 @@ Public Class CJctCommon
     Public Sub InitializeJctType(Optional ByVal NewType As Integer = 17)
         JctType = NewType
         JPump = New CJctPump
+        JPump.Parent = Me
     End Sub
+
+    ''' <summary>
+    ''' The heading of junction type JctTypeNumber's section in a custom component database.
+    ''' </summary>
+    Public Function GetCustomHeader(ByVal JctTypeNumber As Integer) As String
+        Return "[CUSTOM " & UCase(JunctionTypeText(JctTypeNumber)) & "]"
+    End Function
 
     ''' <summary>
     ''' Takes the compressor data of a custom compressor of the suggestion list.
@@ -204,6 +222,7 @@ Public Class CJctCommon
     Public Sub SetInternalToCustomJct(ByVal CustomJct As CCustomJct)
         CustomName = CustomJct.CustomName
         JPump = CustomJct.InternalJctObj
+        JPump.Parent = Me
     End Sub
 
     ''' <summary>
@@ -314,6 +333,15 @@ Public Class CJctCommon
         Set(ByVal value As Integer)
             If Index > UBound(mvarLegsAtJctSigned) Then ReDim Preserve mvarLegsAtJctSigned(Index)
             mvarLegsAtJctSigned(Index) = value
+        End Set
+    End Property
+
+    Public Property NumLegsAtJct() As Integer
+        Get
+            Return mvarNumLegsAtJct
+        End Get
+        Set(ByVal value As Integer)
+            mvarNumLegsAtJct = value
         End Set
     End Property
 

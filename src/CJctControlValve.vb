@@ -10,7 +10,6 @@ Public Class CJctControlValve
     Public FullOpenLoss As Double
     Public FullOpenXt As Double
     Public FullyOpenCV As Double
-    Public FullyOpenK As Double
     Public OverrideState As Integer
     Public OverrideFunction As Integer
     Public OverrideControlSolver As Double
@@ -26,8 +25,52 @@ Public Class CJctControlValve
     ''' The pressure drop of the fully open valve at the given flow, where the valve's data give
     ''' it (0 when they do not).
     ''' </summary>
+    ''' <summary>
+    ''' The loss factor K of the fully open valve: its K, or from its fully open Cv and the inlet
+    ''' pipe's inner diameter d (inches) by K = 890.3 d^4 / Cv^2.
+    ''' </summary>
+    Public Function FullyOpenK(Optional ByVal JctIndex As Integer = 0, Optional ByVal Flow As Double = 0.0#) As Double
+        If LossType = 1 Then Return FullOpenLoss
+        If FullyOpenCV <= 0.0# Or Parent Is Nothing Then Return 0.0#
+        Dim p As Integer = Parent.PipeIndex(1)
+        If p < 1 Then Return 0.0#
+        Return 890.3# * (12.0# * PipeObj(p).IDFeet(diaChangeEnum.diaSolver)) ^ 4 / FullyOpenCV ^ 2
+    End Function
+
     Public Function GetFullOpenDP(ByVal Flow As Single) As Double
         Return 0.0#
     End Function
+
+    Public PressureControlSteady As Single
+    Public PressureControlSolver As Double
+    Public FlowControlSteady As Single
+    Public FlowControlSolver As Double
+    Public LastPressure As Double
+    Public LastFlow As Double
+    Public OverrideAtSteady As Integer
+    Public UseDefaultFailureAction As Boolean
+    Public FailureActionInlet As Integer
+    Public FailureActionOutlet As Integer
+
+    ''' <summary>
+    ''' The set volumetric flow (ft3/s) of a flow control valve (Kind: which diameter; the set
+    ''' point does not depend on it).
+    ''' </summary>
+    Public Function FlowControl(ByVal Kind As Integer) As Double
+        Return FlowControlSteady
+    End Function
+
+    Default Public ReadOnly Property ControlFlowVol(ByVal Kind As Integer) As Double
+        Get
+            Return FlowControl(Kind)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Starts a run with no override active.
+    ''' </summary>
+    Public Sub SetupOverrideData()
+        OverrideControlSolver = 0.0#
+    End Sub
 
 End Class

@@ -8,4 +8,9 @@ Public Class CJctFlowKnown
     Public Position As Integer
     Public UseReferencePressure As Boolean
 
+    Public SteadyFlow As Single
+    Public FlowSolver As Double
+    Public SlurryFlowMultiplier As Double = 1.0#
+    Public TemperatureSolver As Double
+
 End Class

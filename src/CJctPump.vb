@@ -27,7 +27,6 @@ Public Class CJctPump
     Public IntegralCheckValve As Boolean
     Public DesignFlowHead As Double
     Public DesignFlowHeadUnits As String = ""
-    Public PumpControlPressure As Double
     Public ControlPressureStagnation As Boolean
     Public ControlIfExceeded As Integer
     Public IsPumpControlling As Boolean
@@ -129,11 +128,7 @@ Public Class CJctPump
                 If r < 1 Then Return 0.0#
                 Return COMPDATA.RawDataManager(r).GetInterpolatedValue(Flow, Column, True, False)
             End If
-            Dim i As Integer, v As Double
-            For i = 4 To 0 Step -1
-                v = v * Flow + .EffCurveFitConstant(i)
-            Next i
-            Return v
+            Return Poly(.EffCurveFitConstant, Flow)
         End With
     End Function
 
@@ -148,6 +143,121 @@ Public Class CJctPump
         End If
         If OutType = pumpsumOutputEnum.pumpsumIdealPower Then Return IdealPower
         Return PowerBtups
+    End Function
+
+    Public Speed As Double = 1.0#
+    Public SteadySpeed As Single = 1.0!
+    Public SteadyFlowOnePump As Single
+    Public SteadyPressureRise As Single
+    Public SteadyPressureUpstream As Single
+    Public SteadyPressureDownstream As Single
+    Public PumpFlowSolver As Double
+    Public PressureRiseSolver As Double
+    Public HeadRiseSolver As Double
+    Public DischargePressureSolver As Double
+    Public SuctionPressureSolver As Double
+    Public ControlValueSolver As Double
+    Public CompressorControlFlowVol As Double
+    Public PumpControlFlow As Double
+    Public NumberSeriesPumps As Integer = 1
+    Public SlurryFlowMultiplier As Double = 1.0#
+    Public SlurryDerateMethod As Integer
+    Public PumpCQ As Double = 1.0#
+    Public PumpCH As Double = 1.0#
+    Public PumpCE As Double = 1.0#
+    Public UserPumpCQ As Double = 1.0#
+    Public UserPumpCH As Double = 1.0#
+    Public UserPumpCE As Double = 1.0#
+    Public RefDensityType As Integer
+    Public RefDensityUserValue As Double
+    Public RefDensityUserUnits As String = ""
+    Public OutputRhoStatic As Double
+    Public BEP_Flow As Double
+
+    ''' <summary>
+    ''' The design volumetric flow (ft3/s) of a fixed-flow compressor (Kind: which diameter; the
+    ''' design flow does not depend on it).
+    ''' </summary>
+    Public Function CompressorDesignFlowVol(ByVal Kind As Integer) As Double
+        Return DesignFlowHead
+    End Function
+
+    Public Function get_CompressorDesignFlowVol(ByVal Kind As Integer) As Double
+        Return CompressorDesignFlowVol(Kind)
+    End Function
+
+    ''' <summary>
+    ''' The stagnation pressure (psia) a pressure-controlling compressor holds: its discharge or
+    ''' suction set point, plus the pipe's dynamic pressure DynPressure when the set point is a
+    ''' static pressure.
+    ''' </summary>
+    Public Function PumpControlPressure(Optional ByVal DynPressure As Double = 0.0#) As Double
+        Dim SetPoint As Double = If(IsControlSuctionPressurePump(), SuctionPressureSolver, DischargePressureSolver)
+        If ControlPressureStagnation Then Return SetPoint
+        Return SetPoint + DynPressure
+    End Function
+
+    Public Function get_PumpControlPressure(ByVal DynPressure As Double) As Double
+        Return PumpControlPressure(DynPressure)
+    End Function
+
+    ''' <summary>
+    ''' Takes the solver's set flow as the compressor's control point.
+    ''' </summary>
+    Public Sub UpdateSolverControlPoint()
+        PumpControlFlow = PumpFlowSolver
+    End Sub
+
+    ''' <summary>
+    ''' Values that follow the fluid density (none beyond the solver's flows in this program).
+    ''' </summary>
+    Public Sub UpdateDensityDependentValues()
+    End Sub
+
+    ' The curves of configuration Config at flow Flow (in the curve's units) and relative speed
+    ' Speed, by the fan laws: head and pressure rise H(Q) = Speed^2 H1(Q / Speed)
+    Public Function CalcHeadRise(ByVal Config As Integer, ByVal Flow As Double, ByVal Density As Double, ByVal Speed As Double) As Double
+        If Config < 1 Or Config > NumConfigs() Or Speed <= 0.0# Then Return 0.0#
+        Return Speed ^ 2 * Poly(PumpConfig(Config).CurveFitConstant, Flow / Speed)
+    End Function
+
+    Public Function CalcPressureRise(ByVal Config As Integer, ByVal Flow As Double, ByVal Density As Double, ByVal Speed As Double) As Double
+        Return CalcHeadRise(Config, Flow, Density, Speed)
+    End Function
+
+    Public Function CalcNPSHR(ByVal Config As Integer, ByVal Flow As Double, ByVal Density As Double, ByVal Speed As Double) As Double
+        If Config < 1 Or Config > NumConfigs() Or Speed <= 0.0# Then Return 0.0#
+        Return Speed ^ 2 * Poly(PumpConfig(Config).NPSHCurveFitConstant, Flow / Speed)
+    End Function
+
+    ''' <summary>
+    ''' Sets BEP_Flow: the flow of highest efficiency on configuration Config's efficiency
+    ''' polynomial, searched from zero to the curve's largest flow (its runout or graph end).
+    ''' </summary>
+    Public Sub UpdateBEP(ByVal Config As Integer, ByVal Unused As Integer, ByVal Density As Double, ByVal Unused2 As Double)
+        BEP_Flow = 0.0#
+        If Config < 1 Or Config > NumConfigs() Then Exit Sub
+        With PumpConfig(Config)
+            Dim QMax As Double = Math.Max(.MaxGraphX, .RunoutFlow)
+            If QMax <= 0.0# Then Exit Sub
+            Dim k As Integer, Q As Double, E As Double, EBest As Double = Double.MinValue
+            For k = 0 To 1000
+                Q = QMax * k / 1000.0#
+                E = Poly(.EffCurveFitConstant, Q)
+                If E > EBest Then
+                    EBest = E
+                    BEP_Flow = Q
+                End If
+            Next k
+        End With
+    End Sub
+
+    Private Shared Function Poly(ByVal c() As Double, ByVal x As Double) As Double
+        Dim i As Integer, v As Double
+        For i = UBound(c) To 0 Step -1
+            v = v * x + c(i)
+        Next i
+        Return v
     End Function
 
 End Class

@@ -8,4 +8,16 @@ Public Class CJctSpray
     Public SprinklerCdA As Double
     Public FlowOut As Double
 
+    Public SprayType As Integer
+    Public SpargerHolesSolver As Double = 1.0#
+    Public CdASolver As Double
+    Public SteadyCdA As Single
+    Public LastCdA As Double
+    Public ExitPressure As Double
+    Public ExitPressureUnits As String = ""
+    Public ExitPressureType As Integer
+    Public ExitPressureSolver As Double
+    Public ExitTemperature As Double
+    Public ExitTemperatureUnits As String = ""
+
 End Class

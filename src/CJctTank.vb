@@ -9,4 +9,10 @@ Public Class CJctTank
     Public SurfacePressureSolver As Double
     Public TemperatureSolver As Double
 
+    Public SurfacePressure As Double
+    Public SurfacePressureUnits As String = ""
+    Public Temperature As Double
+    Public TemperatureUnits As String = ""
+    Public BalanceConcentration As Integer
+
 End Class

@@ -15,4 +15,12 @@ Public Class CJctThreeWayValve
     Public OutputVolFlowAcc1 As Double
     Public OutputVolFlowAcc2 As Double
 
+    ''' <summary>
+    ''' Takes the solver's coefficient for the valve's open position (a transient setting; the
+    ''' first leg's).
+    ''' </summary>
+    Public Sub SetSolverLossValue(ByVal Value As Double)
+        Cv1Solver = Value
+    End Sub
+
 End Class

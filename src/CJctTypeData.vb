@@ -103,4 +103,24 @@ Public Class CJctTypeData
         Return True
     End Function
 
+    ' Areas of restricted-flow junctions, and whether the junction has transient data
+    Public RestrictedArea As Double
+    Public RestrictedAreaUnits As String = ""
+    Public FlowAreaSolver As Double
+    Public TransientExists As Boolean
+
+    ' The junction this data belongs to
+    Public Parent As CJctCommon
+
+    ''' <summary>
+    ''' The density (lbm/ft3) of the fluid in the Side-th connected pipe where it meets the
+    ''' junction.
+    ''' </summary>
+    Public Function getDensity(ByVal Side As Integer) As Double
+        If Parent Is Nothing Then Return 0.0#
+        Dim p As Integer = Parent.PipeIndex(Side)
+        If p < 1 Then Return 0.0#
+        Return PipeObj(p).OutputRhoStatic(If(Parent.PipeIndexSigned(Side) > 0, 1, 2))
+    End Function
+
 End Class

@@ -3,6 +3,25 @@
 ''' </summary>
 Partial Public Module GlobalMod
 
+    ' Junction types (numbers as in JUNCTION)
+    Public Enum JunctionEnum
+        jctTypeBranch = 1
+        JctTypeTank = 2
+        JctTypeFlowKnown = 3
+        JctTypePressureKnown = 4
+        JVALVE = 8
+        JCONTROLVALVE = 9
+        jctTypeControlValve = 9
+        JCHECKVALVE = 10
+        jctTypeCheckValve = 10
+        JctTypeSpray = 16
+        Pump = 17
+        jctTypePump = 17
+        JctTypeThreeWayValve = 18
+        JRELIEFVALVE = 21
+        JctTypeReliefValve = 21
+    End Enum
+
     ' A junction's state as the solver sees it
     Public Enum jctstatusEnum
         jctstatusOpen = 0

@@ -137,24 +137,6 @@ Public Module JUNCTION
         NATURAL_GAS_TABLE_JCT_TYPE = 77
     End Enum
 
-    Public Enum JunctionEnum
-        jctTypeBranch = 1
-        JctTypeTank = 2
-        JctTypeFlowKnown = 3
-        JctTypePressureKnown = 4
-        JVALVE = 8
-        JCONTROLVALVE = 9
-        jctTypeControlValve = 9
-        JCHECKVALVE = 10
-        jctTypeCheckValve = 10
-        JctTypeSpray = 16
-        Pump = 17
-        jctTypePump = 17
-        JctTypeThreeWayValve = 18
-        JRELIEFVALVE = 21
-        JctTypeReliefValve = 21
-    End Enum
-
     Public Enum enumJunctionType
         JunctionTypeControlValve = 9
         JunctionTypePressureControlledPump = 17
