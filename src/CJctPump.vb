@@ -77,7 +77,7 @@ Public Class CJctPump
     End Function
 
     Public Function IsControlSuctionPressurePump() As Boolean
-        Return PumpType = 0 And ControlType = 4
+        Return PumpType = 0 And (ControlType = 4 Or ControlType = 7)
     End Function
 
     ''' <summary>
@@ -171,7 +171,7 @@ Public Class CJctPump
     Public RefDensityType As Integer
     Public RefDensityUserValue As Double
     Public RefDensityUserUnits As String = ""
-    Public OutputRhoStatic As Double
+    Public OutputRhoStatic(2) As Double
     Public BEP_Flow As Double
 
     ''' <summary>

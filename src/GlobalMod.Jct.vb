@@ -22,6 +22,19 @@ Partial Public Module GlobalMod
         JctTypeReliefValve = 21
     End Enum
 
+    ' The pipes of a valve
+    Public Enum ValveLegEnum
+        upstreamPipe = 1
+        downstreamPipe = 2
+    End Enum
+
+    ' Compressor kinds
+    Public Enum PumpTypes
+        COMPRESSOR = 0
+        FAN = 10
+        PERCENT_INCREASE = 11
+    End Enum
+
     ' A junction's state as the solver sees it
     Public Enum jctstatusEnum
         jctstatusOpen = 0

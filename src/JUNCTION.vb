@@ -74,7 +74,6 @@ Public Module JUNCTION
     Public Const JCT_PUMP As Integer = 17
     Public Const JCT_FITTING As Integer = 7
     Public Const REACTOR_POP_OFF_RELIEF_VALVE_JCT_TYPE As Integer = 71
-    Public Const genericValve As Integer = 8
 
     ' Model status of a junction or pipe (0 open), and valve states
     Public Const JCT_PIPE_OPEN As Integer = 0
@@ -94,6 +93,21 @@ Public Module JUNCTION
     ' Control valve kinds: ValveType 2 controls flow, of the kind ControlType 0
     Public Const FixedControlValveSpecStdNormFlow As Integer = 2
     Public Const FlowControl As Integer = 0
+
+    ' Control valve types: 0 pressure reducing, 1 pressure sustaining, 4 fully open, 5 temperature
+    Public Const valvetypePRValve As Integer = 0
+    Public Const valvetypePSValve As Integer = 1
+    Public Const valvetypeFullOpen As Integer = 4
+    Public Const valvetypeTCV As Integer = 5
+
+    ' Loss types: relief valves 1 constant K, 2 curve; sprays 4 step; CurveFitType 2 raw data
+    Public Const RELIEFVALVE_CONSTANT As Integer = 1
+    Public Const RELIEFVALVE_FUNCTION_ARROW As Integer = 2
+    Public Const SPRAY_STEP_FUNCTION As Integer = 4
+    Public Const RAW_DATA_CURVE_FIT_TYPE As Integer = 2
+
+    ' Assigned flow position (JFlowKnown.Position): 0 flow in, 1 flow out
+    Public Const JctPositionToTheRight As Integer = 1
 
     Public Enum e_JunctionType
         jctTypeJunction = 1
@@ -410,6 +424,105 @@ Public Module JUNCTION
         XHE_On = 3
     End Enum
 
+    ' Solver special conditions (SpecialConditionSolver)
+    Public Enum SpecialConditions
+        NormalSolution = 0
+        KnownFlow = 1
+        TurnedOff = 2
+        EntrancePortClosed = 3
+        ExitPortClosed = 4
+    End Enum
+
+    Public Enum SPECIALTYPE
+        Normal = 0
+        BackPressure = 5
+        AdiabaticHX = 6
+    End Enum
+
+    ' Flow kind of a heat rate curve (JHeatExch.HeatRateFlowType)
+    Public Enum FLOWTYPE
+        VOLUMERATEFLOW = 0
+        MASSRATEFLOW = 1
+    End Enum
+
+    ' Heat exchanger types (JHeatExch.HexType)
+    Public Enum HEATEXCHANGERTYPE
+        Adiabatic = 0
+        AdiabaticSight = 1
+        AdiabaticTee = 2
+        Heater = 3
+        Cooler = 4
+        HeatRateHX = 5
+        ElectricHX = 6
+        ExhaustHeadHX = 7
+        ShellTubeHX = 8
+        DoublePipeHX = 9
+        PlateHX = 10
+        AirCooledHX = 11
+        ConstantTempHX = 12
+    End Enum
+
+    Public Enum JHeatExchTypeEnum
+        Parallel_Flow = 9
+        Mixing_HeatBalance_Specified = 20
+        Mixing_HeatBalance_Computed = 21
+        Mixing_InputHeatRate = 22
+        Mixing_Adiabatic = 23
+    End Enum
+
+    Public Enum HeatRateTypeEnum
+        HeatRateCurveFit = 1
+        RawData = 2
+    End Enum
+
+    ' Control valve types (JControlValve.ValveType) and control kinds (ControlType)
+    Public Enum eControlValveOptions
+        PressureDown = 0
+        VolFlowRate = 2
+        PressureDrop = 3
+        DischargeCoeff = 6
+    End Enum
+
+    Public Enum VALVECONTROL
+        FlowControl = 0
+    End Enum
+
+    ' Compressor types (JPump.PumpType) and control types (JPump.ControlType)
+    Public Enum eJctPumpPumpTypeOptions
+        Impeller = 0
+        PositiveDisplacement = 1
+        CentrifugalCompressor = 3
+    End Enum
+
+    Public Enum ePumpControlTypeOptions
+        Speed = 0
+        ConstantFlow = 1
+        SetDischargePressure = 3
+        SetSuctionPressure = 4
+        HeadOut = 5
+        SetPressureChange = 6
+        SetSuctionStagnationPressure = 7
+    End Enum
+
+    Public Enum eJctFlowKnownPositionOptions
+        InFlow = 0
+        OutFlow = 1
+    End Enum
+
+    ' Screen types below Pipe take their loss from the handbook
+    Public Enum eJctScreenOptions
+        Pipe = 4
+    End Enum
+
+    Public Enum eJctSprayLossValueOptions
+        CdA = 0
+    End Enum
+
+    ' Declared by the solver for junction data it does not use
+    Public Enum JctSpecificType
+        None = 0
+    End Enum
+
     Public Enum eJctOrificeTypeOptions
         PressureCO = 1
     End Enum
@@ -485,11 +598,17 @@ Public Module JUNCTION
     ''' </summary>
     Public Function HeatExchTypeText(ByVal HexType As Integer) As String
         Select Case HexType
-            Case 0 : Return "None"
-            Case 1 : Return "Specified Heat Rate"
-            Case 2 : Return "Specified Outlet Temperature"
-            Case 3 : Return "Specified Temperature Change"
-            Case Else : Return "Thermal Link"
+            Case 0, 1, 2 : Return "Adiabatic"
+            Case 3 : Return "Heater"
+            Case 4 : Return "Cooler"
+            Case 5 : Return "Heat Rate"
+            Case 6 : Return "Electric"
+            Case 7 : Return "Exhaust Head"
+            Case 8 : Return "Shell and Tube"
+            Case 9 : Return "Double Pipe"
+            Case 10 : Return "Plate"
+            Case 11 : Return "Air Cooled"
+            Case Else : Return "Constant Temperature"
         End Select
     End Function
 

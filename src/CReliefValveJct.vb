@@ -1,0 +1,10 @@
+''' <summary>
+''' Relief valve kinds (JReliefValve.ValveType).
+''' </summary>
+Public Class CReliefValveJct
+
+    Public Enum RelValveTypeEnum
+        SpringLoaded = 1
+    End Enum
+
+End Class
