@@ -540,6 +540,19 @@ Public Class CJctCommon
         mvarJctState = 0
         TransientDataExtrapolated = False
         If ClearMessagesFlag Then ClearTransientMessages()
+        ' The boundary values in solver units (psia, deg. R)
+        With JTank
+            If UnitsExist(.SurfacePressureUnits) Then .SurfacePressureSolver = ConvertPressure(.SurfacePressure, .SurfacePressureUnits, "", -1)
+            If UnitsExist(.TemperatureUnits) Then .TemperatureSolver = ConvertTemperature(.Temperature, .TemperatureUnits, "")
+        End With
+        With JPresKnown
+            If UnitsExist(.PressureUnits) Then .PressureSolver = ConvertPressure(.Pressure, .PressureUnits, "", -1)
+            .PressureSteady = CSng(.PressureSolver)
+            If UnitsExist(.TemperatureUnits) Then .TemperatureSolver = ConvertTemperature(.Temperature, .TemperatureUnits, "")
+        End With
+        With JSpray
+            If UnitsExist(.ExitPressureUnits) Then .ExitPressureSolver = ConvertPressure(.ExitPressure, .ExitPressureUnits, "", -1)
+        End With
     End Sub
 
     ' Transient data: this program has no transient runs, so a junction has none.
