@@ -44,4 +44,73 @@ Public Module READMOD
         Next
     End Sub
 
+    ''' <summary>
+    ''' The next field of Data from position Pos (from 1): the text up to the next separator (a comma
+    ''' for SepType 0, a tab otherwise); Pos moves past the separator. ErrorFlag is 1 when nothing is
+    ''' left to read, else 0.
+    ''' </summary>
+    Public Sub GetStringData(ByVal Data As String, ByRef Pos As Integer, ByVal SepType As Integer, ByRef Value As String, ByRef ErrorFlag As Integer, Optional ByVal TrimValue As Boolean = False)
+        Dim Sep As Char = If(SepType = 0, ","c, ControlChars.Tab)
+        If Data Is Nothing OrElse Pos < 1 OrElse Pos > Data.Length Then
+            Value = ""
+            ErrorFlag = 1
+            Exit Sub
+        End If
+        Dim i As Integer = Data.IndexOf(Sep, Pos - 1)
+        If i < 0 Then i = Data.Length
+        Value = Data.Substring(Pos - 1, i - (Pos - 1))
+        If TrimValue Then Value = Value.Trim
+        Pos = i + 2
+        ErrorFlag = 0
+    End Sub
+
+    ''' <summary>The next field as a number (written with CDecimalWrite); ErrorFlag 1 when missing or not a number.</summary>
+    Public Sub GetDoubleData(ByVal Data As String, ByRef Pos As Integer, ByVal SepType As Integer, ByRef Value As Double, ByRef ErrorFlag As Integer)
+        Dim s As String = ""
+        GetStringData(Data, Pos, SepType, s, ErrorFlag, True)
+        If ErrorFlag <> 0 Then Exit Sub
+        If Not Double.TryParse(s.Replace(","c, "."c), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, Value) Then ErrorFlag = 1
+    End Sub
+
+    Public Sub GetSingleData(ByVal Data As String, ByRef Pos As Integer, ByVal SepType As Integer, ByRef Value As Single, ByRef ErrorFlag As Integer)
+        Dim d As Double
+        GetDoubleData(Data, Pos, SepType, d, ErrorFlag)
+        If ErrorFlag = 0 Then Value = CSng(d)
+    End Sub
+
+    Public Sub GetIntegerData(ByVal Data As String, ByRef Pos As Integer, ByVal SepType As Integer, ByRef Value As Integer, ByRef ErrorFlag As Integer)
+        Dim d As Double
+        GetDoubleData(Data, Pos, SepType, d, ErrorFlag)
+        If ErrorFlag = 0 Then Value = CInt(d)
+    End Sub
+
+    Public Sub GetLongData(ByVal Data As String, ByRef Pos As Integer, ByVal SepType As Integer, ByRef Value As Long, ByRef ErrorFlag As Integer)
+        Dim d As Double
+        GetDoubleData(Data, Pos, SepType, d, ErrorFlag)
+        If ErrorFlag = 0 Then Value = CLng(d)
+    End Sub
+
+    Public Function newFreeFile() As Integer
+        Return FreeFile()
+    End Function
+
+    Public Sub NewFileOpen(ByVal FileNumber As Integer, ByVal FileName As String, ByVal Mode As OpenMode)
+        FileOpen(FileNumber, FileName, Mode, , OpenShare.Shared)
+    End Sub
+
+    Public Sub NewFileClose(ByVal FileNumber As Integer)
+        FileClose(FileNumber)
+    End Sub
+
+    ''' <summary>Reads the open file up to the line Heading; NotFound is 0 when it is there, 1 when not (the next read follows it).</summary>
+    Public Sub NEWFindHeading(ByVal FileNumber As Integer, ByVal Heading As String, ByRef NotFound As Integer)
+        NotFound = 1
+        Do While Not EOF(FileNumber)
+            If String.Equals(LineInput(FileNumber).Trim, Heading.Trim, StringComparison.OrdinalIgnoreCase) Then
+                NotFound = 0
+                Exit Sub
+            End If
+        Loop
+    End Sub
+
 End Module

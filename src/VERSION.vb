@@ -66,4 +66,23 @@ Public Module VERSION
         chooser.Dispose()
     End Sub
 
+    ''' <summary>The demo kind the solver keeps gravity fixed for; none of this program's options 1 to 3.</summary>
+    Public Const demotypeBasicEnergy As Integer = 4
+
+    ''' <summary>
+    ''' Demo option 3 runs only the example models (those in the Examples folder beside the
+    ''' program), unmodified. Returns 1 when the model may run, otherwise says why and returns 0.
+    ''' </summary>
+    Public Function CheckDemoOK() As Integer
+        If DemoType <> 3 Then Return 1
+        Dim Examples As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "Examples")
+        Dim InExamples As Boolean
+        If Trim(ProjectDir) <> "" Then
+            InExamples = String.Equals(IO.Path.GetFullPath(ProjectDir).TrimEnd("\"c, "/"c), IO.Path.GetFullPath(Examples).TrimEnd("\"c, "/"c), StringComparison.OrdinalIgnoreCase)
+        End If
+        If InExamples And ModelSavedFlag And ProjectName <> "Untitled" Then Return 1
+        MsgBox("Demo Option 3 runs the example models only, and only as they are shipped (not modified).", MsgBoxStyle.Information, AFTAppName)
+        Return 0
+    End Function
+
 End Module
