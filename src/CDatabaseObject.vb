@@ -23,6 +23,8 @@ Public Class CDatabaseObject
     Public IconIndex As Integer
     Public NumUserCostMultipliers As Integer
     Public UserCostMultiplier(4) As Double
+    ''' <summary>For each scale table (COMPDATA.scaletableEnum) 1 when it takes the next higher cost.</summary>
+    Public ScaleTable(2) As Integer
 
     ''' <summary>Reads the description from the list line InfoLine (text before the first comma) and keeps FileName.</summary>
     Public Sub ParseDBInfo(ByVal InfoLine As String, ByVal DBFileName As String)

@@ -41,6 +41,27 @@ Public Module COMPDATA
         ASMEDatabase = 4
     End Enum
 
+    ''' <summary>The same property sources under the names the fluid code uses.</summary>
+    Public Enum DatabaseEnum
+        ArrowInternal = 1
+        USE_USER_DEFINED = 1
+        Chempak = 2
+        USE_AFT_STANDARD = 2
+        XSTEAM = 4
+        USE_COST180 = 4
+    End Enum
+
+    ''' <summary>Mixture databases read through the mixture library.</summary>
+    Public Enum DBRead
+        dbExternal = 2
+        dbSQLServer = 3
+    End Enum
+
+    Public Enum scaletableEnum
+        scaletablePower = 1
+        scaletableCv = 2
+    End Enum
+
     Public Enum AmbientPressureVariationEnum
         ConstantPressure = 0
         SubZeroDensity = 1
@@ -331,7 +352,7 @@ Public Module COMPDATA
         Public GroupPipeCosts As Integer
         Public HighlightOpt As Integer
         Public DetailedOptControls As Boolean
-        Public DesignAlertBackColor As Integer = RGB(255, 0, 0)
+        Public DesignAlertBackColor As Color = Color.Red
         Public DesignAlertReverseColors As Boolean
         Public NumPipeParamsUsed As Integer
         Public DisplayOrderPipe() As COutputDisplayItem

@@ -22,6 +22,7 @@ Public Class CScenarioManager
         Public FullPath As String = "Base Scenario"
         Public IncludeInBatchFile As Boolean
         Public ScenarioOutputFileName As String = ""
+        Public TransientOutputFileNameFullPath As String = ""
 
         ''' <summary>Archived results are not kept in this program: RecIndex -1 tells the caller no line was found.</summary>
         Public Sub GetArchiveLineForTag(ByVal ObjType As Integer, ByVal Section As Integer, ByVal Tag As Integer, ByRef RecString As String, ByRef RecIndex As Integer)
@@ -46,7 +47,7 @@ Public Class CScenarioManager
     Public MSOutputDispCurrent As Integer = outscenDispCurrentEnum.outscenDispCurrentFirst
     Public NumMSOutputScenarios As Integer
     Public MSOutputScenarioIndex() As Integer = {0}
-    Public MSOutputScenarioColor() As Integer = {0}
+    Public MSOutputScenarioColor() As Color = {Color.White}
     Public MSOutputScenarioError() As Integer = {0}
 
     Public ReadOnly Property NumScenarios() As Integer
