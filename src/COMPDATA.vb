@@ -227,7 +227,7 @@ Public Module COMPDATA
         Public ReTransLam As Double = 2300
         Public ReTransTurb As Double = 4000
         Public ViscosityData As New CViscosityData
-        Public VariableProperties As Integer = 2
+        Public VariableProperties As Integer
         Public PAmbientPSIA As Double = 14.6959
         Public AmbientPressureVariation As Integer = AmbientPressureVariationEnum.ConstantPressure
         Public AmbientPressureTable As New CAmbientPressureTable
@@ -253,7 +253,7 @@ Public Module COMPDATA
 
     ''' <summary>Solver controls: tolerances, iteration limits and methods (Analysis, Solution Control).</summary>
     Public Class CSolutionData
-        Public SolutionMethod As Integer
+        Public SolutionMethod As Integer = 2
         Public MatrixMethod As Integer
         Public FlowType As Integer
         Public AbsFlow As Double = 0.0001
@@ -295,7 +295,7 @@ Public Module COMPDATA
         Public PressureMinAllowed As Double = 0.001
         Public LengthSegments As Double = 10
         Public LengthSegmentUnits As String = "feet"
-        Public MachSize As Double
+        Public MachSize As Double = 0.01
         Public NumInternalSectionsForSimpliedMethods As Integer = 10
         Public NumHEXThermSections As Integer = 10
         Public IsothermalTemperature As Double = 70
@@ -572,6 +572,7 @@ Public Module COMPDATA
     Public TankTransSumOutputParams() As COutputParam
     Public SlurryOutputParams() As COutputParam
     Public SlurryTransOutputParams() As COutputParam
+    Public PipeInternalParams() As COutputParam
 
     ''' <summary>
     ''' Preferences as a new installation has them, before the INI file is read.
@@ -605,6 +606,13 @@ Public Module COMPDATA
         If PipeOutputParams Is Nothing Then OUTPUT.SetUpOutputParamObjects()
         OUTPUT.SetDefaultOutputParameters()
     End Sub
+
+    ''' <summary>Prefix followed by the scenario's name, the last part of its path in the scenario tree.</summary>
+    Public Function GetTrimmedScenarioName(ByVal PathName As String, ByVal Prefix As String) As String
+        Dim s As String = If(PathName, "")
+        Dim i As Integer = s.LastIndexOfAny({"\"c, "/"c})
+        Return Prefix & s.Substring(i + 1)
+    End Function
 
     ''' <summary>The preferred flow units for a flow type: 0 volumetric, otherwise mass.</summary>
     Public Function GetPreferredFlowUnits(ByVal FlowType As Integer) As String

@@ -169,6 +169,9 @@ Public Module OUTPUT
     Public Const PipeAmbientPressureDropEnd As Integer = 115
     Public Const PipeTempMidLiquid As Integer = 116
 
+    ''' <summary>The "on" value of the output options.</summary>
+    Public Const OUTPUT_YES As Integer = 1
+
     ''' <summary>For each object type (0 pipes, 1 junctions) the parameter shown in each column.</summary>
     Public OutputParameterOrder(1) As List(Of Integer)
 
@@ -207,6 +210,7 @@ Public Module OUTPUT
         COMPDATA.TankTransSumOutputParams = NewParams("Tank Parameter")
         COMPDATA.SlurryOutputParams = NewParams("Slurry Parameter")
         COMPDATA.SlurryTransOutputParams = NewParams("Slurry Parameter")
+        COMPDATA.PipeInternalParams = NewParams("Pipe Station Parameter")
 
         AddParam(COMPDATA.PipeOutputParams, 1, "Vol. Flow Rate Inlet", 4)
         AddParam(COMPDATA.PipeOutputParams, 2, "Vol. Flow Rate Outlet", 4)
@@ -394,6 +398,10 @@ Public Module OUTPUT
         AddParam(COMPDATA.PipeOptOutputParams, OutParamTypeEnum.paramOptPipeDuctHeight, "Sized Duct Height", COMPDATA.UnitsTypeEnum.diamunits)
         AddParam(COMPDATA.PipeOptOutputParams, OutParamTypeEnum.paramOptPipeContinuousDuctHeight, "Continuous Duct Height", COMPDATA.UnitsTypeEnum.diamunits)
         AddParam(COMPDATA.PipeOptOutputParams, OutParamTypeEnum.paramOptPipeCost, "Cost", COMPDATA.UnitsTypeEnum.costunits)
+    End Sub
+
+    ''' <summary>Adapts the slurry parameters to the slurry settings; slurry flow is not modelled here, so they stay as they are.</summary>
+    Public Sub ChangeSlurryOutputParameters(ByVal Params() As COMPDATA.COutputParam)
     End Sub
 
     ''' <summary>The pipe and junction tables a new model shows.</summary>

@@ -46,13 +46,19 @@ Public Module Optimization
         optobjCostTypePipeFluidWeight = 8
     End Enum
 
+    ''' <summary>Sizing levels from which pipe sizes are results.</summary>
+    Public Enum OptimizeEnum
+        optLevelNone = 0
+        optLevelDiameters = 4
+    End Enum
+
     Public Enum costcalcmodeEnum
         costcalcDoNotCalc = 0
         costcalcCalc = 1
     End Enum
 
-    ''' <summary>The sizing method of goal seek and control; methods above it are genetic.</summary>
-    Public Const GSC As Integer = 5
+    ''' <summary>Sizing methods: 1 to 3 gradient, 4 penalty (also the goal seek search); above it the genetic methods, 5 continuous.</summary>
+    Public Const GSC As Integer = 4
     Public Const OptPrototype As Integer = OptimizeLevelEnum.OptimizeLevelDiscrete
 
     ''' <summary>One control setting of the search method.</summary>
@@ -147,6 +153,7 @@ Public Module Optimization
     Public PenaltyPhase As Integer
     Public InitialObjectiveFeasible As Boolean
     Public InitialObjectiveValue As Double
+    Public OriginalDesignInitalCost As Double
     Public IPRMSaveContinuous(20) As Integer
     Public RPRMSaveContinuous(20) As Double
     Public IPRMSaveDiscrete(20) As Integer
@@ -182,8 +189,7 @@ Public Module Optimization
             Case 1 : Return "Modified Method of Feasible Directions"
             Case 2 : Return "Sequential Linear Programming"
             Case 3 : Return "Sequential Quadratic Programming"
-            Case 4 : Return "Penalty Method"
-            Case GSC : Return "Goal Seek and Control"
+            Case GSC : Return "Penalty Method"
             Case GSC + 1 : Return "Genetic Algorithm (Continuous)"
             Case Else : Return "Genetic Algorithm"
         End Select
@@ -220,6 +226,16 @@ Public Module Optimization
             Case optobjCostTypeEnum.optobjCostTypePipeFluidWeight : Return "Pipe and Fluid Weight"
             Case Else : Return ""
         End Select
+    End Function
+
+    ''' <summary>The name of a cost report column's cost type.</summary>
+    Public Function GetObjectiveCostTypeNameFromID(ByVal CostType As Integer, ByVal ShortForm As Boolean) As String
+        Return GetObjectiveCostTypeName(CostType, ShortForm)
+    End Function
+
+    ''' <summary>An engineering objective value (volume, surface, weight) in Units.</summary>
+    Public Function ConvertEngCostValue(ByVal CostType As Integer, ByVal Value As Double, ByVal Units As String) As Double
+        Return Value * GetEngUnitConversionFactor(CostType, Units)
     End Function
 
     ''' <summary>The factor from the solver's units of an engineering objective (feet3, feet2, lbm) to Units.</summary>
@@ -291,6 +307,24 @@ Public Module Optimization
 
     Public Sub UpdateOptimizationParameters(ByVal Initial As Boolean)
     End Sub
+
+    Public Sub InitializeDOC()
+    End Sub
+
+    Public Sub InitializeGA()
+    End Sub
+
+    Public Sub OptimizeGA(ByRef ObjectiveStatus As Integer, ByRef GAIndex As Integer)
+        ObjectiveStatus = 0
+    End Sub
+
+    Public Sub TransferContinuousDataToPipes()
+    End Sub
+
+    ''' <summary>The cost of the design as entered; no costs are computed here.</summary>
+    Public Function CalcInitalCostOnly() As Double
+        Return 0
+    End Function
 
     ''' <summary>With no design variables the search ends at once (Done True, status 0).</summary>
     Public Sub OptimizeContinuous(ByRef ObjectiveStatus As Integer, ByRef Done As Boolean)
