@@ -227,12 +227,14 @@ Public Module COMPDATA
         Public ReTransLam As Double = 2300
         Public ReTransTurb As Double = 4000
         Public ViscosityData As New CViscosityData
+        ' 0 the model's viscosity model for all pipes, 1 each pipe's own
         Public VariableProperties As Integer
         Public PAmbientPSIA As Double = 14.6959
         Public AmbientPressureVariation As Integer = AmbientPressureVariationEnum.ConstantPressure
         Public AmbientPressureTable As New CAmbientPressureTable
         Public AmbientPressSubZeroDenity_Lbm_p_ft3 As Double = 62.4
         Public EnthalpyModel As Integer = EnthalpyModelEnum.EnthalpyModelReference
+        ' Redlich-Kwong needs the fluid's critical temperature and pressure (ProjectFluid TC/PC with units).
         Public StateModel As Integer = StateModelEnum.StateModelRedlichKwong
         Public CompressibilityFactorUser As Double = 1
         Public AltLossFactorMethod As Integer
@@ -253,6 +255,7 @@ Public Module COMPDATA
 
     ''' <summary>Solver controls: tolerances, iteration limits and methods (Analysis, Solution Control).</summary>
     Public Class CSolutionData
+        ' 2 Mach number march (3 length march, 4 and 5 the two combined, 6 lumped adiabatic, 7 lumped isothermal)
         Public SolutionMethod As Integer = 2
         Public MatrixMethod As Integer
         Public FlowType As Integer
