@@ -127,4 +127,44 @@ Public Module CommonFiles
         LaunchApp(BuildFilePath(If(UnitSystem = unitsystemEnum.unitsystemSI, "ExamplesSI.pdf", "Examples.pdf"), 1, 0), 1, False, Nothing)
     End Sub
 
+    ''' <summary>
+    ''' Appends an entry to log.txt in the logs folder: the exception or text given, else the
+    ''' error in Err, with the routines being run.
+    ''' </summary>
+    Public Sub WriteLog(Optional ByVal Entry As Object = Nothing)
+        Dim text As String
+        If TypeOf Entry Is Exception Then
+            text = DirectCast(Entry, Exception).ToString
+        ElseIf Entry IsNot Nothing Then
+            text = CStr(Entry)
+        Else
+            text = "Log entry" & If(Err.Number <> 0, ": error " & Err.Number & " " & Err.Description, "")
+        End If
+        If COMMON.CallTree.Count > 0 Then text &= " [" & String.Join(" > ", COMMON.CallTree) & "]"
+        Try
+            Dim folder As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "logs")
+            IO.Directory.CreateDirectory(folder)
+            IO.File.AppendAllText(IO.Path.Combine(folder, "log.txt"), Now.ToString("yyyy-MM-dd HH:mm:ss") & " " & text & Environment.NewLine)
+        Catch
+        End Try
+    End Sub
+
+    ''' <summary>The file name of a path without folder and extension.</summary>
+    Public Function FileNameWithoutExtension(ByVal FileName As String) As String
+        If String.IsNullOrEmpty(FileName) Then Return ""
+        Return IO.Path.GetFileNameWithoutExtension(FileName)
+    End Function
+
+    ''' <summary>
+    ''' A path shortened to at most MaxLength characters by replacing the middle folders with "...",
+    ''' keeping the start and the file name.
+    ''' </summary>
+    Public Function TrimFileName(ByVal FileName As String, ByVal MaxLength As Integer) As String
+        If FileName Is Nothing OrElse FileName.Length <= MaxLength Then Return If(FileName, "")
+        Dim name As String = IO.Path.GetFileName(FileName)
+        Dim keep As Integer = MaxLength - name.Length - 4
+        If keep <= 0 Then Return "..." & Right(FileName, Math.Max(0, MaxLength - 3))
+        Return FileName.Substring(0, keep) & "...\" & name
+    End Function
+
 End Module

@@ -135,4 +135,25 @@ Public Module GlobalMod
     Friend FORMGraphFormatting As GraphFormattingForm
     Public FORMGraphChild As GraphForm
 
+    ' Language groups
+    ''' <summary>The groups of output texts, each translated as one set.</summary>
+    Public Enum LangGroupEnum
+        langgroupGENERAL = 0
+        langgroupSOLUTION_INFO = 1
+        langgroupSYSTEM_CHECKS = 2
+        langgroupSYSTEM_PROPERTIES = 3
+        langgroupOVERALL_VALUES = 4
+        langgroupJCT_STATUS = 5
+        langgroupJCT_TYPE = 6
+        langgroupPIPE_SPECS = 7
+        langgroupPUMP_INFO = 8
+        langgroupVALVE_INFO = 9
+        langgroupSPECIAL_VALVE_INFO = 10
+        langgroupTANK_INFO = 11
+        langgroupHEX_INFO = 12
+        langgroupCOST_INFO = 13
+        langgroupOPTIMIZATION = 14
+        langgroupCONSTRAINTS = 15
+    End Enum
+
 End Module
