@@ -14,6 +14,10 @@ Public Module UNITS
     Public Const STANDARD_ATMOSPHERE As Double = 14.6959488
 
     ''' <summary>Density of air at 60 deg. F and 1 atm (lbm/ft3), the basis of the standard volumetric flow units.</summary>
+    Private Const FT_M As Double = 0.3048          ' meters per foot
+    Private Const PA_PSI As Double = 6894.757293168 ' Pa per psi
+    Private Const LBM_KG As Double = 0.45359237    ' kg per lbm
+
     Public Const STANDARD_AIR_DENSITY As Double = 0.0763
 
     Public Enum TempEnthFlagEnum
@@ -117,23 +121,23 @@ Public Module UNITS
     Private Sub AddLengthUnits()
         AddUnit("inches", 1 / 12)
         AddUnit("miles", 5280)
-        AddUnit("meters", 3.28083989501)
-        AddUnit("cm", 0.0328083989501)
-        AddUnit("mm", 0.00328083989501)
-        AddUnit("km", 3280.83989501)
-        AddUnit("microns", 0.00000328083989501)
+        AddUnit("meters", 1 / FT_M)
+        AddUnit("cm", 0.01 / FT_M)
+        AddUnit("mm", 0.001 / FT_M)
+        AddUnit("km", 1000 / FT_M)
+        AddUnit("microns", 0.000001 / FT_M)
     End Sub
 
     Private Sub AddPressureUnits()
         AddUnit("atm", 14.6959488)
-        AddUnit("bar", 14.5037738)
-        AddUnit("kPa", 0.145037738)
-        AddUnit("Pa", 0.000145037738)
-        AddUnit("MPa", 145.037738)
-        AddUnit("kg/cm2", 14.2233433)
-        AddUnit("mm Hg", 0.0193367747)
-        AddUnit("in. Hg", 0.491154152)
-        AddUnit("inches H2O", 0.0361263)
+        AddUnit("bar", 100000 / PA_PSI)
+        AddUnit("kPa", 1000 / PA_PSI)
+        AddUnit("Pa", 1 / PA_PSI)
+        AddUnit("MPa", 1000000 / PA_PSI)
+        AddUnit("kg/cm2", 98066.5 / PA_PSI)
+        AddUnit("mm Hg", 133.322387415 / PA_PSI)
+        AddUnit("in. Hg", 3386.389 / PA_PSI)
+        AddUnit("inches H2O", 249.08891 / PA_PSI)
     End Sub
 
     Private Sub AddHeatRateUnits(ByVal Area As String, ByVal AreaFactor As Double)
@@ -154,35 +158,35 @@ Public Module UNITS
         AddLengthUnits()
         AddFamily("Area", "feet2")                                  ' 1
         AddUnit("inches2", 1 / 144)
-        AddUnit("meters2", 10.7639104167)
-        AddUnit("cm2", 0.00107639104167)
-        AddUnit("mm2", 0.0000107639104167)
+        AddUnit("meters2", 1 / FT_M ^ 2)
+        AddUnit("cm2", 0.0001 / FT_M ^ 2)
+        AddUnit("mm2", 0.000001 / FT_M ^ 2)
         AddFamily("Volume", "feet3")                                ' 2
         AddUnit("inches3", 1 / 1728)
-        AddUnit("gal", 0.133680555556)
-        AddUnit("barrels", 5.61458333333)
-        AddUnit("liters", 0.0353146667215)
-        AddUnit("meters3", 35.3146667215)
+        AddUnit("gal", 231 / 1728)
+        AddUnit("barrels", 42 * 231 / 1728)
+        AddUnit("liters", 0.001 / FT_M ^ 3)
+        AddUnit("meters3", 1 / FT_M ^ 3)
         AddFamily("Velocity", "feet/sec")                           ' 3
         AddUnit("feet/min", 1 / 60)
-        AddUnit("meters/sec", 3.28083989501)
-        AddUnit("km/hr", 0.911344415281)
-        AddUnit("miles/hr", 1.46666666667)
+        AddUnit("meters/sec", 1 / FT_M)
+        AddUnit("km/hr", 1 / 3.6 / FT_M)
+        AddUnit("miles/hr", 5280 / 3600)
         AddFamily("Volumetric Flow Rate", "ft3/sec")                ' 4
         AddUnit("ft3/min", 1 / 60)
         AddUnit("ft3/hr", 1 / 3600)
-        AddUnit("gal/min", 0.00222800925926)
-        AddUnit("m3/sec", 35.3146667215)
-        AddUnit("m3/hr", 0.00980962964486)
-        AddUnit("liters/sec", 0.0353146667215)
-        AddUnit("liters/min", 0.000588577778691)
+        AddUnit("gal/min", 231 / 1728 / 60)
+        AddUnit("m3/sec", 1 / FT_M ^ 3)
+        AddUnit("m3/hr", 1 / FT_M ^ 3 / 3600)
+        AddUnit("liters/sec", 0.001 / FT_M ^ 3)
+        AddUnit("liters/min", 0.001 / FT_M ^ 3 / 60)
         AddFamily("Mass Flow Rate", "lbm/sec")                      ' 5
         AddUnit("lbm/min", 1 / 60)
         AddUnit("lbm/hr", 1 / 3600)
-        AddUnit("kg/sec", 2.20462262185)
-        AddUnit("kg/min", 2.20462262185 / 60)
-        AddUnit("kg/hr", 2.20462262185 / 3600)
-        AddUnit("tonnes/hr", 2204.62262185 / 3600)
+        AddUnit("kg/sec", 1 / LBM_KG)
+        AddUnit("kg/min", 1 / LBM_KG / 60)
+        AddUnit("kg/hr", 1 / LBM_KG / 3600)
+        AddUnit("tonnes/hr", 1000 / LBM_KG / 3600)
         AddUnit("scfm", STANDARD_AIR_DENSITY / 60)
         AddUnit("scfh", STANDARD_AIR_DENSITY / 3600)
         AddUnit("scfd", STANDARD_AIR_DENSITY / 86400)
@@ -190,24 +194,24 @@ Public Module UNITS
         AddFamily("Pressure", "psia")                               ' 6
         AddUnit("psig", 1, 0, "psia")
         AddPressureUnits()
-        AddUnit("barG", 14.5037738, 0, "bar")
-        AddUnit("kPa(g)", 0.145037738, 0, "kPa")
-        AddUnit("MPa(g)", 145.037738, 0, "MPa")
-        AddUnit("kg/cm2(g)", 14.2233433, 0, "kg/cm2")
+        AddUnit("barG", 100000 / PA_PSI, 0, "bar")
+        AddUnit("kPa(g)", 1000 / PA_PSI, 0, "kPa")
+        AddUnit("MPa(g)", 1000000 / PA_PSI, 0, "MPa")
+        AddUnit("kg/cm2(g)", 98066.5 / PA_PSI, 0, "kg/cm2")
         AddFamily("Temperature", "deg. R")                          ' 7
         AddUnit("deg. F", 1, 459.67)
         AddUnit("deg. C", 1.8, 491.67)
         AddUnit("K", 1.8)
         AddUnit("deg. K", 1.8)
         AddFamily("Density", "lbm/ft3")                             ' 8
-        AddUnit("kg/m3", 0.0624279605761)
-        AddUnit("g/cm3", 62.4279605761)
-        AddUnit("lbm/gal", 7.48051948052)
+        AddUnit("kg/m3", LBM_KG ^ -1 * FT_M ^ 3)
+        AddUnit("g/cm3", 1000 / LBM_KG * FT_M ^ 3)
+        AddUnit("lbm/gal", 1728 / 231)
         AddFamily("Dynamic Viscosity", "lbm/sec-ft")                ' 9
         AddUnit("lbm/hr-ft", 1 / 3600)
-        AddUnit("cP", 0.000671968975140)
-        AddUnit("Pa-sec", 0.671968975140)
-        AddUnit("kg/sec-m", 0.671968975140)
+        AddUnit("cP", 0.001 * FT_M / LBM_KG)
+        AddUnit("Pa-sec", FT_M / LBM_KG)
+        AddUnit("kg/sec-m", FT_M / LBM_KG)
         AddFamily("Diameter", "feet")                               ' 10
         AddLengthUnits()
         AddFamily("Pressure Difference", "psid")                    ' 11
@@ -219,7 +223,7 @@ Public Module UNITS
         AddUnit("K", 1.8)
         AddUnit("deg. K", 1.8)
         AddFamily("Specific Volume", "ft3/lbm")                     ' 13
-        AddUnit("m3/kg", 16.0184633740)
+        AddUnit("m3/kg", LBM_KG / FT_M ^ 3)
         AddFamily("Thermal Conductivity", "Btu/hr-ft-R")            ' 14
         AddUnit("W/m-K", 0.577789316543)
         AddFamily("Heat Transfer Coefficient", "Btu/hr-ft2-R")      ' 15
@@ -233,13 +237,13 @@ Public Module UNITS
         AddUnit("J/kg-K", 0.000238845896627)
         AddUnit("ft-lbf/lbm-R", 1 / 778.169262266)
         AddFamily("Mass", "lbm")                                    ' 18
-        AddUnit("kg", 2.20462262185)
-        AddUnit("tonnes", 2204.62262185)
+        AddUnit("kg", 1 / LBM_KG)
+        AddUnit("tonnes", 1000 / LBM_KG)
         AddFamily("Pressure Gradient", "psi/ft")                    ' 19
         AddUnit("psi/100 ft", 0.01)
-        AddUnit("kPa/m", 0.145037738 / 3.28083989501)
-        AddUnit("bar/km", 14.5037738 / 3280.83989501)
-        AddUnit("Pa/m", 0.000145037738 / 3.28083989501)
+        AddUnit("kPa/m", (1000 / PA_PSI) * FT_M)
+        AddUnit("bar/km", (100000 / PA_PSI) * FT_M / 1000)
+        AddUnit("Pa/m", (1 / PA_PSI) * FT_M)
         AddFamily("Cost", "USDollars")                              ' 20
         AddUnit("Thousand USDollars", 1000)
         AddUnit("Million USDollars", 1000000)
@@ -253,7 +257,7 @@ Public Module UNITS
         AddUnit("kJ", 1 / 3600)
         AddUnit("MW-hr", 1000)
         AddFamily("Heat Flux", "Btu/s-ft2")                         ' 24
-        AddHeatRateUnits("-ft2", 10.7639104167)
+        AddHeatRateUnits("-ft2", 1 / FT_M ^ 2)
         AddFamily("Heat Rate", "Btu/s")                             ' 25
         AddHeatRateUnits("", 1)
         AddUnit("MW", 947.817120)
