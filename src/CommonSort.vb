@@ -22,6 +22,11 @@ Public Module CommonSort
         Next
     End Sub
 
+    Public Sub Sort_Integer_Array(ByVal Keys() As Integer, ByVal N As Integer)
+        Dim unused(N) As Integer
+        SortWithData(Keys, unused, N, False, Function(a, b) a.CompareTo(b))
+    End Sub
+
     Public Sub Sort_Integer_Array_With_IntegerData(ByVal Keys() As Integer, ByVal Data() As Integer, ByVal N As Integer, ByVal Descending As Boolean)
         SortWithData(Keys, Data, N, Descending, Function(a, b) a.CompareTo(b))
     End Sub
