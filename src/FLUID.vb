@@ -245,7 +245,7 @@ Public Module FLUID
     ''' True when the model takes properties from the library: database source 2, or a project
     ''' fluid of a library type (vapor or mixture).
     ''' </summary>
-    Public Function IsAChempakFluidUsed(ByVal SysData As Object) As Boolean
+    Public Function IsAChempakFluidUsed(ByVal SysData As COMPDATA.CSystemData) As Boolean
         Dim i As Integer
         If SysData.DatabaseSource = 2 Then Return True
         For i = 1 To SysData.NumberOfProjectFluids
