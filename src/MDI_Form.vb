@@ -11,6 +11,7 @@ Public Class MDI_Form
     Friend WithEvents tb_File_Exit As New ToolStripMenuItem("E&xit")
     Friend tb_Edit As New ToolStripMenuItem("&Edit")
     Friend tb_View As New ToolStripMenuItem("&View")
+    Friend tb_View_SelectGraphData As New ToolStripMenuItem("Select &Graph Data...") With {.Enabled = False}
     Friend tb_Analysis As New ToolStripMenuItem("&Analysis")
     Friend tb_Analysis_OptimizationControl As New ToolStripMenuItem("&Optimization Control...")
     Friend tb_Analysis_CostSettings As New ToolStripMenuItem("&Cost Settings...")
@@ -23,10 +24,20 @@ Public Class MDI_Form
     Friend tb_Help_WebLatest_Release As New ToolStripMenuItem("Internet: &Latest Release...")
     Friend WithEvents tb_Help_About As New ToolStripMenuItem("&About...")
 
+    Friend StatusBar As New StatusStrip
+    Friend StatusText As New ToolStripStatusLabel
     Friend DockLayer As MDIFormDockLayer
     Friend MDIBackColor As Color = SystemColors.AppWorkspace
     Friend MDIBackColorLight As Color = SystemColors.ControlLight
     Friend PrimaryWindowActive As PrimaryWindowEnum = PrimaryWindowEnum.WORKSPACE_WINDOW
+    Friend AnalysisType As analysisTypeEnum = analysisTypeEnum.analysisTypeSteady
+    Friend gscAccess As gscAccessEnum
+    Friend APS_ANS_SizingMode As APS_ANS_SizingModeEnum = APS_ANS_SizingModeEnum.APS_ANS_SizingModeNone
+    Friend costcalcMode As costcalcmodeEnum = costcalcmodeEnum.costcalcDoNotCalc
+    ''' <summary>Whether the model is complete enough to be run.</summary>
+    Friend ModelReady As Boolean
+    ''' <summary>Whether the extended view is on.</summary>
+    Friend ViewExtended As Boolean
 
     Friend ReadOnly Property ScenarioMgrControl1() As ScenarioMgrControl
         Get
@@ -41,6 +52,7 @@ Public Class MDI_Form
         Size = New Size(1100, 760)
         StartPosition = FormStartPosition.CenterScreen
         tb_File.DropDownItems.AddRange(New ToolStripItem() {tb_File_SmartPlant, New ToolStripSeparator, tb_File_Exit})
+        tb_View.DropDownItems.Add(tb_View_SelectGraphData)
         tb_Analysis.DropDownItems.AddRange(New ToolStripItem() {tb_Analysis_OptimizationControl, tb_Analysis_CostSettings})
         tb_Tools.DropDownItems.Add(TB_DEVELOPER_SOLVERERRORTRAPPING)
         TB_DEVELOPER_SOLVERERRORTRAPPING.Visible = Not EXE_Mode
@@ -48,6 +60,8 @@ Public Class MDI_Form
         MainMenu.Items.AddRange(New ToolStripItem() {tb_File, tb_Edit, tb_View, tb_Analysis, tb_Tools, tb_Help})
         DockLayer = New MDIFormDockLayer With {.Dock = DockStyle.Fill}
         Controls.Add(DockLayer)
+        StatusBar.Items.Add(StatusText)
+        Controls.Add(StatusBar)
         Controls.Add(MainMenu)
         MainMenuStrip = MainMenu
     End Sub
@@ -117,6 +131,18 @@ Public Class MDI_Form
         For Each window As PrimaryWindowEnum In [Enum].GetValues(GetType(PrimaryWindowEnum))
             If PrimaryForm(window) Is ChildForm Then PrimaryWindowActive = window
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Shows Message in the status bar.
+    ''' </summary>
+    Friend Sub displayStatus(ByVal Message As String)
+        StatusText.Text = Message
+        StatusBar.Refresh()
+    End Sub
+
+    Friend Sub MNU_ViewExtended(ByVal Extended As Boolean)
+        ViewExtended = Extended
     End Sub
 
     Friend Sub MNU_HelpQuickStartGuide(ByVal UnitSystem As unitsystemEnum)

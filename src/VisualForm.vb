@@ -4,6 +4,9 @@
 Public Class VisualForm
     Inherits Form
 
+    ''' <summary>The output time step shown (transient runs).</summary>
+    Friend CurrentStep As Integer
+
     Public Sub New()
         FormBorderStyle = FormBorderStyle.None
         BackColor = Color.White
