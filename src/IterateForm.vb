@@ -157,9 +157,12 @@ Public Class IterateForm
         Running = True
         ControlBox = False
         Cursor = Cursors.AppStarting
-        SolveMod.RunSolver(runsolverEnum.runsolverNewRun)
-        Running = False
-        Cursor = Cursors.Default
+        Try
+            SolveMod.RunSolver(runsolverEnum.runsolverNewRun)
+        Finally
+            Running = False
+            Cursor = Cursors.Default
+        End Try
         If IsDisposed OrElse DialogResult <> DialogResult.None Then Exit Sub
         ControlBox = True
         BTN_Pause.Enabled = False
