@@ -83,12 +83,8 @@ Namespace C1.Win.C1FlexGrid
         Friend Sub New(ByVal grid As C1FlexGrid, ByVal r1 As Integer, ByVal c1 As Integer, ByVal r2 As Integer, ByVal c2 As Integer)
             _grid = grid : _r1 = r1 : _c1 = c1 : _r2 = r2 : _c2 = c2
         End Sub
-        ''' <summary>The style of the range's first cell; setting it styles every existing cell of the range.</summary>
-        Public Property Style As CellStyle
-            Get
-                Dim c As GridCell = _grid.FindCell(_r1, _c1)
-                Return If(c Is Nothing, Nothing, c.Style)
-            End Get
+        ''' <summary>Styles every existing cell of the range.</summary>
+        Public WriteOnly Property Style As CellStyle
             Set(ByVal value As CellStyle)
                 For r As Integer = _r1 To Math.Min(_r2, _grid._rows.Count - 1)
                     For c As Integer = _c1 To Math.Min(_c2, _grid._cols.Count - 1)
@@ -222,7 +218,7 @@ Namespace C1.Win.C1FlexGrid
         Private _showButtons As ShowButtonsEnum
         Private ReadOnly _styles As New CellStyleCollection
         Private ReadOnly _vs As New VScrollBar, _hs As New HScrollBar
-        Private ReadOnly _textEditor As New TextBox, _comboEditor As New ComboBox
+        Private ReadOnly _textEditor As New CellTextBox, _comboEditor As New ComboBox
         Private _editing As Control, _editRow, _editCol As Integer, _finishing As Boolean
         Friend _comboIndex As Integer = -1
         Private _painting, _layoutDirty, _inLayout As Boolean
@@ -620,7 +616,7 @@ Namespace C1.Win.C1FlexGrid
             End Using
             Dim textRect As Rectangle = rect
             textRect.Inflate(-2, 0)
-            If Not isFixed AndAlso c = _outlineCol AndAlso _outlineBar AndAlso _rows(r).IsSubtotal Then
+            If r >= _fixedRows AndAlso c = _outlineCol AndAlso _outlineBar AndAlso _rows(r).IsSubtotal Then
                 Dim box As New Rectangle(textRect.X + 1, rect.Y + (rect.Height - GlyphSize) \ 2, GlyphSize - 1, GlyphSize - 1)
                 g.FillRectangle(SystemBrushes.Window, box)
                 g.DrawRectangle(SystemPens.ControlDark, box)
@@ -692,20 +688,18 @@ Namespace C1.Win.C1FlexGrid
             HitTest(e.Location, r, c, rect)
             _mouseRow = r : _mouseCol = c
             If Not Focused Then Focus()
-            If e.Button = MouseButtons.Left AndAlso r >= _fixedRows AndAlso c >= _fixedCols AndAlso FinishEdit(True) Then
-                Dim row As Row = _rows(r)
-                If c = _outlineCol AndAlso _outlineBar AndAlso row.IsSubtotal AndAlso e.X < rect.X + GlyphSize + 6 Then
-                    row.Collapsed = Not row.Collapsed
-                    Changed(True)
-                Else
-                    Dim wasCurrent As Boolean = r = _row AndAlso c = _col
-                    SetCurrent(r, c)
-                    Dim cell As GridCell = FindCell(r, c)
-                    If HasButton(r, c) AndAlso e.X >= rect.Right - ButtonWidth - 1 Then
-                        RaiseEvent CellButtonClick(Me, New RowColEventArgs(r, c))
-                    ElseIf wasCurrent OrElse (cell IsNot Nothing AndAlso cell.Checked <> 0) Then
-                        StartEdit(Nothing)
-                    End If
+            If e.Button = MouseButtons.Left AndAlso r >= _fixedRows AndAlso c = _outlineCol AndAlso _outlineBar AndAlso
+                _rows(r).IsSubtotal AndAlso e.X < rect.X + GlyphSize + 6 Then
+                _rows(r).Collapsed = Not _rows(r).Collapsed
+                Changed(True)
+            ElseIf e.Button = MouseButtons.Left AndAlso r >= _fixedRows AndAlso c >= _fixedCols AndAlso FinishEdit(True) Then
+                Dim wasCurrent As Boolean = r = _row AndAlso c = _col
+                SetCurrent(r, c)
+                Dim cell As GridCell = FindCell(r, c)
+                If HasButton(r, c) AndAlso e.X >= rect.Right - ButtonWidth - 1 Then
+                    RaiseEvent CellButtonClick(Me, New RowColEventArgs(r, c))
+                ElseIf wasCurrent OrElse (cell IsNot Nothing AndAlso cell.Checked <> 0) Then
+                    StartEdit(Nothing)
                 End If
             End If
             MyBase.OnMouseDown(e)
@@ -882,6 +876,18 @@ Namespace C1.Win.C1FlexGrid
             RaiseEvent ComboCloseUp(Me, New RowColEventArgs(_editRow, _editCol))
             FinishEdit(True)
         End Sub
+
+        ''' <summary>The text box editor keeps Enter, Tab and Escape for itself (not the form's buttons).</summary>
+        Private Class CellTextBox
+            Inherits TextBox
+            Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
+                Select Case keyData
+                    Case Keys.Enter, Keys.Tab, Keys.Escape
+                        Return True
+                End Select
+                Return MyBase.IsInputKey(keyData)
+            End Function
+        End Class
 
         Friend Function ComboText(ByVal index As Integer) As String
             If index < 0 OrElse index >= _comboEditor.Items.Count Then Return ""

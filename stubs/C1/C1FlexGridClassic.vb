@@ -85,16 +85,6 @@ Namespace C1.Win.C1FlexGrid.Classic
             End Set
         End Property
 
-        Public Property FixedRows As Integer
-            Get
-                Return _fixedRows
-            End Get
-            Set(ByVal value As Integer)
-                _fixedRows = Math.Max(0, value)
-                Changed(True)
-            End Set
-        End Property
-
         Public Property FixedCols As Integer
             Get
                 Return _fixedCols
@@ -192,7 +182,10 @@ Namespace C1.Win.C1FlexGrid.Classic
         End Property
 
         Public Overloads Sub [Select](ByVal row1 As Integer, ByVal col1 As Integer, ByVal row2 As Integer, ByVal col2 As Integer)
-            Row = row1 : Col = col1 : RowSel = row2 : ColSel = col2
+            FinishEdit(True)
+            _row = Math.Min(row1, _rows.Count - 1) : _col = Math.Min(col1, _cols.Count - 1)
+            _rowSel = Math.Min(row2, _rows.Count - 1) : _colSel = Math.Min(col2, _cols.Count - 1)
+            Changed(False)
         End Sub
 
         ''' <summary>First scrollable row shown at the top.</summary>
@@ -259,21 +252,10 @@ Namespace C1.Win.C1FlexGrid.Classic
         End Property
 
         ''' <summary>
-        ''' Text of the selected range (current cell to RowSel/ColSel): columns separated by tabs, rows
-        ''' by carriage returns. Setting it fills the range from such text.
+        ''' Fills the selected range (current cell to RowSel/ColSel) from text whose columns are
+        ''' separated by tabs and rows by carriage returns.
         ''' </summary>
-        Public Property Clip As String
-            Get
-                Dim sb As New System.Text.StringBuilder
-                For r As Integer = Math.Min(_row, _rowSel) To Math.Max(_row, _rowSel)
-                    If sb.Length > 0 Then sb.Append(vbCr)
-                    For c As Integer = Math.Min(_col, _colSel) To Math.Max(_col, _colSel)
-                        If c > Math.Min(_col, _colSel) Then sb.Append(vbTab)
-                        sb.Append(GetText(r, c))
-                    Next
-                Next
-                Return sb.ToString
-            End Get
+        Public WriteOnly Property Clip As String
             Set(ByVal value As String)
                 Dim lines As String() = If(value, "").Replace(vbCrLf, vbCr).Split(CChar(vbCr))
                 For i As Integer = 0 To lines.Length - 1
