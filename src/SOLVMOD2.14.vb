@@ -363,7 +363,7 @@ Partial Module SOLVMOD2
 
             TL1 = To1
 
-            A1 = a_sonic(Pipe, T1, P1, Z1, GAMMA)
+            A1 = a_sonic(Pipe, T1, P1, Z1, GAMMA, RG)
 
             If SolverError = SolverErrorEnum.STMCALC_ERROR Then
                 Exit Sub
@@ -491,7 +491,7 @@ Partial Module SOLVMOD2
 
         To1 = T_FROM_H_Arrow(Ho1, Po1, Pipe)
 
-        a = a_sonic(Pipe, To1, Po1, Z1, GAMMA)
+        a = a_sonic(Pipe, To1, Po1, Z1, GAMMA, RG)
 
         If SolverError = SolverErrorEnum.STMCALC_ERROR Then Exit Sub
 
@@ -507,7 +507,7 @@ Partial Module SOLVMOD2
 
         GetPandTStag(Pipe, P1, T1, M1, GAMMA, RG, Po1, To1, -1)
 
-        a = a_sonic(Pipe, T1, P1, Z1, GAMMA)
+        a = a_sonic(Pipe, T1, P1, Z1, GAMMA, RG)
 
         If SolverError = SolverErrorEnum.STMCALC_ERROR Then Exit Sub
 
@@ -525,7 +525,7 @@ Partial Module SOLVMOD2
 
             T1 = T_FROM_H_Arrow(H1, P1, Pipe)
 
-            a = a_sonic(Pipe, T1, P1, Z1, GAMMA)
+            a = a_sonic(Pipe, T1, P1, Z1, GAMMA, RG)
 
             If SolverError = SolverErrorEnum.STMCALC_ERROR Then
                 Exit Sub
@@ -641,7 +641,7 @@ Partial Module SOLVMOD2
 
         To1 = T_FROM_H_Arrow(Ho1, Po1, Pipe)
 
-        A1 = a_sonic(Pipe, To1, Po1, Z1, GAMMA)
+        A1 = a_sonic(Pipe, To1, Po1, Z1, GAMMA, RG)
 
         If SolverError = SolverErrorEnum.STMCALC_ERROR Then Exit Sub
 
@@ -659,7 +659,7 @@ Partial Module SOLVMOD2
 
         If SolverError = SolverErrorEnum.STMCALC_ERROR Then Exit Sub
 
-        A1 = a_sonic(Pipe, T1, P1, Z1, GAMMA)
+        A1 = a_sonic(Pipe, T1, P1, Z1, GAMMA, RG)
 
         If SolverError <= -5 Then Exit Sub
 
@@ -679,7 +679,7 @@ Partial Module SOLVMOD2
 
                 To1 = TStag(Pipe, T1, P1, M1, GAMMA, RG, To1)
 
-                A1 = a_sonic(Pipe, T1, P1, Z1, GAMMA)
+                A1 = a_sonic(Pipe, T1, P1, Z1, GAMMA, RG)
 
                 If SolverError = SolverErrorEnum.STMCALC_ERROR Then Exit Sub
 
@@ -720,7 +720,7 @@ Partial Module SOLVMOD2
 
                 T1 = T_FROM_H_Arrow(H1, P1, Pipe)
 
-                A1 = a_sonic(Pipe, T1, P1, Z1, GAMMA)
+                A1 = a_sonic(Pipe, T1, P1, Z1, GAMMA, RG)
 
                 If SolverError = SolverErrorEnum.STMCALC_ERROR Then Exit Sub
 

@@ -51,7 +51,7 @@ Partial Module SOLVMOD2
                         Flow1 = PipeObj(PipeIndex).OutputFlowPipe
 
                         'get desired flow
-                        RENVEVIASetConcentrations(NumberOfPureFluids, PipeIndex, COMPDATA.objtypesEnum.objtypePipe, SolutionData.ConcentrationBalance)
+                        AFTSetConcentrations(NumberOfPureFluids, PipeIndex, COMPDATA.objtypesEnum.objtypePipe, SolutionData.ConcentrationBalance)
 
                         ' This pipe's concentrations are set just above, before the conversion
                         ' factor is taken; keep that order.
@@ -96,7 +96,7 @@ Partial Module SOLVMOD2
                         Flow1 = PipeObj(PipeIndex).OutputFlowPipe
 
                         'get desired flow
-                        RENVEVIASetConcentrations(NumberOfPureFluids, PipeIndex, COMPDATA.objtypesEnum.objtypePipe, SolutionData.ConcentrationBalance)
+                        AFTSetConcentrations(NumberOfPureFluids, PipeIndex, COMPDATA.objtypesEnum.objtypePipe, SolutionData.ConcentrationBalance)
 
                         Flow2 = Convert_To_lbm_s(HeadUnits) * Head
 
@@ -128,7 +128,7 @@ Partial Module SOLVMOD2
                         Flow1 = PipeObj(PipeIndex).OutputFlowPipe
 
                         'get desired flow
-                        RENVEVIASetConcentrations(NumberOfPureFluids, PipeIndex, COMPDATA.objtypesEnum.objtypePipe, SolutionData.ConcentrationBalance)
+                        AFTSetConcentrations(NumberOfPureFluids, PipeIndex, COMPDATA.objtypesEnum.objtypePipe, SolutionData.ConcentrationBalance)
 
                         Flow2 = Convert_To_lbm_s(HeadUnits) * JctObj(JctIndex).JControlValve.ControlValue
 

@@ -595,9 +595,9 @@ Partial Module SOLVMOD2
         ' in the JctFluidName (such as the pipe name for the merge junctions
         ' that merge one pipe. So get rid of the  category.
         JctFluidName = RemoveEndParentheticalString(JctFluidName)
-        ' Both sides of every name comparison go through ToUpperRENVEVIA, so the junction name must
+        ' Both sides of every name comparison go through ToUpperAFT, so the junction name must
         ' be normalized the same way.
-        JctFluidName = ToUpperRENVEVIA(JctFluidName)
+        JctFluidName = ToUpperAFT(JctFluidName)
 
         ' set up pipe fluid name
         ' 11/4/2008 need to require trim and upper; could have long names after trimmed
@@ -605,7 +605,7 @@ Partial Module SOLVMOD2
         Count = 1
         ' Precondition: the normalized name matches a project fluid. This loop ends only on a
         ' match.
-        Do While JctFluidName <> ToUpperRENVEVIA(SystemData.ProjectFluid.Item(Count).FluidName)
+        Do While JctFluidName <> ToUpperAFT(SystemData.ProjectFluid.Item(Count).FluidName)
             Count = Count + 1
         Loop
 
@@ -614,7 +614,7 @@ Partial Module SOLVMOD2
         If F.CPNumFluidsInMixture = 0 Then
             ' pure fluid
             PurePointer = 1
-            Do While JctFluidName <> ToUpperRENVEVIA(PureFluidNames(PurePointer))
+            Do While JctFluidName <> ToUpperAFT(PureFluidNames(PurePointer))
                 PurePointer = PurePointer + 1
                 If PurePointer > NumberOfPureFluids Then
                     ' for now, throw error
@@ -627,7 +627,7 @@ Partial Module SOLVMOD2
                 PurePointer = 1
                 ' 8/30/05 bug #337896 RENVEVIA fails to use correct fluid name information for CHEMPAK pipes if CHEMPAK user-defined mixtures are present
                 If F.CPMixture(FluidComponentType).MixtureFraction > 0 Then ' bug #337896 fix
-                    Do While ToUpperRENVEVIA(F.CPMixture(FluidComponentType).Fluidname) <> ToUpperRENVEVIA(PureFluidNames(PurePointer))
+                    Do While ToUpperAFT(F.CPMixture(FluidComponentType).Fluidname) <> ToUpperAFT(PureFluidNames(PurePointer))
                         PurePointer = PurePointer + 1
                         If PurePointer > NumberOfPureFluids Then
                             ' for now, throw error

@@ -401,7 +401,7 @@ Partial Module SOLVMOD2
             ' log10(IN1/10000) is negative for every Reynolds number reaching this branch, so S1
             ' is below 1. At 10 or under, S1 is skipped and S2 alone is used.
             If IN1 > 10 Then
-                S1 = 1 + 0.33 * Math.Sqrt(FL) / S3 ^ 0.25 * log10(IN1 / 10000)
+                S1 = 1 + 0.33 * Math.Sqrt(FL) / S3 ^ 0.25 * Math.Log10(IN1 / 10000)
                 F = Minimum(S1, S2)
             Else
                 F = S2
@@ -568,8 +568,8 @@ ExitRoutine:
                 CP_Arrow = Cp
             Case DatabaseEnum.Chempak
                 p = PressureLimit(p)
-                Call Chempak.RENVEVIASetConcentrations(NumberOfPureFluids, Pipe, objtypesEnum.objtypePipe, SolutionData.ConcentrationBalance)
-                CP_Arrow = Chempak.RENVEVIAGetChempakPropertyPT(5, p, T, 0, LowTRange, HighTRange, True, 1)
+                Call Chempak.AFTSetConcentrations(NumberOfPureFluids, Pipe, objtypesEnum.objtypePipe, SolutionData.ConcentrationBalance)
+                CP_Arrow = Chempak.AFTGetChempakPropertyPT(5, p, T, 0, LowTRange, HighTRange, True, 1)
             Case DatabaseEnum.XSTEAM
                 p = PressureLimit(p)
                 CP_Arrow = SteamCalcProp(FLUID.stmcalcPropEnum.stmcalcPressure, FLUID.stmcalcPropEnum.stmcalcTemperature, FLUID.stmcalcPropEnum.stmcalcCp, p, T)

@@ -202,7 +202,7 @@ Error_Handler:
             If SomethingMissing = True Then
                 ' The same error code is set whether the temperature or the enthalpy is missing.
                 SolverError = SolverErrorEnum.REF_TEMPERATURE_ERROR
-                MsgBox(MsgText, MsgBoxStyle.ApplicationModal + MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, RENVEVIAAppName)
+                MsgBox(MsgText, MsgBoxStyle.ApplicationModal + MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, AFTAppName)
 
             End If
         End With
@@ -361,7 +361,7 @@ Error_Handler:
                 .Visible = False
                 .Rows = 1
                 .Tag = FORMOutput.GridTagPipeInternal
-                .InitRENVEVIAGrid(FORMOutput.Name, True)
+                .InitAFTGrid(FORMOutput.Name, True)
                 .Enabled = True
                 ' Row 0 is the header, and column 0 holds the "pipe -- point" label.
                 .Rows = NumPoints + 1

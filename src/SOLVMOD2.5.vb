@@ -619,7 +619,7 @@ Partial Module SOLVMOD2
                 CPFluidName = RemoveEndParentheticalString(JctObj(JctIndex).SpecificJunctionType.Fluidname)
                 FoundFluid = False
                 For FluidIndex = 1 To COMPDATA.SystemData.NumberOfProjectFluids
-                    If ToUpperRENVEVIA(COMPDATA.SystemData.ProjectFluid(FluidIndex).FluidName) = ToUpperRENVEVIA(CPFluidName) Then
+                    If ToUpperAFT(COMPDATA.SystemData.ProjectFluid(FluidIndex).FluidName) = ToUpperAFT(CPFluidName) Then
                         FoundFluid = True
                         Exit For
                     End If
@@ -790,9 +790,9 @@ Partial Module SOLVMOD2
         Po_Local = 14.7
         To_Local = 1000.0
         'Perform concentration balance to set the fluid concentrations
-        Chempak.RENVEVIASetConcentrations(SolveMod.NumberOfPureFluids, JctIndex, COMPDATA.objtypesEnum.objtypeJct, COMPDATA.SolutionData.ConcentrationBalance)
+        Chempak.AFTSetConcentrations(SolveMod.NumberOfPureFluids, JctIndex, COMPDATA.objtypesEnum.objtypeJct, COMPDATA.SolutionData.ConcentrationBalance)
 
-        MwT = Chempak.RENVEVIAGetChempakPropertyPT(9, Po_Local, To_Local, 0, property_unit, 0, True, 1)
+        MwT = Chempak.AFTGetChempakPropertyPT(9, Po_Local, To_Local, 0, property_unit, 0, True, 1)
 
         If MwT > 0.0 Then
             ChempakGetJctGasConstant = 1.9858532979618 / MwT
@@ -818,7 +818,7 @@ Partial Module SOLVMOD2
                         Po_Local = 0.9 * To_Local
                 End Select
 
-                MwT = Chempak.RENVEVIAGetChempakPropertyPT(9, Po_Local, To_Local, 0, property_unit, 0, True, 1)
+                MwT = Chempak.AFTGetChempakPropertyPT(9, Po_Local, To_Local, 0, property_unit, 0, True, 1)
                 Loops += 1
 
             Loop

@@ -540,11 +540,11 @@ Partial Module SOLVMOD2
             ' The ratios are cut to Single before the log, so a temperature ratio very close to 1
             ' can give a zero log even when T1 <> T2. This check keeps that case from dividing by
             ' zero.
-            If log10(CSng(T2 / T1)) = 0 Then
+            If Math.Log10(CSng(T2 / T1)) = 0 Then
                 CalcCompressorPolytropicConstant = 1 'This is ismothermal
                 Exit Function
             Else
-                n = log10(CSng(P2 / P1)) / log10(CSng(T2 / T1))
+                n = Math.Log10(CSng(P2 / P1)) / Math.Log10(CSng(T2 / T1))
                 CalcCompressorPolytropicConstant = n / (n - 1)
             End If
 

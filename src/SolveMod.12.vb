@@ -10,7 +10,6 @@ Imports System.IO
 
 Partial Module SolveMod
 
-    Friend Const AutoDetectMultiplier As Double = 100.0R
 
 	''' <summary>
 	''' Fills TempArray(StartRow..EndRow) with one heat exchanger summary column selected by
@@ -81,7 +80,7 @@ Partial Module SolveMod
             Case 1 'Name
             Case 2 ' Hot fluid flow rate
                 If ConvertUnits = True Then
-					ConvFactor = UNITS.Convert_from_lbm_s(Units)
+					ConvFactor = CodeBase.UNITS.Convert_from_lbm_s(Units)
 				End If
 				For k = StartRow To EndRow
 					GetHexSumJctIndexOrValueFromOutFile(Index, k, RowHexIndex, OutType, TimeStep, GetDataFromTransientFile, JctIndex, TransValue)
@@ -98,7 +97,7 @@ Partial Module SolveMod
                             If (COMPDATA.SystemData.DatabaseSource = 2 Or COMPDATA.SystemData.DatabaseSource = 3) And COMPDATA.SolutionData.ConcentrationBalance = True Then
                                 AFTSetConcentrations(NumberOfPureFluids, PipeI, COMPDATA.objtypesEnum.objtypePipe, COMPDATA.SolutionData.ConcentrationBalance)
 								If ConvertUnits = True Then
-									ConvFactor = UNITS.Convert_from_lbm_s(Units)
+									ConvFactor = CodeBase.UNITS.Convert_from_lbm_s(Units)
 								End If
                             End If
                             TempArray(k) = CDbl(ConvFactor * PipeObj(PipeI).OutputFlowPipe)
@@ -109,7 +108,7 @@ Partial Module SolveMod
 				Next k
             Case 19 ' hot side pressure drop
                 If ConvertUnits = True Then
-                    ConvFactor = UNITS.Convert_From_psid(Units)
+                    ConvFactor = CodeBase.UNITS.Convert_From_psid(Units)
                 End If
                 For k = StartRow To EndRow
 					GetHexSumJctIndexOrValueFromOutFile(Index, k, RowHexIndex, OutType, TimeStep, GetDataFromTransientFile, JctIndex, TransValue)
@@ -124,7 +123,7 @@ Partial Module SolveMod
 								If ConvertUnits = True Then
 									' The pressure is passed as Single, so only about seven
 									' significant digits survive the conversion.
-									TempArray(k) = UNITS.ConvertPressure(CSng(DeltaP), "", Units, -1.0!)
+									TempArray(k) = CodeBase.UNITS.ConvertPressure(CSng(DeltaP), "", Units, -1.0!)
 								Else
 									TempArray(k) = DeltaP
 								End If
@@ -144,7 +143,7 @@ Partial Module SolveMod
 				Next k
 			Case 3	' Hot Side Pressure Difference (P1-P2)
 				If ConvertUnits = True Then
-					ConvFactor = UNITS.Convert_From_psid(Units)
+					ConvFactor = CodeBase.UNITS.Convert_From_psid(Units)
 				End If
 				For k = StartRow To EndRow
 					GetHexSumJctIndexOrValueFromOutFile(Index, k, RowHexIndex, OutType, TimeStep, GetDataFromTransientFile, JctIndex, TransValue)
@@ -167,7 +166,7 @@ Partial Module SolveMod
 							End With
 							If DeltaP > GetSpecialOutputFlags(0, True) Then
 								If ConvertUnits = True Then
-									TempArray(k) = UNITS.ConvertPressure(CSng(DeltaP), "", Units, -1.0!)
+									TempArray(k) = CodeBase.UNITS.ConvertPressure(CSng(DeltaP), "", Units, -1.0!)
 								Else
 									TempArray(k) = DeltaP
 								End If
@@ -186,7 +185,7 @@ Partial Module SolveMod
 			Case 4 ' COLD SIDE PRESSURE DROP
 			Case 5 ' Delta temperatures
 				If ConvertUnits = True Then
-					ConvFactor = UNITS.Convert_From_DeltaRankine(Units)
+					ConvFactor = CodeBase.UNITS.Convert_From_DeltaRankine(Units)
 				End If
 				For k = StartRow To EndRow
 					GetHexSumJctIndexOrValueFromOutFile(Index, k, RowHexIndex, OutType, TimeStep, GetDataFromTransientFile, JctIndex, TransValue)
@@ -210,7 +209,7 @@ Partial Module SolveMod
 				Next k
 			Case 20 ' Delta temperatures Dwn. Stream
 				If ConvertUnits = True Then
-					ConvFactor = UNITS.Convert_From_DeltaRankine(Units)
+					ConvFactor = CodeBase.UNITS.Convert_From_DeltaRankine(Units)
 				End If
 				For k = StartRow To EndRow
 					GetHexSumJctIndexOrValueFromOutFile(Index, k, RowHexIndex, OutType, TimeStep, GetDataFromTransientFile, JctIndex, TransValue)
@@ -262,7 +261,7 @@ Partial Module SolveMod
                     If ConvertUnits = True Then
                         ' Temperatures go through ConvertTemperature rather than a factor because
                         ' absolute scales have offsets; 491.67 deg. R becomes 32 deg. F.
-                        TempArray(k) = UNITS.ConvertTemperature(CSng(TempEnd), "deg. R", Units)
+                        TempArray(k) = CodeBase.UNITS.ConvertTemperature(CSng(TempEnd), "deg. R", Units)
                     Else
                         TempArray(k) = TempEnd
                     End If
@@ -281,7 +280,7 @@ Partial Module SolveMod
 						TempEnd = TransValue
 					End If
                     If ConvertUnits = True Then
-                        TempArray(k) = UNITS.ConvertTemperature(CSng(TempEnd), "deg. R", Units)
+                        TempArray(k) = CodeBase.UNITS.ConvertTemperature(CSng(TempEnd), "deg. R", Units)
                     Else
                         TempArray(k) = TempEnd
                     End If
@@ -302,7 +301,7 @@ Partial Module SolveMod
 						TempEnd = TransValue
 					End If
                     If ConvertUnits = True Then
-                        TempArray(k) = UNITS.ConvertTemperature(CSng(TempEnd), "deg. R", Units)
+                        TempArray(k) = CodeBase.UNITS.ConvertTemperature(CSng(TempEnd), "deg. R", Units)
                     Else
                         TempArray(k) = TempEnd
                     End If
@@ -321,14 +320,14 @@ Partial Module SolveMod
 						TempEnd = TransValue
 					End If
                     If ConvertUnits = True Then
-                        TempArray(k) = UNITS.ConvertTemperature(CSng(TempEnd), "deg. R", Units)
+                        TempArray(k) = CodeBase.UNITS.ConvertTemperature(CSng(TempEnd), "deg. R", Units)
                     Else
                         TempArray(k) = TempEnd
                     End If
                 Next k
             Case 7 ' FLUID HEAT FLOW RATE
                 If ConvertUnits = True Then
-                    ConvFactor = UNITS.Convert_From_Btu_p_s(Units)
+                    ConvFactor = CodeBase.UNITS.Convert_From_Btu_p_s(Units)
                 End If
 				For k = StartRow To EndRow
 					GetHexSumJctIndexOrValueFromOutFile(Index, k, RowHexIndex, OutType, TimeStep, GetDataFromTransientFile, JctIndex, TransValue)
@@ -356,7 +355,7 @@ Partial Module SolveMod
                 Next k
             Case 9 ' HOT SIDE VELOCITY
                 If ConvertUnits = True Then
-                    ConvFactor = UNITS.Convert_From_FPS(Units)
+                    ConvFactor = CodeBase.UNITS.Convert_From_FPS(Units)
                 End If
 				For k = StartRow To EndRow
 					GetHexSumJctIndexOrValueFromOutFile(Index, k, RowHexIndex, OutType, TimeStep, GetDataFromTransientFile, JctIndex, TransValue)
@@ -409,7 +408,7 @@ Partial Module SolveMod
                                     End If
                                 End With
                                 If ConvertUnits = True Then
-                                    TempArray(k) = UNITS.ConvertTemperature(CSng(TempEnd), "deg. R", Units)
+                                    TempArray(k) = CodeBase.UNITS.ConvertTemperature(CSng(TempEnd), "deg. R", Units)
                                 Else
                                     TempArray(k) = TempEnd
                                 End If
@@ -420,7 +419,7 @@ Partial Module SolveMod
                     Else
 						If TransValue > GetSpecialOutputFlags(0, True) Then
 							TempEnd = TransValue
-							TempArray(k) = UNITS.ConvertTemperature(CSng(TempEnd), "deg. R", Units)
+							TempArray(k) = CodeBase.UNITS.ConvertTemperature(CSng(TempEnd), "deg. R", Units)
 						Else
 							TempArray(k) = TransValue
 						End If
@@ -429,7 +428,7 @@ Partial Module SolveMod
             Case 11 'Hot side inlet temp
             Case 12 ' accumulated mass transferred
                 If ConvertUnits = True Then
-                    ConvFactor = UNITS.Convert_From_lbm(Units)
+                    ConvFactor = CodeBase.UNITS.Convert_From_lbm(Units)
                 End If
 				For k = StartRow To EndRow
 					GetHexSumJctIndexOrValueFromOutFile(Index, k, RowHexIndex, OutType, TimeStep, GetDataFromTransientFile, JctIndex, TransValue)
@@ -456,7 +455,7 @@ Partial Module SolveMod
                 Next k
             Case 13 ' accumulated energy transferred
                 If ConvertUnits = True Then
-                    ConvFactor = UNITS.Convert_From_Btu_p_s(Units)
+                    ConvFactor = CodeBase.UNITS.Convert_From_Btu_p_s(Units)
                 End If
 				For k = StartRow To EndRow
 					GetHexSumJctIndexOrValueFromOutFile(Index, k, RowHexIndex, OutType, TimeStep, GetDataFromTransientFile, JctIndex, TransValue)
@@ -487,7 +486,7 @@ Partial Module SolveMod
                             Case 1, 2, 3, 4, 5, 6, 9
                                 TempEnd = JctObj(JctIndex).JHeatExch.SecondInletTempSolver
                                 If ConvertUnits = True Then
-                                    TempArray(k) = UNITS.ConvertTemperature(CSng(TempEnd), "deg. R", Units)
+                                    TempArray(k) = CodeBase.UNITS.ConvertTemperature(CSng(TempEnd), "deg. R", Units)
                                 Else
                                     TempArray(k) = TempEnd
                                 End If
@@ -498,7 +497,7 @@ Partial Module SolveMod
                     Else
 						If TransValue > GetSpecialOutputFlags(0, True) Then
 							TempEnd = TransValue
-							TempArray(k) = UNITS.ConvertTemperature(CSng(TempEnd), "deg. R", Units)
+							TempArray(k) = CodeBase.UNITS.ConvertTemperature(CSng(TempEnd), "deg. R", Units)
 						Else
 							TempArray(k) = TransValue
 						End If
@@ -517,7 +516,7 @@ Partial Module SolveMod
                                     ' LMTD is a temperature difference, so it is scaled by the
                                     ' delta factor instead of going through ConvertTemperature; 18
                                     ' delta R becomes 10 delta K.
-                                    TempArray(k) = TempEnd * UNITS.Convert_From_DeltaRankine(Units)
+                                    TempArray(k) = TempEnd * CodeBase.UNITS.Convert_From_DeltaRankine(Units)
                                 Else
                                     TempArray(k) = TempEnd
                                 End If
@@ -528,7 +527,7 @@ Partial Module SolveMod
                     Else
 						If TransValue > GetSpecialOutputFlags(0, True) Then
 							TempEnd = TransValue
-							TempArray(k) = TempEnd * UNITS.Convert_From_DeltaRankine(Units)
+							TempArray(k) = TempEnd * CodeBase.UNITS.Convert_From_DeltaRankine(Units)
 						Else
 							TempArray(k) = TransValue
 						End If

@@ -544,7 +544,7 @@ EndOfPipeOutput:
 								If Pipet = 0 Then Pipet = 1
 								GetFluidPipeJctOutputValues(Temp2, TransObjTypeEnum.TransObjTypeFluidPipeInfo, 56, Pipet, -1, TimeStep, MultiScenario)
 
-								Conversion = UNITS.Convert_From_decimal(UnitAbbrev)
+								Conversion = CodeBase.UNITS.Convert_From_decimal(UnitAbbrev)
 								For n = 1 To ItemsPresent
 									If Temp2(n) > COMMON.GetSpecialOutputFlags(0, True) Then
 										Temp(n) = Conversion * Temp2(n)
@@ -559,7 +559,7 @@ EndOfPipeOutput:
 								If Pipet = 0 Then Pipet = 1
 								GetFluidPipeJctOutputValues(Temp2, TransObjTypeEnum.TransObjTypeFluidPipeInfo, 57, Pipet, -1, TimeStep, MultiScenario)
 
-								Conversion = UNITS.Convert_From_decimal(UnitAbbrev)
+								Conversion = CodeBase.UNITS.Convert_From_decimal(UnitAbbrev)
 								For n = 1 To ItemsPresent
 									If Temp2(n) > COMMON.GetSpecialOutputFlags(0, True) Then
 										Temp(n) = Conversion * Temp2(n)
@@ -587,7 +587,7 @@ EndOfPipeOutput:
 								If Pipet = 0 Then Pipet = 1
 								ReDim Temp(ItemsPresent)
 								GetFluidPipeJctOutputValues(Temp, TransObjTypeEnum.TransObjTypeFluidPipeInfo, ParName, Pipet, -1, TimeStep, MultiScenario)
-								Conversion = UNITS.Convert_From_DeltaRankine(UnitAbbrev)
+								Conversion = CodeBase.UNITS.Convert_From_DeltaRankine(UnitAbbrev)
 								For n = 1 To ItemsPresent
 									If Temp(n) > COMMON.GetSpecialOutputFlags(0, True) Then
 										Temp(n) = Conversion * Temp(n)

@@ -3,7 +3,6 @@ Option Strict Off
 Option Explicit On
 
 Partial Module SolveMod
-    Friend Const AutoDetectCount As Integer = 20
 
 #Region "Display Solutions"
 

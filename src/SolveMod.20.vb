@@ -5,7 +5,6 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
 Partial Module SolveMod
 
-    Friend Const AutoDetectCount As Integer = 20
 
     Private Sub DispJctTransientData()
         'Displays Junction Transient data.

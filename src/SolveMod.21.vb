@@ -9,7 +9,6 @@ Partial Module SolveMod
     ''' Once the friction-factor iteration count in f_factor passes this limit, the loop stops,
     ''' SolverError is set and the log is written.
     ''' </summary>
-    Friend Const AutoDetectCount As Integer = 20
 
     ''' <summary>
     ''' Tab pages are added only when at least one junction has transient messages. Otherwise both

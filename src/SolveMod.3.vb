@@ -3,7 +3,6 @@ Option Compare Text
 Partial Module SolveMod
 
 #Region "Private Members (SolveMod)"
-    Friend Const AutoDetectCount As Integer = 20
     'stores MSOutPipe data for quick reference
     'stores MSOptOutPipe data for quick reference
 

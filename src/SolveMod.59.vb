@@ -10,7 +10,6 @@ Imports CodeBase.MathNet.Numerics
 Partial Module SolveMod
 
     'Used for OUTPUT
-    Friend Const AutoDetectCount As Integer = 20
 
 
     '   Display General Output of the Results

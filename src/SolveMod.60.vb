@@ -6,7 +6,6 @@ Imports C1.Win.C1Command
 
 Partial Module SolveMod
 
-   Friend Const AutoDetectCount As Integer = 20
 
 #Region "Output Display"
 #End Region

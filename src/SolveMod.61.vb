@@ -35,7 +35,7 @@ Partial Module SolveMod
             .Cols = 5
             ' The extra row is the header row.
             .Rows = NumJctDeltas + 1
-            .InitRENVEVIAGrid(FORMOutput.Name, True)
+            .InitAFTGrid(FORMOutput.Name, True)
             .Row = 0
             .Col = 0
             .Text = LanguageObj.GetLangString(LangGroupEnum.langgroupGENERAL, "Parameter") & vbCrLf & LanguageObj.GetLangString(LangGroupEnum.langgroupGENERAL, "Type")

@@ -12,7 +12,6 @@ Partial Module SolveMod
 
     'Variables required by INFORMM 6 and SMATH.
 
-    Friend Const AutoDetectCount As Integer = 20
 
 
     '**** Code to support the creation of multiple scenario summary tables (START)
@@ -175,7 +174,7 @@ Partial Module SolveMod
 
                     'Put valve text data into array corresponding the entire grid
                     For RowCount = 1 To NumValveData
-                        RowLine(RowCount) = RowLine(RowCount) & tempColData(RowCount) & TAB
+                        RowLine(RowCount) = RowLine(RowCount) & tempColData(RowCount) & vbTab
                     Next RowCount
 
                 Else
@@ -196,9 +195,9 @@ Partial Module SolveMod
                             ' The column's absolute min and max are passed so every cell is
                             ' formatted against the same range.
                             RowLine(RowCount) = RowLine(RowCount) & FormattedNumber(ValveData(RowCount), DataMin, _
-                                                                                    DataMax, COMPDATA.OutputData.Digits) & TAB
+                                                                                    DataMax, COMPDATA.OutputData.Digits) & vbTab
                         Else
-                            RowLine(RowCount) = RowLine(RowCount) & GetSpecialOutputText(ValveData(RowCount)) & TAB
+                            RowLine(RowCount) = RowLine(RowCount) & GetSpecialOutputText(ValveData(RowCount)) & vbTab
                         End If
                     Next RowCount
 
@@ -257,7 +256,7 @@ Partial Module SolveMod
             For RowCount = 1 To NumValveData
                 If SetupOutput Then
                     tempStr = GetRowTextWithSpclCondSymbol(objtypesEnum.objtypeValveSummary, _
-                                                           RowCount, MultiScen, TimeStep) & TAB
+                                                           RowCount, MultiScen, TimeStep) & vbTab
                     sumGrid.AddItem(tempStr & RowLine(RowCount))
                     sumGrid.InitCellDataStructForRow(RowCount)
                 Else
@@ -268,7 +267,7 @@ Partial Module SolveMod
                     sumGrid.Col = 0
                     sumGrid.ColSel = LastValveIndex
                     sumGrid.Clip = GetRowTextWithSpclCondSymbol(objtypesEnum.objtypeValveSummary, RowCount, _
-                                                                MultiScen, TimeStep) & TAB & RowLine(RowCount)
+                                                                MultiScen, TimeStep) & vbTab & RowLine(RowCount)
                 End If
 
                 ' RowData keeps the object index per row; the grouping pass below compares

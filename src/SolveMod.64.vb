@@ -184,7 +184,7 @@ Partial Module SolveMod
                     .BackColor = SystemColors.Control
                 End With
 
-                FORMOutput.GRDLST_JunctionOutput(0).InitRENVEVIAGrid(FORMOutput.Name, _
+                FORMOutput.GRDLST_JunctionOutput(0).InitAFTGrid(FORMOutput.Name, _
                                                                 True)
                 FORMOutput.GRDLST_JunctionOutput(0).Dock = DockStyle.Fill
                 ' The overview is added first, so it is page 0. The header loop below depends on
@@ -313,7 +313,7 @@ Partial Module SolveMod
                                 .BackColor = SystemColors.Control
                             End With
 
-                            FORMOutput.GRDLST_JunctionOutput(SortedIndex(J)).InitRENVEVIAGrid(FORMOutput.Name, _
+                            FORMOutput.GRDLST_JunctionOutput(SortedIndex(J)).InitAFTGrid(FORMOutput.Name, _
                                                                                          True)
 
                             FORMOutput.GRDLST_JunctionOutput(SortedIndex(J)).Dock = DockStyle.Fill
@@ -965,7 +965,7 @@ NextPortion:
 
                                     TmpStr = PureFluidNameAlias(FluidNum)
                                     ' The first letter of the fluid alias is upper-cased in place.
-                                    Mid(TmpStr, 1, 1) = ToUpperRENVEVIA(Left(TmpStr, 1))
+                                    Mid(TmpStr, 1, 1) = ToUpperAFT(Left(TmpStr, 1))
                                     HeaderText(CompRows) = COMPDATA.JctOutputParams(CurParamID).HeaderNoUnits & _
                                                             vbCrLf & TmpStr & vbCrLf & "(" & _
                                                             TempStr2 & ")"
@@ -1010,7 +1010,7 @@ NextPortion:
             With FORMOutput.GRD_JctComposition
                 .Tag = FORMOutput.GridTagJctComposition
                 .Dock = DockStyle.Fill
-                .InitRENVEVIAGrid(FORMOutput.Name, True)
+                .InitAFTGrid(FORMOutput.Name, True)
 
                 If SetupOutput Then
                     .Redraw = RedrawSettings.flexRDDirect

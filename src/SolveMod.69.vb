@@ -7,7 +7,6 @@ Partial Module SolveMod
     ''' <summary>
     ''' This is the number of IPRM and RPRM entries listed in the diagnostics.
     ''' </summary>
-    Friend Const AutoDetectCount As Integer = 20
 
     Private Sub TransientUpdateTank(ByRef TargetIndex As Integer, ByRef CurrentTime As Single, ByRef CurrentTimeStep As Integer, ByRef NextTime As Single, Optional ByRef TankChange As Boolean = False, Optional ByRef StateChange As Boolean = False, Optional ByRef SpecialConditionChange As Boolean = False, Optional ByRef StopTimeStep As Integer = 0)
         '***This routine is a stub to allow pasting of ARO3 code into the solver.
@@ -274,7 +273,7 @@ Partial Module SolveMod
             ' Interactively, answering Yes overrides the result to True.
             If Not (BatchMode) Then
                 Msg = "Do you still want to run this model?"
-                answer = VB.MsgBox(Msg, vbYesNo, RENVEVIAAppName)
+                answer = VB.MsgBox(Msg, vbYesNo, AFTAppName)
                 If answer = vbYes Then
                     ChkPumpCurves = True
                 End If
@@ -310,7 +309,7 @@ Partial Module SolveMod
 
         ' A WinForms list box refuses changes to Items while DataSource is set, so DataSource is
         ' cleared before the lines are added.
-        If TypeOf List1 Is RENVEVIAListBox Then
+        If TypeOf List1 Is AFTListBox Then
             List1.DataSource = Nothing
         End If
 

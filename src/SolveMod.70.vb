@@ -7,7 +7,6 @@ Imports VB = Microsoft.VisualBasic
 
 Partial Module SolveMod
 
-    Friend Const AutoDetectCount As Integer = 20
 
     'Accumulate all Accumulated variables
     Private Sub UpdateAccumulatedData()

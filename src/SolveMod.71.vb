@@ -5,7 +5,6 @@ Imports ADSMDL
 
 Partial Module SolveMod
 
-    Friend Const AutoDetectCount As Integer = 20
 
 #Region "Subs after solving solution"
 

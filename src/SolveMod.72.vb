@@ -4,7 +4,6 @@ Option Explicit On
 
 Partial Module SolveMod
 
-    Friend Const AutoDetectCount As Integer = 20
 
     Private Sub DispGenHexTransientData()
         Dim Col As Integer

@@ -4,8 +4,6 @@ Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Imports Microsoft.VisualBasic.Compatibility
 Partial Module SolveMod
-    Friend Const AutoDetectMultiplier As Double = 100.0#
-    Friend Const AutoDetectCount As Integer = 20
 
     Private Sub DispGenTankTransientData()
 
@@ -106,7 +104,7 @@ Partial Module SolveMod
             .Clear()
             .Tag = FORMOutput.GridTagSummary(OutputForm.summarygridEnum.summarygridTankTrans)
             .Dock = DockStyle.Fill
-            .InitRENVEVIAGrid(FORMOutput.Name, True)
+            .InitAFTGrid(FORMOutput.Name, True)
             ' One row per saved step, counting step 0, with integer division. For example,
             ' TotalTimeSteps 100 and Frequency 10 give 11 rows per tank (steps 0, 10, ..., 100).
             TimeStepCount = COMPDATA.TransientControl.TotalTimeSteps \ COMPDATA.TransientControl.Frequency + 1

@@ -78,7 +78,7 @@ Partial Module SolveMod
             ' string below supplies exactly these six tab-separated fields.
             .Cols = MaxCells
             .Dock = System.Windows.Forms.DockStyle.Fill
-            .InitRENVEVIAGrid(FORMOutput.Name, True)
+            .InitAFTGrid(FORMOutput.Name, True)
             .Enabled = True
         End With
 

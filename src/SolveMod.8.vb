@@ -6,7 +6,6 @@ Partial Module SolveMod
     ''' This is the DOTCtrlData index whose ParamVal is rounded and shown as the derivative
     ''' method.
     ''' </summary>
-    Friend Const AutoDetectCount As Integer = 20
 
 
 #Region "General Display Functions"
