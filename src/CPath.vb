@@ -15,4 +15,11 @@ Public Class CPath
             Return IO.Path.Combine(Path, FileName)
         End Get
     End Property
+
+    ''' <summary>The folder the file is in.</summary>
+    Public ReadOnly Property CurrentPath() As String
+        Get
+            Return Path
+        End Get
+    End Property
 End Class

@@ -86,6 +86,343 @@ Public Module GlobalMod
     Public XTSTotkenState, GSCTotkenState, SSLTotkenState, APSTotkenState, ANSTotkenState As copyproStateEnum
     Public ChempakStatus As Integer
 
+#Region "Solver globals"
+
+    Public Enum analysisTypeEnum
+        analysisTypeSteady = 0
+        analysisTypeTransientXTS = 1
+        analysisTypeTransientWH = 2
+    End Enum
+
+    ''' <summary>The folders of PathObj: PathArrow is the program's own folder.</summary>
+    Public Enum PathEnum
+        PathArrow = 0
+    End Enum
+
+    Public Enum gscAccessEnum
+        gscAccessUnavailable = 0
+        gscAccessUse = 1
+    End Enum
+
+    Public Enum TransObjTypeEnum
+        TransObjTypePipe = 1
+        TransObjTypeJct = 2
+        TransObjTypePump = 3
+        TransObjTypeValve = 4
+        TransObjTypeTank = 5
+        TransObjTypeHex = 6
+        TransObjTypeOptPipe = 7
+        TransObjTypePipeCostReport = 8
+        TransObjTypeJctCostReport = 9
+        TransObjTypeAddLossCostReport = 10
+        TransObjTypeFluidPipeInfo = 11
+        TransObjTypeFluidJctInfo = 12
+        TransObjTypeGoal = 13
+        TransObjTypeVariable = 14
+    End Enum
+
+    ''' <summary>
+    ''' Leg choke states: up to 1 a leg is solved from its pressures, from 2 on it is choked.
+    ''' </summary>
+    Public Enum ChokeParams
+        UNCHOKED = 0
+        CHOKE_DEPENDENT = 1
+        CHOKED_REGULAR = 2
+        CHOKED_NATURAL = 3
+        CHOKED_AT_MACH_1_JUNCTION = 4
+        CHOKE_UNIQUE = 5
+        CHOKE_INLET_PRESSURE = 6
+        CHOKED = 7
+        CHOKE_EXCEEDS_TWO = 8
+        SET_FLOW_EXCEEDS_CHOKED_FLOW = 9
+    End Enum
+
+    Public Enum CVFailedCause
+        CVFailedNone = 0
+        CVFailedInletAddPressureNeeded = 1
+        CVFailedOutletAddPressureNeeded = 2
+        CVFailedInletBacklowAddPressureNeeded = 3
+        CVFailedOutletBackflowAddPressureNeeded = 4
+        CVFailedInletBacklowPressureDrops = 5
+        CVFailedOutletBackflowPressureDrops = 6
+        CVFailedSonicWhenFullyOpen = 7
+    End Enum
+
+    ''' <summary>
+    ''' Which diameter a pipe value uses: as input, the solver's, or the solver's reduced one.
+    ''' </summary>
+    Public Enum diaChangeEnum
+        diaInput = 0
+        diaSolver = 1
+        diaSolverReduced = 2
+    End Enum
+
+    Public Enum BaseAreaTypeEnum
+        baseareaUpstream = 0
+        baseareaDownstream = 1
+    End Enum
+
+    ''' <summary>
+    ''' Fluid property curve fits of the project fluid.
+    ''' </summary>
+    Public Enum CurveFitTypeEnum
+        cfPolynomial_Natural = 0
+        cfRawDataSet = 1
+        PumpCurveFitPolynomial = 0
+        PumpCurveFitRawData = 1
+    End Enum
+
+    ''' <summary>
+    ''' 0 is both "not used" (tolerance types) and volumetric flow (flow types); 1 is mass flow.
+    ''' The tolerance types match eFlowTolType.
+    ''' </summary>
+    Public Enum FlowTypeEnum
+        NONUSED = 0
+        VolumeFlowRate = 0
+        FlowVolumetric = 0
+        TYPE_VOLFLOW = 0
+        FlowMass = 1
+        NoFlow = 0
+        FlowRateFlow = 1
+        flowtypQ = 1
+        flowtypR = 2
+        flowtypALL = 3
+    End Enum
+
+    Public Enum eFlowType
+        VOLUMETRIC_FLOW = 0
+        MASS_FLOW = 1
+    End Enum
+
+    Public Enum eFlowTolType
+        ABSOLUTE = 1
+        RELATIVE = 2
+        ABSOLUTE_OR_RELATIVE = 3
+        ABSOLUTE_AND_RELATIVE = 4
+    End Enum
+
+    Public Enum ConcTypeEnum
+        ABSOLUTE = 1
+        RELATIVE = 2
+    End Enum
+
+    Public Enum PressureTypeEnum
+        NONUSED = 0
+        PressureTypeAbs = 1
+        PressureTypeRel = 2
+        PressureTypeOr = 3
+        PressureTypeAnd = 4
+        TYPE_HGL = 5
+        PIPE_PROFILE = 6
+    End Enum
+
+    ''' <summary>
+    ''' The project fluid's data source, as SystemData.DatabaseSource holds it (the program's own
+    ''' fluid data is 1).
+    ''' </summary>
+    Public Enum FluidSourceEnum
+        fsJacketed = 1
+    End Enum
+
+    Public Enum DBRead
+        dbExternal = 3
+        dbSQLServer = 5
+    End Enum
+
+    Public Enum HeatTransferModelEnum
+        ISOTHERMAL_TEMP = 0
+        HEAT_FLUX = 1
+        HEAT_ADDITION = 2
+        AMBIENT_PIPE_HEAT = 3
+        BARE_SURFACE_HEAT = 4
+    End Enum
+
+    ''' <summary>
+    ''' Leg types from ActuatorValve on are closed, as CLegObject.legtypeEnum.legtypeClosed (8).
+    ''' </summary>
+    Public Enum LegTypesEnum
+        ActuatorValve = 8
+    End Enum
+
+    Public Enum ModelingStatus
+        FULLY_OPEN = 0
+        FULLY_CLOSED = 1
+    End Enum
+
+    Public Enum PumpTypes
+        COMPRESSOR = 0
+        FAN = 1
+        PERCENT_INCREASE = 2
+    End Enum
+
+    ''' <summary>
+    ''' A valve junction's pipes: the first is upstream, the second downstream.
+    ''' </summary>
+    Public Enum ValveLegEnum
+        upstreamPipe = 1
+        downstreamPipe = 2
+    End Enum
+
+    Public Enum saverestoreEnum
+        dataSave = 0
+        dataRestore = 1
+    End Enum
+
+    Public Enum slurrymodeEnum
+        slurrymodeNone = 0
+        slurrymodeSettling = 1
+    End Enum
+
+    Public Enum PressureAmbientLocationEnum
+        UsePipeIndex = 0
+        UseElevation = 1
+    End Enum
+
+    Public Enum AmbientPressureVariationEnum
+        ConstantPressure = 0
+        SubZeroDensity = 1
+        UseTable = 2
+    End Enum
+
+    Public Enum MaxMinEnum
+        MaxFlag = 0
+        MinFlag = 1
+        RangeMaxPipe = 2
+        RangeMaxAvg = 3
+        RangeMaxEndpoint1 = 4
+        RangeMaxEndpoint2 = 5
+        RangeMinPipe = 6
+        RangeMinAvg = 7
+        RangeMinEndPoint1 = 8
+        RangeMinEndPoint2 = 9
+    End Enum
+
+    ''' <summary>
+    ''' Columns of the pump summary output; PumpSumOutputParams is indexed by these.
+    ''' </summary>
+    Public Enum pumpsumOutputEnum
+        pumpsumName = 1
+        pumpsumVolumeFlow = 2
+        pumpsumMassFlow = 3
+        pumpsumDP = 4
+        pumpsumDPo = 5
+        pumpsumDH = 6
+        pumpsumCompRatio = 7
+        pumpsumPStagIn = 8
+        pumpsumPStagOut = 9
+        pumpsumPStaticIn = 10
+        pumpsumPStaticOut = 11
+        pumpsumPumpEff = 12
+        pumpsumOverallEff = 13
+        pumpsumIdealPower = 14
+        pumpsumShaftPower = 15
+        pumpsumOverallPower = 16
+        pumpsumMotorEff = 17
+        pumpsumMotorPower = 18
+        pumpsumVFDEff = 19
+        pumpsumSpeed = 20
+        pumpsumNPSHA = 21
+        pumpsumNPSHR = 22
+        pumpsumBEP = 23
+        pumpsumBEPMass = 24
+        pumpsumPctBEP = 25
+        pumpsumPoly = 26
+        pumpsumNumPumps = 27
+        pumpsumImpellerInfo = 28
+        pumpsumModel = 29
+        pumpsumSteadyCurveType = 30
+        pumpsumEnergyCost = 31
+        pumpsumVolumeFlowAcc = 32
+        pumpsumMassFlowAcc = 33
+        pumpsumIdealPowerAcc = 34
+        pumpsumShaftPowerAcc = 35
+        pumpsumOverallPowerAcc = 36
+        pumpsumMotorPowerAcc = 37
+        SpecCondAndStatus = 38
+        DesignType = 39
+        PumpVelocity = 40
+        PumpFlowCorFactor = 41
+        PumpHeadCorFactor = 42
+    End Enum
+
+    Public Enum BatchRunTypeEnum
+        ProjectFileList = 0
+        SelectedScenarios = 1
+        AutomaticVariation = 2
+    End Enum
+
+    Public Enum MultiScenErrorEnum
+        multiscenerrorNone = 0
+        multiscenerrorNoOutputFile = 1
+        multiscenerrorXTSStartTime = 2
+        multiscenerrorXTSDeltaTime = 3
+        multiscenerrorXTSSteps = 4
+        multiscenerrorXTSFrequency = 5
+    End Enum
+
+    ' Model size and the solver's state
+    Public MaxPipeIndex As Integer
+    Public MaxJctIndex As Integer
+    ''' <summary>The Timer reading the run's elapsed time is measured from.</summary>
+    Public StartTime As Single
+    Public FORMIterate As IterateForm
+    Public FormCancelGlobal As CancelForm
+    Public NumberSelectedPipes As Integer
+    Public NumberSelectedJunctions As Integer
+    Public GraphicsChange As Boolean
+    Public SystemCurveValveStateChangesAllowed As Boolean
+    Public Const demotypeBasicEnergy As Integer = 2
+
+    ' Batch runs
+    Public BatchMode As Boolean
+    Public BatchFileError As Boolean
+    Public BatchRunTypeSelected As BatchRunTypeEnum
+    Public NumberOfBatchFiles As Integer
+    Public BatchFiles() As String
+    Public FormBatchManager As BatchManagerForm
+    Public AutoVaryBatchError As Boolean
+    Public AutoVaryComplete As Boolean
+    Public NumAutoVaryValves As Integer
+    Public AutoVaryValveJctIndex() As Integer
+    Public AutoVaryCurrentCycleTime_ms As Single
+    Public AutoVaryValveSearchMinTime_ms As Single
+    Public AutoVaryValveSearchMaxTime_ms As Single
+    Public AutoVaryValveSearchIncrTime_ms As Single
+
+    ' Output files
+    Public ProjectPathName As String = ""
+    Public OutputFileName As String = ""
+    Public OutputFilePathName As String = ""
+    Public OutputPDFFilePathName As String = ""
+
+    ' Solver options (the program's standard choices)
+    Public UseFilmReynolds As Boolean
+    Public UseAlternateSmoothFriction As Boolean
+    Public UseAltMomentumMixing As Boolean
+    Public UseStaticPressureAtDeadTee As Boolean
+    Public PipeStaticPressureBoundaryAvailable As Boolean
+    Public SpecialValveCurve As Boolean
+    ''' <summary>1 is the Dittus-Boelter correlation, any other value Sieder-Tate.</summary>
+    Public NusseltCorrelation As Integer
+    ''' <summary>Below 0 the solver uses its own minimum flow split.</summary>
+    Public UserMinFlowSplit As Single = -1
+
+    ' Standard and normal conditions of the project (psia, deg. R, lbm/ft3)
+    Public STP_PRESSURE As Double
+    Public STP_TEMPERATURE As Double
+    Public STP_DENSITY As Double
+    Public NORMAL_DENSITY As Double
+
+    ' Pipe end points: 1 the inlet end, 2 the outlet end, 0 the pipe as a whole.
+    Public Const MID_PIPE As Integer = 0
+    Public Const BEG_PIPE As Integer = 1
+    Public Const END_PIPE As Integer = 2
+    Public Const FROM_POINT As Integer = 1
+    Public Const TO_POINT As Integer = 2
+
+#End Region
+
+
     ' Files
     Public PathObj() As CPath
     Public HelpFilePath As String
