@@ -147,11 +147,17 @@ Partial Module SolveMod
 
         For J = 1 To MaxJctIndex
             JctObj(J).NumLegsAtJct = 0
+            JctObj(J).JctInWhichLeg = 0
         Next J
         For LegIndex = 1 To NumSolverLegObjs
             With SolverLegObj(LegIndex)
                 For N = 1 To .NumPipes
-                    PipeObj(.PipeIndex(N)).PipeInWhichLeg = LegIndex
+                    PipeIndex = .PipeIndex(N)
+                    PipeObj(PipeIndex).PipeInWhichLeg = LegIndex
+                    ' Junctions inside the leg (not its ends) know the leg they sit in.
+                    For Each J In {PipeObj(PipeIndex).UpstreamJctIndex, PipeObj(PipeIndex).DownstreamJctIndex}
+                        If J > 0 AndAlso J <> .FirstJctIndex AndAlso J <> .LastJctIndex Then JctObj(J).JctInWhichLeg = LegIndex
+                    Next
                 Next N
                 AddLegAtJct(.FirstJctIndex, -LegIndex)
                 AddLegAtJct(.LastJctIndex, LegIndex)
@@ -236,6 +242,296 @@ Partial Module SolveMod
             End If
         Next PipeIndex
     End Sub
+
+#End Region
+
+
+#Region "Small helpers"
+
+    ''' <summary>
+    ''' The remainder of Value divided by Divisor for floating point numbers (Value - Divisor *
+    ''' Int(Value / Divisor)), so 11.5 and 5 give 1.5.
+    ''' </summary>
+    Public Function Remainder(ByVal Value As Double, ByVal Divisor As Double) As Double
+        If Divisor = 0 Then Return Value
+        Return Value - Divisor * Int(Value / Divisor)
+    End Function
+
+    ''' <summary>
+    ''' Quadratic (Order 2) or linear least-squares fit of Y on X over points 1..UBound(X):
+    ''' Coef(0) + Coef(1) x + Coef(2) x^2. X is used as it is whatever the Method.
+    ''' </summary>
+    Public Sub PolynomialCurveFitD(ByRef X() As Double, ByRef Y() As Double, ByVal Method As Integer, ByVal Order As Integer, ByRef Coef() As Double)
+        Dim NumPoints As Integer = UBound(X)
+        If Order > NumPoints - 1 Then Order = NumPoints - 1
+        Dim A(Order, Order + 1) As Double
+        Dim Row As Integer, Col As Integer, k As Integer, Pivot As Integer
+        Dim Swap As Double, Factor As Double
+        For Row = 0 To Order
+            For Col = 0 To Order
+                For k = 1 To NumPoints
+                    A(Row, Col) += X(k) ^ (Row + Col)
+                Next k
+            Next Col
+            For k = 1 To NumPoints
+                A(Row, Order + 1) += Y(k) * X(k) ^ Row
+            Next k
+        Next Row
+        ' Gauss-Jordan elimination with partial pivoting on the normal equations.
+        For Col = 0 To Order
+            Pivot = Col
+            For Row = Col + 1 To Order
+                If Math.Abs(A(Row, Col)) > Math.Abs(A(Pivot, Col)) Then Pivot = Row
+            Next Row
+            For k = 0 To Order + 1
+                Swap = A(Col, k) : A(Col, k) = A(Pivot, k) : A(Pivot, k) = Swap
+            Next k
+            If A(Col, Col) <> 0 Then
+                For Row = 0 To Order
+                    If Row <> Col Then
+                        Factor = A(Row, Col) / A(Col, Col)
+                        For k = Col To Order + 1
+                            A(Row, k) -= Factor * A(Col, k)
+                        Next k
+                    End If
+                Next Row
+            End If
+        Next Col
+        For k = 0 To UBound(Coef)
+            Coef(k) = 0
+        Next k
+        For Row = 0 To Order
+            If A(Row, Row) <> 0 Then Coef(Row) = A(Row, Order + 1) / A(Row, Row)
+        Next Row
+    End Sub
+
+    ''' <summary>
+    ''' The first index in Values(1..Count) whose value is above Target (below it when
+    ''' Descending); Count when there is none.
+    ''' </summary>
+    Public Function FindIndexJustAfterSingle(ByRef Values() As Single, ByVal Target As Single, ByVal Count As Integer, ByVal Descending As Boolean) As Integer
+        For i As Integer = 1 To Count
+            If (Not Descending And Values(i) > Target) Or (Descending And Values(i) < Target) Then Return i
+        Next
+        Return Count
+    End Function
+
+    Public Function FindIndexJustAfterInteger(ByRef Values() As Integer, ByVal Target As Single, ByVal Count As Integer, ByVal Descending As Boolean) As Integer
+        For i As Integer = 1 To Count
+            If (Not Descending And Values(i) > Target) Or (Descending And Values(i) < Target) Then Return i
+        Next
+        Return Count
+    End Function
+
+    ''' <summary>
+    ''' Seconds as h:mm:ss.
+    ''' </summary>
+    Public Function TimeElapsedDisplay(ByVal Seconds As Single) As String
+        Dim Total As Integer = CInt(Math.Floor(Math.Max(Seconds, 0)))
+        Return String.Format("{0}:{1:00}:{2:00}", Total \ 3600, (Total \ 60) Mod 60, Total Mod 60)
+    End Function
+
+    ''' <summary>
+    ''' The file name without its folder and extension.
+    ''' </summary>
+    Public Function FileNameWithoutExtension(ByVal PathName As String) As String
+        Return IO.Path.GetFileNameWithoutExtension(PathName)
+    End Function
+
+    ''' <summary>
+    ''' The output file named after the project, in the project's folder, with the extension.
+    ''' </summary>
+    Public Function CreateDefaultOutfileName(ByVal Extension As String) As String
+        Dim Folder As String = If(Len(ProjectDir) > 0, ProjectDir, My.Application.Info.DirectoryPath)
+        Return IO.Path.Combine(Folder, IO.Path.GetFileNameWithoutExtension(ProjectName) & "." & Extension)
+    End Function
+
+    ''' <summary>
+    ''' Prefix and the last part of the scenario's path.
+    ''' </summary>
+    Public Function GetTrimmedScenarioName(ByVal ScenarioPath As String, ByVal Prefix As String) As String
+        Dim Parts() As String = Split(ScenarioPath & "", "/")
+        Return Prefix & Parts(UBound(Parts))
+    End Function
+
+    ''' <summary>
+    ''' Value right-aligned to the width of the widest number of the range.
+    ''' </summary>
+    Public Function FormatIntValue(ByVal Value As Integer, ByVal MinValue As Integer, ByVal MaxValue As Integer) As String
+        Return CStr(Value).PadLeft(Math.Max(Len(CStr(MaxValue)), Len(CStr(MinValue))))
+    End Function
+
+    ''' <summary>
+    ''' The names of the time formats of OutputData.TimeFormatIndex (0 is plain seconds).
+    ''' </summary>
+    Public Function GetNumberFormatTextFromIndex(ByVal Index As Integer) As String
+        Select Case Index
+            Case 1 : Return "hh:mm:ss"
+            Case 2 : Return "days hh:mm:ss"
+            Case Else : Return ""
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' An output parameter's name without a trailing "(avg)" or "Avg".
+    ''' </summary>
+    Public Function StripAvg(ByVal Text As String) As String
+        Dim t As String = Trim(Text)
+        For Each Suffix As String In {"(avg)", "(Avg)", " Avg", " avg"}
+            If t.EndsWith(Suffix) Then Return Trim(t.Substring(0, t.Length - Suffix.Length))
+        Next
+        Return t
+    End Function
+
+    ''' <summary>
+    ''' Splits a heading at the blank nearest its middle.
+    ''' </summary>
+    Public Sub SplitTextInTwo(ByVal Text As String, ByRef FirstLine As String, ByRef SecondLine As String)
+        Dim Middle As Integer = Len(Text) \ 2
+        Dim Cut As Integer = -1
+        For Offset As Integer = 0 To Middle
+            If Middle - Offset >= 0 AndAlso Middle - Offset < Len(Text) AndAlso Text(Middle - Offset) = " "c Then Cut = Middle - Offset : Exit For
+            If Middle + Offset < Len(Text) AndAlso Text(Middle + Offset) = " "c Then Cut = Middle + Offset : Exit For
+        Next
+        If Cut < 0 Then
+            FirstLine = Text
+            SecondLine = ""
+        Else
+            FirstLine = Text.Substring(0, Cut)
+            SecondLine = Text.Substring(Cut + 1)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' True for standard or normal volumetric flow units.
+    ''' </summary>
+    Public Function IsStdNormFlow(ByVal FlowUnits As String) As Boolean
+        Dim u As String = LCase(Trim(FlowUnits))
+        Return u.Contains("std") Or u.Contains("norm") Or u.StartsWith("scf") Or u.StartsWith("mmscf") Or u.StartsWith("nm3") Or u.StartsWith("sm3")
+    End Function
+
+    ''' <summary>
+    ''' Adds a line to the batch run's error list.
+    ''' </summary>
+    Public Sub AddStringToBatchErrorArray(ByVal Text As String)
+        NumBatchErrorArray = NumBatchErrorArray + 1
+        ReDim Preserve BatchErrorArray(NumBatchErrorArray)
+        BatchErrorArray(NumBatchErrorArray) = Text
+    End Sub
+
+#End Region
+
+#Region "Model state"
+
+    ''' <summary>
+    ''' SelectPipeArray and SelectJctArray (1-based) from the objects' Selected flags.
+    ''' </summary>
+    Public Sub SetSelectedArrays()
+        Dim i As Integer
+        NumberSelectedPipes = 0
+        ReDim SelectPipeArray(MaxPipeIndex)
+        For i = 1 To MaxPipeIndex
+            If PipeObj(i).Selected Then
+                NumberSelectedPipes += 1
+                SelectPipeArray(NumberSelectedPipes) = i
+            End If
+        Next i
+        NumberSelectedJunctions = 0
+        ReDim SelectJctArray(MaxJctIndex)
+        For i = 1 To MaxJctIndex
+            If JctObj(i).Selected Then
+                NumberSelectedJunctions += 1
+                SelectJctArray(NumberSelectedJunctions) = i
+            End If
+        Next i
+    End Sub
+
+    ''' <summary>
+    ''' The workspace draws selection from the objects' Selected flags, so it only needs a redraw.
+    ''' </summary>
+    Public Sub SetSelectedArraysForDiagram()
+        If FORMWorkspace IsNot Nothing Then FORMWorkspace.Invalidate(True)
+    End Sub
+
+    ''' <summary>
+    ''' Clears which object closed each pipe and junction.
+    ''' </summary>
+    Public Sub ClearClosedByFlags()
+        For i As Integer = 1 To MaxPipeIndex
+            PipeObj(i).PipeClosedBy = ""
+        Next
+        For i As Integer = 1 To MaxJctIndex
+            JctObj(i).JctClosedBy = ""
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' True when the closed-by tag names the object itself ("J5" or "P5", or just "5").
+    ''' </summary>
+    Public Function IsObjClosedByItself(ByVal ObjType As COMPDATA.objtypesEnum, ByVal Number As Integer, ByVal ClosedBy As String) As Boolean
+        Dim Own As String = If(ObjType = COMPDATA.objtypesEnum.objtypePipe, "P", "J") & CStr(Number)
+        Dim t As String = UCase(Trim(ClosedBy))
+        Return t = Own Or t = CStr(Number)
+    End Function
+
+    ''' <summary>
+    ''' True when any pump or compressor junction controls a flow or a pressure.
+    ''' </summary>
+    Public Function ControlledPumpsExist() As Boolean
+        For J As Integer = 1 To MaxJctIndex
+            If JctObj(J).JctType = 17 Then
+                With JctObj(J).JPump
+                    If .IsControlFlowPump Or .IsControlDischargePressurePump Or .IsControlSuctionPressurePump Then Return True
+                End With
+            End If
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' The speed of a controlling pump: the speed the solver has reached for it.
+    ''' </summary>
+    Public Function CalcCtrlPumpSpeed(ByVal JctIndex As Integer, ByVal Unused As Object) As Single
+        Return JctObj(JctIndex).JPump.SpeedSolver
+    End Function
+
+    ''' <summary>
+    ''' The control valve judged alone when several fail; 0 lets each one be judged.
+    ''' </summary>
+    Public Function WeakestControlValve() As Integer
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' A three-way valve passes pressure between two of its legs when neither is closed.
+    ''' </summary>
+    Public Function ThreeWayValveCanPassPressure(ByVal LegIndex As Integer, ByVal OtherLegIndex As Integer, ByVal JctIndex As Integer) As Boolean
+        Return SolverLegObj(LegIndex).LegType < CLegObject.legtypeEnum.legtypeClosed And SolverLegObj(OtherLegIndex).LegType < CLegObject.legtypeEnum.legtypeClosed
+    End Function
+
+    ''' <summary>
+    ''' Junction types the program offers (those with a name).
+    ''' </summary>
+    Public Function IsJctTypeValidForApp(ByVal JctType As Integer) As Boolean
+        Return Len(JunctionTypeText(JctType)) > 0
+    End Function
+
+    ''' <summary>
+    ''' True when a junction of the type is shown in the output.
+    ''' </summary>
+    Public Function IsAtleastOneShown(ByVal JctType As Integer, ByVal Window As Integer) As Boolean
+        For J As Integer = 1 To MaxJctIndex
+            If JctObj(J).JctType = JctType AndAlso JctObj(J).ShowInOutput Then Return True
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' The slurry model in use; the program models none.
+    ''' </summary>
+    Public Function SlurryMode() As slurrymodeEnum
+        Return slurrymodeEnum.slurrymodeNone
+    End Function
 
 #End Region
 

@@ -71,7 +71,7 @@ Public Module Solver3
     ''' Checks the user's pipe materials for sizing; sizing is not part of this program, so there
     ''' is nothing to find wrong.
     ''' </summary>
-    Public Function CheckForUserPipeMaterials() As SolveMod.SolverErrorEnum
+    Friend Function CheckForUserPipeMaterials() As SolveMod.SolverErrorEnum
         Return SolveMod.SolverErrorEnum.NO_ERRORS
     End Function
 
