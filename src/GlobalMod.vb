@@ -413,6 +413,179 @@ Public Module GlobalMod
     Public STP_DENSITY As Double
     Public NORMAL_DENSITY As Double
 
+    ''' <summary>
+    ''' SolutionData.SolutionMethod: 2 to 5 march along the pipes, 6 lumped adiabatic, 7 lumped
+    ''' isothermal. Members of other solution schemes have their own numbers.
+    ''' </summary>
+    Public Enum SolutionMethodEnum
+        SolutionMethodHomogeneousConstantVelocity = 1
+        SolutionMethodAdiabaticHomogeneousConstVelocity = 5
+        SolutionMethodConstZApproxAdiabatic = 6
+        SolutionMethod_AdiabaticFlow = 6
+        SolutionMethod_IsothermalFlow = 7
+        GRG_Setup_SPEC_Q = 20
+        GRG_Setup_SPEC_Q_DP = 21
+        GRG_Setup_SPEC_Q_P = 22
+        GRG_Setup_SPEC_Q_TEMP = 23
+        Simplified = 30
+        Simplified_PressureShort = 31
+        OrthogonalCollocationHighAccuracy = 40
+    End Enum
+
+    ''' <summary>
+    ''' PumpType of a pump or compressor junction: 0 from its curves, 1 a fixed flow.
+    ''' </summary>
+    Public Enum PumpTypeEnum
+        PumpTypeCurve = 0
+        CurveFit = 0
+        InputFlow = 1
+        InputFlowHead = 2
+        Compressor = 3
+        FractionInputHead = 4
+        LbfInputHead = 5
+        PsiInputHead = 6
+        reduced_speed = 7
+    End Enum
+
+    Public Enum sepTypeEnum
+        septypeNone = 0
+        SepTypeComma = 1
+        sepTypeTab = 2
+        septypeCRLF = 3
+    End Enum
+
+    Public Enum ObjSelectEnum
+        ObjSelectAll = 0
+        ObjSelectGroup = 1
+    End Enum
+
+    ''' <summary>The model's groups of pipes and junctions.</summary>
+    Friend WkspGroups As New CGroupManager
+    ''' <summary>Goal seek and control (off in this program).</summary>
+    Public GSCManager As New CGSCManager
+
+    ''' <summary>
+    ''' The junction index of the N-th junction (from 1) of a junction type, or 0.
+    ''' </summary>
+    Private Function NthJctOfType(ByVal JctType As Integer, ByVal N As Integer) As CJctCommon
+        Dim Count As Integer
+        For J As Integer = 1 To MaxJctIndex
+            If JctObj(J).JctType = JctType Then
+                Count += 1
+                If Count = N Then Return JctObj(J)
+            End If
+        Next
+        Return Nothing
+    End Function
+
+    ' The N-th junction of each type, in junction index order (N from 1 to
+    ' COMPDATA.NumberOfComponentTypes(type)).
+    Public ReadOnly Property JctBranch(ByVal N As Integer) As CJctCommon
+        Get
+            Return NthJctOfType(1, N)
+        End Get
+    End Property
+
+    Public ReadOnly Property JctTank(ByVal N As Integer) As CJctCommon
+        Get
+            Return NthJctOfType(2, N)
+        End Get
+    End Property
+
+    Public ReadOnly Property JctFlowKnown(ByVal N As Integer) As CJctCommon
+        Get
+            Return NthJctOfType(3, N)
+        End Get
+    End Property
+
+    Public ReadOnly Property JctPressureKnown(ByVal N As Integer) As CJctCommon
+        Get
+            Return NthJctOfType(4, N)
+        End Get
+    End Property
+
+    Public ReadOnly Property JctControlValve(ByVal N As Integer) As CJctCommon
+        Get
+            Return NthJctOfType(9, N)
+        End Get
+    End Property
+
+    Public ReadOnly Property JctHeatExch(ByVal N As Integer) As CJctCommon
+        Get
+            Return NthJctOfType(15, N)
+        End Get
+    End Property
+
+    Public ReadOnly Property JctPump(ByVal N As Integer) As CJctCommon
+        Get
+            Return NthJctOfType(17, N)
+        End Get
+    End Property
+
+    Public ReadOnly Property JctReliefValve(ByVal N As Integer) As CJctCommon
+        Get
+            Return NthJctOfType(21, N)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' JctArray(1..NumJcts): the junctions of the whole model or of the group GroupName, only
+    ''' those shown in the output when ShownOnly, only of JctType unless it is below 0.
+    ''' </summary>
+    Public Sub FillJctArray(ByVal SelectType As ObjSelectEnum, ByRef JctArray() As Integer, ByRef NumJcts As Integer, ByVal ShownOnly As Boolean, Optional ByVal GroupName As Object = -1, Optional ByVal JctType As Integer = -1)
+        Dim Candidates As New List(Of Integer)
+        If SelectType = ObjSelectEnum.ObjSelectGroup Then
+            Dim g As Integer = WkspGroups.GetGroupNameIndex(CStr(GroupName))
+            If g > 0 Then
+                WkspGroups.Group(g).SetObjectIndices()
+                For k As Integer = 1 To WkspGroups.Group(g).NumJcts
+                    Candidates.Add(WkspGroups.Group(g).JctIndex(k))
+                Next
+            End If
+        Else
+            For J As Integer = 1 To MaxJctIndex
+                Candidates.Add(J)
+            Next
+        End If
+        NumJcts = 0
+        ReDim JctArray(Candidates.Count)
+        For Each J As Integer In Candidates
+            If J > 0 AndAlso (Not ShownOnly OrElse JctObj(J).ShowInOutput) AndAlso (JctType < 0 OrElse JctObj(J).JctType = JctType) Then
+                NumJcts += 1
+                JctArray(NumJcts) = J
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' PipeArray(1..NumPipes): the pipes of the whole model or of the group GroupName, only
+    ''' those shown in the output when ShownOnly.
+    ''' </summary>
+    Public Sub FillPipeArray(ByVal SelectType As ObjSelectEnum, ByRef PipeArray() As Integer, ByRef NumPipes As Integer, ByVal ShownOnly As Boolean, Optional ByVal GroupName As Object = -1)
+        Dim Candidates As New List(Of Integer)
+        If SelectType = ObjSelectEnum.ObjSelectGroup Then
+            Dim g As Integer = WkspGroups.GetGroupNameIndex(CStr(GroupName))
+            If g > 0 Then
+                WkspGroups.Group(g).SetObjectIndices()
+                For k As Integer = 1 To WkspGroups.Group(g).NumPipes
+                    Candidates.Add(WkspGroups.Group(g).PipeIndex(k))
+                Next
+            End If
+        Else
+            For P As Integer = 1 To MaxPipeIndex
+                Candidates.Add(P)
+            Next
+        End If
+        NumPipes = 0
+        ReDim PipeArray(Candidates.Count)
+        For Each P As Integer In Candidates
+            If P > 0 AndAlso (Not ShownOnly OrElse PipeObj(P).ShowInOutput) Then
+                NumPipes += 1
+                PipeArray(NumPipes) = P
+            End If
+        Next
+    End Sub
+
     ' Pipe end points: 1 the inlet end, 2 the outlet end, 0 the pipe as a whole.
     Public Const MID_PIPE As Integer = 0
     Public Const BEG_PIPE As Integer = 1

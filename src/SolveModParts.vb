@@ -535,4 +535,776 @@ Partial Module SolveMod
 
 #End Region
 
+
+#Region "Features the program keeps off: sizing, costs, goal seek, slurry, transient, design alerts"
+    ' None of these features has its driving code in the program (the demo has every module
+    ' off), so each routine does the least its callers accept: nothing to size, cost, report or
+    ' warn about.
+
+    Public InitialObjectiveFeasible As Boolean
+    Public InitialObjectiveValue As Double
+    Public OriginalDesignInitalCost As Double
+    Public PenaltyPhase As Integer
+    Public IPRMSaveContinuous(0) As Integer
+    Public RPRMSaveContinuous(0) As Double
+    Public IPRMSaveDiscrete(0) As Integer
+    Public RPRMSaveDiscrete(0) As Double
+    Public NumJctDeltas As Integer
+    Public NumberOfProjectPipeSizeRanges As Integer
+    Public PipeSizeRange() As Object
+    Public Const OptPrototype As Integer = 3
+    ''' <summary>OptimizationData.Method of goal seek and control.</summary>
+    Public Const GSC As Integer = 6
+    Public Const OUTPUT_YES As Integer = 1
+    Public Const DEFAULT_ZERO As Integer = 0
+    ' FORMOutput.WarningLevel steps: 1 notes, 2 warnings (the Warnings tab is shown), 3 and 4
+    ' warnings shown in red.
+    Public Const FORM_OUTPUT_WARNING_1ST_STEP As Integer = 1
+    Public Const FORM_OUTPUT_WARNING_2ND_STEP As Integer = 2
+    Public Const FORM_OUTPUT_WARNING_3RD_STEP As Integer = 3
+    Public Const FORM_OUTPUT_WARNING_4TH_STEP As Integer = 4
+    ''' <summary>The goal seek data (off): read late-bound by the debug output only.</summary>
+    Public GSCData As Object
+    Public OptDebugControl As Object
+
+    Public Function IsAutomatedSizingUsedAny() As Boolean
+        Return ANSEnabled AndAlso OptimizationData.OptimizeLevel > 0
+    End Function
+
+    Public Function GetNumDesignVariables() As Integer
+        Return 0
+    End Function
+
+    Public Function GetNumConstraints() As Integer
+        Return 0
+    End Function
+
+    Public Function GetObjectiveValue(ByVal Index As Integer, ByVal Unscaled As Boolean) As Double
+        Return 0
+    End Function
+
+    Public Function GetObjectiveString(ByVal Index As Integer) As String
+        Return ToSTR(GetObjectiveValue(Index, True))
+    End Function
+
+    Public Function GetBestObjective(ByVal Index As Integer) As String
+        Return ToSTR(GetObjectiveValue(Index, True))
+    End Function
+
+    Public Function ConstraintViolated(ByRef Objective As Single, ByVal Initial As Boolean) As Boolean
+        Return False
+    End Function
+
+    Public Function DesignVariableIsDiscrete(ByVal Index As Integer) As Boolean
+        Return False
+    End Function
+
+    Public Function GetDesignVariableValue(ByVal Index As Integer) As Double
+        Return 0
+    End Function
+
+    Public Function GetDesignVariableValueUnscaled(ByVal Index As Integer) As Double
+        Return 0
+    End Function
+
+    Public Function GetFunctionCalls() As Integer
+        Return TotalOptimizationCalls
+    End Function
+
+    Public Function GetGAPopulation() As Integer
+        Return 0
+    End Function
+
+    Public Function IsGATypeMethod() As Boolean
+        Return OptimizationData.Method >= 5
+    End Function
+
+    Public Function GetOptimizationMethodText(ByVal Method As Integer, ByVal Abbreviated As Boolean) As String
+        Return "Method " & CStr(Method)
+    End Function
+
+    Public Function GetOptimizationLevelText(ByVal Level As Integer) As String
+        Return "Level " & CStr(Level)
+    End Function
+
+    Public Function GetDerivativeMethodText(ByVal Method As Object) As String
+        Return "Forward difference"
+    End Function
+
+    Public Function GetObjectiveCategoryName(ByVal Category As Integer) As String
+        Return If(Category = 0, "Monetary", "Engineering")
+    End Function
+
+    Public Function GetObjectiveCostTypeName(ByVal CostType As Integer, ByVal Abbreviated As Boolean) As String
+        Select Case CostType
+            Case optobjCostTypeEnum.optobjCostTypeMaterial : Return "Material Cost"
+            Case optobjCostTypeEnum.optobjCostTypeInstallation : Return "Installation Cost"
+            Case optobjCostTypeEnum.optobjCostTypeMaintenance : Return "Maintenance Cost"
+            Case optobjCostTypeEnum.optobjCostTypeOperation : Return "Operation Cost"
+            Case optobjCostTypeEnum.optobjCostTypePipeWeight : Return "Pipe Weight"
+            Case optobjCostTypeEnum.optobjCostTypePipeFluidWeight : Return "Pipe and Fluid Weight"
+            Case optobjCostTypeEnum.optobjCostTypeFlowVolume : Return "Flow Volume"
+            Case optobjCostTypeEnum.optobjCostTypeInnerSurface : Return "Inner Surface Area"
+            Case Else : Return ""
+        End Select
+    End Function
+
+    Public Function GetObjectiveCostTypeNameFromID(ByVal CostType As Integer, ByVal Abbreviated As Boolean) As String
+        Return GetObjectiveCostTypeName(CostType, Abbreviated)
+    End Function
+
+    Public Sub SetUserCostReportUnits()
+    End Sub
+
+    Public Sub SetOutputCostUnits(ByVal Index As Integer, ByVal Kind As Integer)
+    End Sub
+
+    Public Function ConvertEngCostValue(ByVal CostType As Integer, ByVal Value As Double, ByVal Units As String) As Double
+        Return Value
+    End Function
+
+    ''' <summary>
+    ''' A cost value with the format ParamText, or with two decimals (none with WholeUnits).
+    ''' </summary>
+    Public Function FormatCostValue(ByVal Value As Double, ByVal WholeUnits As Boolean, Optional ByVal Digits As Integer = 2, Optional ByVal ParamText As String = "") As String
+        If Len(ParamText) > 0 Then Return Format(Value, ParamText)
+        Return Format(Value, If(WholeUnits, "#,##0", "#,##0.00"))
+    End Function
+
+    ''' <summary>
+    ''' The number format for NumFields decimals ("#,##0.00" for 2).
+    ''' </summary>
+    Public Function BuildFormatString(ByVal NumFields As Integer) As String
+        If NumFields <= 0 Then Return "#,##0"
+        Return "#,##0." & New String("0"c, NumFields)
+    End Function
+
+    Public Function ShowFullCostInfo() As Boolean
+        Return True
+    End Function
+
+    Public Function CalcInitalCostOnly() As Double
+        Return 0
+    End Function
+
+    Public Function CheckModelSize() As Integer
+        Return SolverErrorEnum.NO_ERRORS
+    End Function
+
+    Public Function CheckModelSetup(ByRef PipeRows() As Integer, ByRef JctRows() As Integer, ByVal ShowMessages As Boolean) As Integer
+        Return SolverErrorEnum.NO_ERRORS
+    End Function
+
+    Public Function CheckModelSetupNonCritical(ByRef PipeRows() As Integer, ByRef JctRows() As Integer, ByVal ShowMessages As Boolean) As Integer
+        Return SolverErrorEnum.NO_ERRORS
+    End Function
+
+    Public Function CheckForPipeCosts(ByRef PipeRows() As Integer, ByVal ShowMessages As Boolean) As Integer
+        Return SolverErrorEnum.NO_ERRORS
+    End Function
+
+    Public Function SetAndCheckJctCosts(ByRef JctRows() As Integer, ByVal ShowMessages As Boolean) As Integer
+        Return SolverErrorEnum.NO_ERRORS
+    End Function
+
+    Public Function ChkPipeAndJctCostDBs() As Integer
+        Return SolverErrorEnum.NO_ERRORS
+    End Function
+
+    Public Function GetPipeSizeRangeNumber(ByVal RangeName As String) As Integer
+        Return 0
+    End Function
+
+    Public Function GetPipeLinkText(ByVal OptimizeFlag As Object, ByVal LinkData As Object) As String
+        Return ""
+    End Function
+
+    Public Function GetGSCGoalText(ByVal ObjectType As Object, ByVal ParameterType As Object) As String
+        Return ""
+    End Function
+
+    Public Sub SetPipeCosts()
+    End Sub
+
+    Public Sub CheckCostReportConsistency()
+    End Sub
+
+    Public Sub ClearBestObjective()
+    End Sub
+
+    Public Sub InitializeDOT(ByVal Iteration As Integer)
+    End Sub
+
+    Public Sub InitializeDOC()
+    End Sub
+
+    Public Sub InitializeGA()
+    End Sub
+
+    Public Sub OptimizeGA(ByRef ObjectiveStatus As Integer, ByRef GAIndex As Integer)
+        ObjectiveStatus = 0
+    End Sub
+
+    Public Sub UpdateDesignVariables()
+    End Sub
+
+    Public Sub UpdateInitialRPRM()
+    End Sub
+
+    Public Sub UpdateOptimizationParameters(ByVal Initial As Boolean)
+    End Sub
+
+    Public Sub TransferContinuousDataToPipes()
+    End Sub
+
+    Public Sub FindMaxMinDia()
+    End Sub
+
+    Public Sub CalcFinalCosts()
+    End Sub
+
+    Public Sub CloseOptFile()
+    End Sub
+
+    Public Sub EraseOptParameters()
+    End Sub
+
+    Public Sub dbgPrintAllCosts(ByVal ToFile As Boolean)
+    End Sub
+
+    Public Sub DispJctOptOutput(ByVal JctType As Integer, ByRef JctRows() As Integer)
+    End Sub
+
+    Public Sub DispJctConstraintOutput(ByVal JctType As Integer, ByRef JctRows() As Integer)
+    End Sub
+
+    Public Sub DisplayCostReport(ByRef PipeRows() As Integer, ByRef JctRows() As Integer)
+    End Sub
+
+    Public Sub DispCostReportSummaryMultiScenario()
+    End Sub
+
+    Public Sub RemoveUnusedColumns(ByVal Grid As Object, ByVal FirstColumn As Integer)
+    End Sub
+
+    Public Sub ChangeSlurryOutputParameters(ByVal OutputParams As Object)
+    End Sub
+
+    Public Sub DispPipeDesignAlerts(ByVal SetupOutput As Boolean, ByVal TimeStep As Integer)
+    End Sub
+
+    Public Sub DispJctDesignAlerts(ByVal SetupOutput As Boolean, ByVal TimeStep As Integer)
+    End Sub
+
+    Public Sub DispPumpDesignAlerts(ByVal SetupOutput As Boolean, ByVal TimeStep As Integer)
+    End Sub
+
+    Public Sub DispValveDesignAlerts(ByVal SetupOutput As Boolean, ByVal TimeStep As Integer)
+    End Sub
+
+    Public Sub DispTankDesignAlerts(ByVal SetupOutput As Boolean, ByVal TimeStep As Integer)
+    End Sub
+
+    Public Sub DispPipeTransientResults()
+    End Sub
+
+    Public Function CheckEventsExist() As Boolean
+        Return False
+    End Function
+
+    Public Function GetEventStartTime(ByVal JctIndex As Integer, ByVal EventIndex As Integer) As Single
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' A transient output file name not yet taken in the output folder.
+    ''' </summary>
+    Public Function GetAvailableTransientOutputFilename() As String
+        Dim Name As String
+        Dim i As Integer = 0
+        Do
+            i += 1
+            Name = IO.Path.GetFileNameWithoutExtension(ProjectName) & "_" & CStr(i) & ".out"
+        Loop While FileExists(BuildFilePath(Name, 7, 0))
+        Return Name
+    End Function
+
+    Public Sub UpdateTimeIndex()
+    End Sub
+
+    Public Sub UpdateTimeLabelTooltip(ByVal Label As TimeLabelEnum)
+    End Sub
+
+    Public Sub UpdateTimeFormatting()
+    End Sub
+
+    Public Sub UpdateTimeLabelSize(ByVal Label As TimeLabelEnum)
+    End Sub
+
+    Public Sub CheckTimingParameters()
+    End Sub
+
+    Public Sub ChkExtrapolatedTransientData()
+    End Sub
+
+    Public Sub ChkPumpViscosityCorrections()
+    End Sub
+
+    Public Sub CheckVariableDensityUse()
+    End Sub
+
+    Public Sub CheckDisabledBalance()
+    End Sub
+
+    Public Sub CheckJctDeltas()
+    End Sub
+
+    Public Function GetDeltaSymbol(ByVal DeltaType As Integer) As String
+        Return "Δ"
+    End Function
+
+    Public Sub ClearVR()
+    End Sub
+
+    Public Sub RefreshVRGraphics()
+    End Sub
+
+    Public Sub ChangeMenus(ByVal MenuState As Integer)
+    End Sub
+
+#End Region
+
+#Region "Files"
+
+    ''' <summary>
+    ''' Models are not saved by this edition; the run goes on with the model as it is.
+    ''' </summary>
+    Public Sub SaveProjectDialog(ByRef SaveFlag As Boolean)
+        SaveFlag = False
+        ModelSavedFlag = False
+    End Sub
+
+    Public Sub SaveProjectAsDialog(ByRef Cancelled As Boolean)
+        Cancelled = False
+    End Sub
+
+    Public Sub OldProject()
+    End Sub
+
+    Public Sub SaveBuildFile(ByVal FileNum As Integer, ByVal Mode As Integer, ByVal Quiet As Boolean)
+    End Sub
+
+    Public Sub ClearModelObjects()
+    End Sub
+
+    ''' <summary>
+    ''' Writes the output window's general lists to a text file.
+    ''' </summary>
+    Public Sub SaveOutputFile(ByVal FileName As String, ByVal Window As Integer)
+        ' Demo option 1 does not copy results out.
+        If DemoType = 1 Then Exit Sub
+        Dim Lines As New List(Of String)
+        For Each Item As Object In FORMOutput.LST_GeneralOutput.Items
+            Lines.Add(CStr(Item))
+        Next
+        Lines.Add("")
+        For Each Item As Object In FORMOutput.LST_GeneralWarnings.Items
+            Lines.Add(CStr(Item))
+        Next
+        IO.File.WriteAllLines(FileName, Lines)
+    End Sub
+
+    ''' <summary>
+    ''' PDF output needs a report printer, which this edition does not have.
+    ''' </summary>
+    Public Sub SaveOutputPDFFile(ByVal FileName As String)
+    End Sub
+
+#End Region
+
+
+#Region "Enums of SolveMod"
+
+    Public Enum eRelaxationType
+        AUTO_RELAX = 0
+        USER_RELAX = 1
+    End Enum
+
+    ''' <summary>
+    ''' SolutionData.RelaxationType: 0 automatic (as eRelaxationType.AUTO_RELAX), 1 the user's
+    ''' fixed values.
+    ''' </summary>
+    Public Enum RelaxationTypeEnum
+        RelaxationTypeAutomatic = 0
+        RelaxationTypeStandard = 1
+    End Enum
+
+    Public Enum MatrixSolnMethodEnum
+        MatrixSolnMethodStandardGauss = 0
+        MatrixSolnMethodLUD = 1
+        MatrixSolnMethodGaussJordan = 2
+    End Enum
+
+    ''' <summary>
+    ''' SolutionData.SolutionMethod: 6 lumped adiabatic, 7 lumped isothermal.
+    ''' </summary>
+    Public Enum NET_SolutionEnum
+        GasSimplified = 6
+        IsothermalFlow = 7
+    End Enum
+
+    Public Enum eCtrlStatePump
+        CtrlStatePumpStandbyOpenNoFlow = 4
+        CtrlStatePumpClosed = 5
+    End Enum
+
+    Public Enum AbsFlowRateID
+        Volume = 0
+        Mass = 1
+    End Enum
+
+    ''' <summary>
+    ''' Indexes of ParameterData.PreferredUnits.
+    ''' </summary>
+    Public Enum PQ_Enum
+        CFlow = 4
+        MFlow = 5
+        Pres = 6
+        Enth = 9
+    End Enum
+
+    Public Enum SpecialConditions
+        NormalSolution = 0
+        TurnedOff = 1
+        KnownFlow = 2
+        EntrancePortClosed = 3
+        ExitPortClosed = 4
+    End Enum
+
+    Public Const CSN_BEGIN_SPCL_CASE As Integer = 3
+    Public Const specialconditionsolverClosing As Integer = 1
+    Public Const specialconditionsolverRegulating As Integer = 2
+
+    Public Enum SpecialConditionEnum
+        None = 0
+    End Enum
+
+    Public Enum SpecialEnum
+        StageSolving = 2
+    End Enum
+
+    Public Enum JunctionSpecial
+        XHE_On = 2
+    End Enum
+
+    Public Enum SPECIALTYPE
+        Normal = 0
+        BackPressure = 1
+        AdiabaticHX = 2
+    End Enum
+
+    Public Enum HeatExchModelEnum
+        FlowRateModeled = 1
+    End Enum
+
+    Public Enum PRVTypeEnum
+        Specified_Flow = 4
+    End Enum
+
+    Public Enum ReliefValveEnum
+        RelieveFromOutside = 3
+    End Enum
+
+    Public Const ValveTypeRelief As Integer = 1
+
+    Public Enum RELIEFVALVESTATE
+        Open = 0
+        Closed = 1
+    End Enum
+
+    Public Enum VALVESTATE
+        Open = 0
+        Closed = 1
+        Controlling = 2
+    End Enum
+
+    Public Enum VALVETYPE
+        Gate = 0
+        Butterfly = 1
+        ManualHandValve = 2
+        Relief = 3
+        ThreeWayValveBall = 4
+    End Enum
+
+    Public Enum VALVECODE
+        vcOpen = 0
+        vcClosing = 1
+        vcClosed = 2
+    End Enum
+
+    Public Enum cvcParams
+        PressureBased_PRV = 1
+        PressureBased_PSV = 2
+        PressureBased_FCV = 3
+        DischargeTempBased_FCV = 4
+    End Enum
+
+    Public Enum cvoverrideFunctionEnum
+        cvoverrideFunctionHighFlow = 1
+        cvoverrideFunctionHighOutletPressure = 2
+        cvoverrideFunctionLowInletPressure = 3
+    End Enum
+
+    Public Enum CVCalcTypeEnum
+        cvCalcTypeValue = 0
+        cvCalcTypeTable = 1
+    End Enum
+
+    Public Const valvetypePressureRegulating As Integer = cvcParams.PressureBased_PRV
+
+    Public Enum eReliefValveType
+        PRV = 1
+        BREAKPRV = 2
+    End Enum
+
+    Public Enum eValveEndStatus
+        VALVE_OPEN_END = 0
+        VALVE_CLOSED_END = -1
+    End Enum
+
+    Public Enum eLegType
+        LEGTYPE_HAS_TWO_CLOSED_END = 8
+    End Enum
+
+    Public Enum enumChokeStatus
+        UNCHOKED = 0
+    End Enum
+
+    Public Enum enumJ
+        opPressureOutlet = 2
+    End Enum
+
+    Public Enum eFixedHGLFlowPosition
+        FIXED_CHANNEL_INFLOW_SIDE = 0
+        FIXED_CHANNEL_OUTFLOW_SIDE = 1
+    End Enum
+
+    ''' <summary>
+    ''' SystemData.DatabaseSource 1 is the program's own fluid data.
+    ''' </summary>
+    Public Enum eDatabaseType
+        AFT_FLUID_DATABASE = 1
+    End Enum
+
+    Public Enum eFluidType
+        AFT_FT_LIQUID = 2
+        AFT_FT_GAS = 3
+    End Enum
+
+    Public Enum eFluidIndependentVariableType
+        FLUID_DEPENDENT_ON_T = 0
+        FLUID_DEPENDENT_ON_T_AND_P = 1
+    End Enum
+
+    Public Enum eGSModelStatusEnum
+        UnknownConfiguration = 0
+    End Enum
+
+    Public Enum eJctOrificeTypeOptions
+        PressureCO = 1
+    End Enum
+
+    Public Enum eOptimizeMethod
+        AMOGA = 5
+    End Enum
+
+    Public Enum eOptimizeStatus
+        NONE = 0
+        LAST_PHASE = 3
+    End Enum
+
+    Public Enum OptimizationUseEnum
+        OptimizationUseNone = 0
+        OptimizationUseOptimize = 1
+        OptimizationUseGSC = 2
+    End Enum
+
+    Public Enum optobjCostTypeEnum
+        optobjCostTypeMaterial = 1
+        optobjCostTypeInstallation = 2
+        optobjCostTypeMaintenance = 3
+        optobjCostTypeOperation = 4
+        optobjCostTypePipeWeight = 5
+        optobjCostTypePipeFluidWeight = 6
+        optobjCostTypeFlowVolume = 7
+        optobjCostTypeInnerSurface = 8
+    End Enum
+
+    Public Enum optlevelEnum
+        optlevelDiscrete = 4
+        optlevelDependentDesignCase = 5
+    End Enum
+
+    Public Enum OptimizeLevelEnum
+        OptimizeLevelNone = 0
+    End Enum
+
+    Public Enum OptimizeEnum
+        optLevelDiameters = 4
+    End Enum
+
+    Public Enum OutParamTypeEnum
+        paramOptPipeDiameter = 1
+        paramOptPipeArea = 2
+        paramOptPipeCost = 3
+        paramOptPipeContinuousDia = 4
+        paramOptPipeDuctWidth = 5
+        paramOptPipeDuctHeight = 6
+        paramOptPipeContinuousDuctWidth = 7
+        paramOptPipeContinuousDuctHeight = 8
+    End Enum
+
+    Public Enum eGeometry
+        eCylinder = 0
+        eDuctRectangle = 1
+        eNonCylinderRectangle = 2
+    End Enum
+
+    Public Enum eOptDecision
+        eCYL_USER_CURVE = 1
+    End Enum
+
+    Public Enum APS_ANS_SizingModeEnum
+        APS_ANS_SizingModeNone = 0
+        APS_ANS_SizingModeADS = 1
+    End Enum
+
+    Public Enum OutputFormID
+        Pipe_OptimOutput = 7
+    End Enum
+
+    Public Enum costcalcmodeEnum
+        costcalcDoNotCalc = 0
+    End Enum
+
+    Public Enum enumHexDetailOutput
+        hexdetailoutNone = 0
+    End Enum
+
+    Public Enum enumMultiScenarioOutput
+        multiscenoutTable = 0
+        multiscenoutDotPlot = 1
+    End Enum
+
+    Public Enum refdensityEnum
+        Standard = 0
+        UserSpecified = 1
+    End Enum
+
+    Public Enum PumpCurveTypeEnum
+        Polynomial = 0
+        RawData = 1
+    End Enum
+
+    Public Enum PumpPowerTypeEnum
+        Calculate = 0
+        Specify = 1
+    End Enum
+
+    Public Enum valveSourceEnum
+        valveSourceHandbook = 0
+        valveSourceEquivLength = 1
+    End Enum
+
+    Public Enum DBCategoryEnum
+        dbCategoryGeneral = 0
+        dbCategoryCEP = 1
+    End Enum
+
+    Public Enum scaletableEnum
+        scaletablePower = 1
+        scaletableCv = 2
+    End Enum
+
+    Public Enum globalmultEnum
+        globalmultNone = 0
+    End Enum
+
+    Public Enum editEnum
+        EditNone = 0
+    End Enum
+
+    Public Enum DispTypeEnum
+        DispNone = 0
+    End Enum
+
+    Public Enum ePipeEndIr
+        PipeInlet = 1
+        PipeOutlet = 2
+    End Enum
+
+    Public Enum TimeLabelEnum
+        plotTimeLabel = 0
+    End Enum
+
+    Public Enum PrintFormCodeEnum
+        SummaryPrint = 0
+    End Enum
+
+    ''' <summary>
+    ''' Junction output columns (GetJctOutputVars) the valve summary needs.
+    ''' </summary>
+    Public Enum JCTDATA
+        joMassFlowRate = 1
+        joVolFlowRate = 2
+        joMassFlowThru = 3
+        joVolFlowThru = 4
+    End Enum
+
+    Public Enum VLVDATA
+        vsMassFlowRate = 1
+        vsVolFlowRate = 2
+        vsVlvIDCode = 3
+        vsVlvImportantStatus = 4
+    End Enum
+
+    Public Enum HEXDATA
+        hexMassFlowRate = 1
+        hexVolFlowRate = 2
+        hexEnergyTransfer = 3
+    End Enum
+
+    Public Enum COutputFlagByteBit
+        JctName = 1
+        JctLinkRef = 2
+        HexHexType = 3
+        ValveDifferentialPressureUsDs = 4
+        JctReplaceThermalWithStd = 5
+    End Enum
+
+    ''' <summary>
+    ''' A junction's first and second pipe.
+    ''' </summary>
+    Public Enum JctEndNumEnum
+        j1 = 1
+        j2 = 2
+    End Enum
+
+    Public Enum TRANSIENT_FLAG
+        SolverCalculated = 0
+        BeginNonRestartableValues = 100
+    End Enum
+
+    ' Done states of legs and junctions in the leg walks (LegDoneStatus, JctDoneStatus).
+    Public Const judNotDone As Integer = 0
+    Public Const judDone As Integer = 1
+    Public Const judGreater As Integer = 2
+
+    ''' <summary>
+    ''' The column of JctConstant that holds a junction's loss factor.
+    ''' </summary>
+    Public Const LossConst As Integer = 1
+
+#End Region
+
 End Module
