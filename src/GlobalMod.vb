@@ -137,39 +137,9 @@ Public Module GlobalMod
         SET_FLOW_EXCEEDS_CHOKED_FLOW = 9
     End Enum
 
-    Public Enum CVFailedCause
-        CVFailedNone = 0
-        CVFailedInletAddPressureNeeded = 1
-        CVFailedOutletAddPressureNeeded = 2
-        CVFailedInletBacklowAddPressureNeeded = 3
-        CVFailedOutletBackflowAddPressureNeeded = 4
-        CVFailedInletBacklowPressureDrops = 5
-        CVFailedOutletBackflowPressureDrops = 6
-        CVFailedSonicWhenFullyOpen = 7
-    End Enum
-
-    ''' <summary>
-    ''' Which diameter a pipe value uses: as input, the solver's, or the solver's reduced one.
-    ''' </summary>
-    Public Enum diaChangeEnum
-        diaInput = 0
-        diaSolver = 1
-        diaSolverReduced = 2
-    End Enum
-
     Public Enum BaseAreaTypeEnum
         baseareaUpstream = 0
         baseareaDownstream = 1
-    End Enum
-
-    ''' <summary>
-    ''' Fluid property curve fits of the project fluid.
-    ''' </summary>
-    Public Enum CurveFitTypeEnum
-        cfPolynomial_Natural = 0
-        cfRawDataSet = 1
-        PumpCurveFitPolynomial = 0
-        PumpCurveFitRawData = 1
     End Enum
 
     ''' <summary>
@@ -224,11 +194,6 @@ Public Module GlobalMod
         fsJacketed = 1
     End Enum
 
-    Public Enum DBRead
-        dbExternal = 3
-        dbSQLServer = 5
-    End Enum
-
     Public Enum HeatTransferModelEnum
         ISOTHERMAL_TEMP = 0
         HEAT_FLUX = 1
@@ -244,25 +209,6 @@ Public Module GlobalMod
         ActuatorValve = 8
     End Enum
 
-    Public Enum ModelingStatus
-        FULLY_OPEN = 0
-        FULLY_CLOSED = 1
-    End Enum
-
-    Public Enum PumpTypes
-        COMPRESSOR = 0
-        FAN = 1
-        PERCENT_INCREASE = 2
-    End Enum
-
-    ''' <summary>
-    ''' A valve junction's pipes: the first is upstream, the second downstream.
-    ''' </summary>
-    Public Enum ValveLegEnum
-        upstreamPipe = 1
-        downstreamPipe = 2
-    End Enum
-
     Public Enum saverestoreEnum
         dataSave = 0
         dataRestore = 1
@@ -276,12 +222,6 @@ Public Module GlobalMod
     Public Enum PressureAmbientLocationEnum
         UsePipeIndex = 0
         UseElevation = 1
-    End Enum
-
-    Public Enum AmbientPressureVariationEnum
-        ConstantPressure = 0
-        SubZeroDensity = 1
-        UseTable = 2
     End Enum
 
     Public Enum MaxMinEnum
@@ -351,15 +291,6 @@ Public Module GlobalMod
         AutomaticVariation = 2
     End Enum
 
-    Public Enum MultiScenErrorEnum
-        multiscenerrorNone = 0
-        multiscenerrorNoOutputFile = 1
-        multiscenerrorXTSStartTime = 2
-        multiscenerrorXTSDeltaTime = 3
-        multiscenerrorXTSSteps = 4
-        multiscenerrorXTSFrequency = 5
-    End Enum
-
     ' Model size and the solver's state
     Public MaxPipeIndex As Integer
     Public MaxJctIndex As Integer
@@ -369,9 +300,7 @@ Public Module GlobalMod
     Public FormCancelGlobal As CancelForm
     Public NumberSelectedPipes As Integer
     Public NumberSelectedJunctions As Integer
-    Public GraphicsChange As Boolean
     Public SystemCurveValveStateChangesAllowed As Boolean
-    Public Const demotypeBasicEnergy As Integer = 2
 
     ' Batch runs
     Public BatchMode As Boolean
@@ -430,21 +359,6 @@ Public Module GlobalMod
         Simplified = 30
         Simplified_PressureShort = 31
         OrthogonalCollocationHighAccuracy = 40
-    End Enum
-
-    ''' <summary>
-    ''' PumpType of a pump or compressor junction: 0 from its curves, 1 a fixed flow.
-    ''' </summary>
-    Public Enum PumpTypeEnum
-        PumpTypeCurve = 0
-        CurveFit = 0
-        InputFlow = 1
-        InputFlowHead = 2
-        Compressor = 3
-        FractionInputHead = 4
-        LbfInputHead = 5
-        PsiInputHead = 6
-        reduced_speed = 7
     End Enum
 
     Public Enum sepTypeEnum

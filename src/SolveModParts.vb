@@ -34,19 +34,6 @@ Partial Module SolveMod
         Return "J" & ToSTR(JctObj(JctIndex).Number) & " " & EventText
     End Function
 
-    ''' <summary>
-    ''' True when a form of that name is open. A VB6-style name "FormX" also finds the form "XForm".
-    ''' </summary>
-    Public Function IsFormLoaded(ByVal FormName As String) As Boolean
-        Dim OtherName As String = FormName
-        If FormName.StartsWith("Form", StringComparison.OrdinalIgnoreCase) Then OtherName = FormName.Substring(4) & "Form"
-        For Each OpenForm As Form In Application.OpenForms
-            If String.Equals(OpenForm.Name, FormName, StringComparison.OrdinalIgnoreCase) OrElse
-               String.Equals(OpenForm.Name, OtherName, StringComparison.OrdinalIgnoreCase) Then Return True
-        Next
-        Return False
-    End Function
-
 #End Region
 
 #Region "Relaxation"
@@ -258,107 +245,11 @@ Partial Module SolveMod
     End Function
 
     ''' <summary>
-    ''' Quadratic (Order 2) or linear least-squares fit of Y on X over points 1..UBound(X):
-    ''' Coef(0) + Coef(1) x + Coef(2) x^2. X is used as it is whatever the Method.
-    ''' </summary>
-    Public Sub PolynomialCurveFitD(ByRef X() As Double, ByRef Y() As Double, ByVal Method As Integer, ByVal Order As Integer, ByRef Coef() As Double)
-        Dim NumPoints As Integer = UBound(X)
-        If Order > NumPoints - 1 Then Order = NumPoints - 1
-        Dim A(Order, Order + 1) As Double
-        Dim Row As Integer, Col As Integer, k As Integer, Pivot As Integer
-        Dim Swap As Double, Factor As Double
-        For Row = 0 To Order
-            For Col = 0 To Order
-                For k = 1 To NumPoints
-                    A(Row, Col) += X(k) ^ (Row + Col)
-                Next k
-            Next Col
-            For k = 1 To NumPoints
-                A(Row, Order + 1) += Y(k) * X(k) ^ Row
-            Next k
-        Next Row
-        ' Gauss-Jordan elimination with partial pivoting on the normal equations.
-        For Col = 0 To Order
-            Pivot = Col
-            For Row = Col + 1 To Order
-                If Math.Abs(A(Row, Col)) > Math.Abs(A(Pivot, Col)) Then Pivot = Row
-            Next Row
-            For k = 0 To Order + 1
-                Swap = A(Col, k) : A(Col, k) = A(Pivot, k) : A(Pivot, k) = Swap
-            Next k
-            If A(Col, Col) <> 0 Then
-                For Row = 0 To Order
-                    If Row <> Col Then
-                        Factor = A(Row, Col) / A(Col, Col)
-                        For k = Col To Order + 1
-                            A(Row, k) -= Factor * A(Col, k)
-                        Next k
-                    End If
-                Next Row
-            End If
-        Next Col
-        For k = 0 To UBound(Coef)
-            Coef(k) = 0
-        Next k
-        For Row = 0 To Order
-            If A(Row, Row) <> 0 Then Coef(Row) = A(Row, Order + 1) / A(Row, Row)
-        Next Row
-    End Sub
-
-    ''' <summary>
-    ''' The first index in Values(1..Count) whose value is above Target (below it when
-    ''' Descending); Count when there is none.
-    ''' </summary>
-    Public Function FindIndexJustAfterSingle(ByRef Values() As Single, ByVal Target As Single, ByVal Count As Integer, ByVal Descending As Boolean) As Integer
-        For i As Integer = 1 To Count
-            If (Not Descending And Values(i) > Target) Or (Descending And Values(i) < Target) Then Return i
-        Next
-        Return Count
-    End Function
-
-    Public Function FindIndexJustAfterInteger(ByRef Values() As Integer, ByVal Target As Single, ByVal Count As Integer, ByVal Descending As Boolean) As Integer
-        For i As Integer = 1 To Count
-            If (Not Descending And Values(i) > Target) Or (Descending And Values(i) < Target) Then Return i
-        Next
-        Return Count
-    End Function
-
-    ''' <summary>
-    ''' Seconds as h:mm:ss.
-    ''' </summary>
-    Public Function TimeElapsedDisplay(ByVal Seconds As Single) As String
-        Dim Total As Integer = CInt(Math.Floor(Math.Max(Seconds, 0)))
-        Return String.Format("{0}:{1:00}:{2:00}", Total \ 3600, (Total \ 60) Mod 60, Total Mod 60)
-    End Function
-
-    ''' <summary>
-    ''' The file name without its folder and extension.
-    ''' </summary>
-    Public Function FileNameWithoutExtension(ByVal PathName As String) As String
-        Return IO.Path.GetFileNameWithoutExtension(PathName)
-    End Function
-
-    ''' <summary>
     ''' The output file named after the project, in the project's folder, with the extension.
     ''' </summary>
     Public Function CreateDefaultOutfileName(ByVal Extension As String) As String
         Dim Folder As String = If(Len(ProjectDir) > 0, ProjectDir, My.Application.Info.DirectoryPath)
         Return IO.Path.Combine(Folder, IO.Path.GetFileNameWithoutExtension(ProjectName) & "." & Extension)
-    End Function
-
-    ''' <summary>
-    ''' Prefix and the last part of the scenario's path.
-    ''' </summary>
-    Public Function GetTrimmedScenarioName(ByVal ScenarioPath As String, ByVal Prefix As String) As String
-        Dim Parts() As String = Split(ScenarioPath & "", "/")
-        Return Prefix & Parts(UBound(Parts))
-    End Function
-
-    ''' <summary>
-    ''' Value right-aligned to the width of the widest number of the range.
-    ''' </summary>
-    Public Function FormatIntValue(ByVal Value As Integer, ByVal MinValue As Integer, ByVal MaxValue As Integer) As String
-        Return CStr(Value).PadLeft(Math.Max(Len(CStr(MaxValue)), Len(CStr(MinValue))))
     End Function
 
     ''' <summary>
@@ -371,36 +262,6 @@ Partial Module SolveMod
             Case Else : Return ""
         End Select
     End Function
-
-    ''' <summary>
-    ''' An output parameter's name without a trailing "(avg)" or "Avg".
-    ''' </summary>
-    Public Function StripAvg(ByVal Text As String) As String
-        Dim t As String = Trim(Text)
-        For Each Suffix As String In {"(avg)", "(Avg)", " Avg", " avg"}
-            If t.EndsWith(Suffix) Then Return Trim(t.Substring(0, t.Length - Suffix.Length))
-        Next
-        Return t
-    End Function
-
-    ''' <summary>
-    ''' Splits a heading at the blank nearest its middle.
-    ''' </summary>
-    Public Sub SplitTextInTwo(ByVal Text As String, ByRef FirstLine As String, ByRef SecondLine As String)
-        Dim Middle As Integer = Len(Text) \ 2
-        Dim Cut As Integer = -1
-        For Offset As Integer = 0 To Middle
-            If Middle - Offset >= 0 AndAlso Middle - Offset < Len(Text) AndAlso Text(Middle - Offset) = " "c Then Cut = Middle - Offset : Exit For
-            If Middle + Offset < Len(Text) AndAlso Text(Middle + Offset) = " "c Then Cut = Middle + Offset : Exit For
-        Next
-        If Cut < 0 Then
-            FirstLine = Text
-            SecondLine = ""
-        Else
-            FirstLine = Text.Substring(0, Cut)
-            SecondLine = Text.Substring(Cut + 1)
-        End If
-    End Sub
 
     ''' <summary>
     ''' True for standard or normal volumetric flow units.
@@ -541,135 +402,14 @@ Partial Module SolveMod
     ' off), so each routine does the least its callers accept: nothing to size, cost, report or
     ' warn about.
 
-    Public InitialObjectiveFeasible As Boolean
-    Public InitialObjectiveValue As Double
-    Public OriginalDesignInitalCost As Double
-    Public PenaltyPhase As Integer
     Public IPRMSaveContinuous(0) As Integer
     Public RPRMSaveContinuous(0) As Double
     Public IPRMSaveDiscrete(0) As Integer
     Public RPRMSaveDiscrete(0) As Double
-    Public NumJctDeltas As Integer
-    Public NumberOfProjectPipeSizeRanges As Integer
     Public PipeSizeRange() As Object
-    Public Const OptPrototype As Integer = 3
-    ''' <summary>OptimizationData.Method of goal seek and control.</summary>
-    Public Const GSC As Integer = 6
-    Public Const OUTPUT_YES As Integer = 1
     Public Const DEFAULT_ZERO As Integer = 0
     ' FORMOutput.WarningLevel steps: 1 notes, 2 warnings (the Warnings tab is shown), 3 and 4
     ' warnings shown in red.
-    Public Const FORM_OUTPUT_WARNING_1ST_STEP As Integer = 1
-    Public Const FORM_OUTPUT_WARNING_2ND_STEP As Integer = 2
-    Public Const FORM_OUTPUT_WARNING_3RD_STEP As Integer = 3
-    Public Const FORM_OUTPUT_WARNING_4TH_STEP As Integer = 4
-    ''' <summary>The goal seek data (off): read late-bound by the debug output only.</summary>
-    Public GSCData As Object
-    Public OptDebugControl As Object
-
-    Public Function IsAutomatedSizingUsedAny() As Boolean
-        Return ANSEnabled AndAlso OptimizationData.OptimizeLevel > 0
-    End Function
-
-    Public Function GetNumDesignVariables() As Integer
-        Return 0
-    End Function
-
-    Public Function GetNumConstraints() As Integer
-        Return 0
-    End Function
-
-    Public Function GetObjectiveValue(ByVal Index As Integer, ByVal Unscaled As Boolean) As Double
-        Return 0
-    End Function
-
-    Public Function GetObjectiveString(ByVal Index As Integer) As String
-        Return ToSTR(GetObjectiveValue(Index, True))
-    End Function
-
-    Public Function GetBestObjective(ByVal Index As Integer) As String
-        Return ToSTR(GetObjectiveValue(Index, True))
-    End Function
-
-    Public Function ConstraintViolated(ByRef Objective As Single, ByVal Initial As Boolean) As Boolean
-        Return False
-    End Function
-
-    Public Function DesignVariableIsDiscrete(ByVal Index As Integer) As Boolean
-        Return False
-    End Function
-
-    Public Function GetDesignVariableValue(ByVal Index As Integer) As Double
-        Return 0
-    End Function
-
-    Public Function GetDesignVariableValueUnscaled(ByVal Index As Integer) As Double
-        Return 0
-    End Function
-
-    Public Function GetFunctionCalls() As Integer
-        Return TotalOptimizationCalls
-    End Function
-
-    Public Function GetGAPopulation() As Integer
-        Return 0
-    End Function
-
-    Public Function IsGATypeMethod() As Boolean
-        Return OptimizationData.Method >= 5
-    End Function
-
-    Public Function GetOptimizationMethodText(ByVal Method As Integer, ByVal Abbreviated As Boolean) As String
-        Return "Method " & CStr(Method)
-    End Function
-
-    Public Function GetOptimizationLevelText(ByVal Level As Integer) As String
-        Return "Level " & CStr(Level)
-    End Function
-
-    Public Function GetDerivativeMethodText(ByVal Method As Object) As String
-        Return "Forward difference"
-    End Function
-
-    Public Function GetObjectiveCategoryName(ByVal Category As Integer) As String
-        Return If(Category = 0, "Monetary", "Engineering")
-    End Function
-
-    Public Function GetObjectiveCostTypeName(ByVal CostType As Integer, ByVal Abbreviated As Boolean) As String
-        Select Case CostType
-            Case optobjCostTypeEnum.optobjCostTypeMaterial : Return "Material Cost"
-            Case optobjCostTypeEnum.optobjCostTypeInstallation : Return "Installation Cost"
-            Case optobjCostTypeEnum.optobjCostTypeMaintenance : Return "Maintenance Cost"
-            Case optobjCostTypeEnum.optobjCostTypeOperation : Return "Operation Cost"
-            Case optobjCostTypeEnum.optobjCostTypePipeWeight : Return "Pipe Weight"
-            Case optobjCostTypeEnum.optobjCostTypePipeFluidWeight : Return "Pipe and Fluid Weight"
-            Case optobjCostTypeEnum.optobjCostTypeFlowVolume : Return "Flow Volume"
-            Case optobjCostTypeEnum.optobjCostTypeInnerSurface : Return "Inner Surface Area"
-            Case Else : Return ""
-        End Select
-    End Function
-
-    Public Function GetObjectiveCostTypeNameFromID(ByVal CostType As Integer, ByVal Abbreviated As Boolean) As String
-        Return GetObjectiveCostTypeName(CostType, Abbreviated)
-    End Function
-
-    Public Sub SetUserCostReportUnits()
-    End Sub
-
-    Public Sub SetOutputCostUnits(ByVal Index As Integer, ByVal Kind As Integer)
-    End Sub
-
-    Public Function ConvertEngCostValue(ByVal CostType As Integer, ByVal Value As Double, ByVal Units As String) As Double
-        Return Value
-    End Function
-
-    ''' <summary>
-    ''' A cost value with the format ParamText, or with two decimals (none with WholeUnits).
-    ''' </summary>
-    Public Function FormatCostValue(ByVal Value As Double, ByVal WholeUnits As Boolean, Optional ByVal Digits As Integer = 2, Optional ByVal ParamText As String = "") As String
-        If Len(ParamText) > 0 Then Return Format(Value, ParamText)
-        Return Format(Value, If(WholeUnits, "#,##0", "#,##0.00"))
-    End Function
 
     ''' <summary>
     ''' The number format for NumFields decimals ("#,##0.00" for 2).
@@ -677,14 +417,6 @@ Partial Module SolveMod
     Public Function BuildFormatString(ByVal NumFields As Integer) As String
         If NumFields <= 0 Then Return "#,##0"
         Return "#,##0." & New String("0"c, NumFields)
-    End Function
-
-    Public Function ShowFullCostInfo() As Boolean
-        Return True
-    End Function
-
-    Public Function CalcInitalCostOnly() As Double
-        Return 0
     End Function
 
     Public Function CheckModelSize() As Integer
@@ -699,22 +431,6 @@ Partial Module SolveMod
         Return SolverErrorEnum.NO_ERRORS
     End Function
 
-    Public Function CheckForPipeCosts(ByRef PipeRows() As Integer, ByVal ShowMessages As Boolean) As Integer
-        Return SolverErrorEnum.NO_ERRORS
-    End Function
-
-    Public Function SetAndCheckJctCosts(ByRef JctRows() As Integer, ByVal ShowMessages As Boolean) As Integer
-        Return SolverErrorEnum.NO_ERRORS
-    End Function
-
-    Public Function ChkPipeAndJctCostDBs() As Integer
-        Return SolverErrorEnum.NO_ERRORS
-    End Function
-
-    Public Function GetPipeSizeRangeNumber(ByVal RangeName As String) As Integer
-        Return 0
-    End Function
-
     Public Function GetPipeLinkText(ByVal OptimizeFlag As Object, ByVal LinkData As Object) As String
         Return ""
     End Function
@@ -723,71 +439,13 @@ Partial Module SolveMod
         Return ""
     End Function
 
-    Public Sub SetPipeCosts()
-    End Sub
-
-    Public Sub CheckCostReportConsistency()
-    End Sub
-
     Public Sub ClearBestObjective()
-    End Sub
-
-    Public Sub InitializeDOT(ByVal Iteration As Integer)
-    End Sub
-
-    Public Sub InitializeDOC()
-    End Sub
-
-    Public Sub InitializeGA()
-    End Sub
-
-    Public Sub OptimizeGA(ByRef ObjectiveStatus As Integer, ByRef GAIndex As Integer)
-        ObjectiveStatus = 0
-    End Sub
-
-    Public Sub UpdateDesignVariables()
-    End Sub
-
-    Public Sub UpdateInitialRPRM()
-    End Sub
-
-    Public Sub UpdateOptimizationParameters(ByVal Initial As Boolean)
-    End Sub
-
-    Public Sub TransferContinuousDataToPipes()
     End Sub
 
     Public Sub FindMaxMinDia()
     End Sub
 
-    Public Sub CalcFinalCosts()
-    End Sub
-
-    Public Sub CloseOptFile()
-    End Sub
-
-    Public Sub EraseOptParameters()
-    End Sub
-
-    Public Sub dbgPrintAllCosts(ByVal ToFile As Boolean)
-    End Sub
-
-    Public Sub DispJctOptOutput(ByVal JctType As Integer, ByRef JctRows() As Integer)
-    End Sub
-
-    Public Sub DispJctConstraintOutput(ByVal JctType As Integer, ByRef JctRows() As Integer)
-    End Sub
-
-    Public Sub DisplayCostReport(ByRef PipeRows() As Integer, ByRef JctRows() As Integer)
-    End Sub
-
-    Public Sub DispCostReportSummaryMultiScenario()
-    End Sub
-
     Public Sub RemoveUnusedColumns(ByVal Grid As Object, ByVal FirstColumn As Integer)
-    End Sub
-
-    Public Sub ChangeSlurryOutputParameters(ByVal OutputParams As Object)
     End Sub
 
     Public Sub DispPipeDesignAlerts(ByVal SetupOutput As Boolean, ByVal TimeStep As Integer)
@@ -863,12 +521,6 @@ Partial Module SolveMod
         Return "Δ"
     End Function
 
-    Public Sub ClearVR()
-    End Sub
-
-    Public Sub RefreshVRGraphics()
-    End Sub
-
     Public Sub ChangeMenus(ByVal MenuState As Integer)
     End Sub
 
@@ -892,9 +544,6 @@ Partial Module SolveMod
     End Sub
 
     Public Sub SaveBuildFile(ByVal FileNum As Integer, ByVal Mode As Integer, ByVal Quiet As Boolean)
-    End Sub
-
-    Public Sub ClearModelObjects()
     End Sub
 
     ''' <summary>
@@ -939,23 +588,12 @@ Partial Module SolveMod
         RelaxationTypeStandard = 1
     End Enum
 
-    Public Enum MatrixSolnMethodEnum
-        MatrixSolnMethodStandardGauss = 0
-        MatrixSolnMethodLUD = 1
-        MatrixSolnMethodGaussJordan = 2
-    End Enum
-
     ''' <summary>
     ''' SolutionData.SolutionMethod: 6 lumped adiabatic, 7 lumped isothermal.
     ''' </summary>
     Public Enum NET_SolutionEnum
         GasSimplified = 6
         IsothermalFlow = 7
-    End Enum
-
-    Public Enum eCtrlStatePump
-        CtrlStatePumpStandbyOpenNoFlow = 4
-        CtrlStatePumpClosed = 5
     End Enum
 
     Public Enum AbsFlowRateID
@@ -973,14 +611,6 @@ Partial Module SolveMod
         Enth = 9
     End Enum
 
-    Public Enum SpecialConditions
-        NormalSolution = 0
-        TurnedOff = 1
-        KnownFlow = 2
-        EntrancePortClosed = 3
-        ExitPortClosed = 4
-    End Enum
-
     Public Const CSN_BEGIN_SPCL_CASE As Integer = 3
     Public Const specialconditionsolverClosing As Integer = 1
     Public Const specialconditionsolverRegulating As Integer = 2
@@ -991,85 +621,6 @@ Partial Module SolveMod
 
     Public Enum SpecialEnum
         StageSolving = 2
-    End Enum
-
-    Public Enum JunctionSpecial
-        XHE_On = 2
-    End Enum
-
-    Public Enum SPECIALTYPE
-        Normal = 0
-        BackPressure = 1
-        AdiabaticHX = 2
-    End Enum
-
-    Public Enum HeatExchModelEnum
-        FlowRateModeled = 1
-    End Enum
-
-    Public Enum PRVTypeEnum
-        Specified_Flow = 4
-    End Enum
-
-    Public Enum ReliefValveEnum
-        RelieveFromOutside = 3
-    End Enum
-
-    Public Const ValveTypeRelief As Integer = 1
-
-    Public Enum RELIEFVALVESTATE
-        Open = 0
-        Closed = 1
-    End Enum
-
-    Public Enum VALVESTATE
-        Open = 0
-        Closed = 1
-        Controlling = 2
-    End Enum
-
-    Public Enum VALVETYPE
-        Gate = 0
-        Butterfly = 1
-        ManualHandValve = 2
-        Relief = 3
-        ThreeWayValveBall = 4
-    End Enum
-
-    Public Enum VALVECODE
-        vcOpen = 0
-        vcClosing = 1
-        vcClosed = 2
-    End Enum
-
-    Public Enum cvcParams
-        PressureBased_PRV = 1
-        PressureBased_PSV = 2
-        PressureBased_FCV = 3
-        DischargeTempBased_FCV = 4
-    End Enum
-
-    Public Enum cvoverrideFunctionEnum
-        cvoverrideFunctionHighFlow = 1
-        cvoverrideFunctionHighOutletPressure = 2
-        cvoverrideFunctionLowInletPressure = 3
-    End Enum
-
-    Public Enum CVCalcTypeEnum
-        cvCalcTypeValue = 0
-        cvCalcTypeTable = 1
-    End Enum
-
-    Public Const valvetypePressureRegulating As Integer = cvcParams.PressureBased_PRV
-
-    Public Enum eReliefValveType
-        PRV = 1
-        BREAKPRV = 2
-    End Enum
-
-    Public Enum eValveEndStatus
-        VALVE_OPEN_END = 0
-        VALVE_CLOSED_END = -1
     End Enum
 
     Public Enum eLegType
@@ -1096,22 +647,8 @@ Partial Module SolveMod
         AFT_FLUID_DATABASE = 1
     End Enum
 
-    Public Enum eFluidType
-        AFT_FT_LIQUID = 2
-        AFT_FT_GAS = 3
-    End Enum
-
-    Public Enum eFluidIndependentVariableType
-        FLUID_DEPENDENT_ON_T = 0
-        FLUID_DEPENDENT_ON_T_AND_P = 1
-    End Enum
-
     Public Enum eGSModelStatusEnum
         UnknownConfiguration = 0
-    End Enum
-
-    Public Enum eJctOrificeTypeOptions
-        PressureCO = 1
     End Enum
 
     Public Enum eOptimizeMethod
@@ -1121,47 +658,6 @@ Partial Module SolveMod
     Public Enum eOptimizeStatus
         NONE = 0
         LAST_PHASE = 3
-    End Enum
-
-    Public Enum OptimizationUseEnum
-        OptimizationUseNone = 0
-        OptimizationUseOptimize = 1
-        OptimizationUseGSC = 2
-    End Enum
-
-    Public Enum optobjCostTypeEnum
-        optobjCostTypeMaterial = 1
-        optobjCostTypeInstallation = 2
-        optobjCostTypeMaintenance = 3
-        optobjCostTypeOperation = 4
-        optobjCostTypePipeWeight = 5
-        optobjCostTypePipeFluidWeight = 6
-        optobjCostTypeFlowVolume = 7
-        optobjCostTypeInnerSurface = 8
-    End Enum
-
-    Public Enum optlevelEnum
-        optlevelDiscrete = 4
-        optlevelDependentDesignCase = 5
-    End Enum
-
-    Public Enum OptimizeLevelEnum
-        OptimizeLevelNone = 0
-    End Enum
-
-    Public Enum OptimizeEnum
-        optLevelDiameters = 4
-    End Enum
-
-    Public Enum OutParamTypeEnum
-        paramOptPipeDiameter = 1
-        paramOptPipeArea = 2
-        paramOptPipeCost = 3
-        paramOptPipeContinuousDia = 4
-        paramOptPipeDuctWidth = 5
-        paramOptPipeDuctHeight = 6
-        paramOptPipeContinuousDuctWidth = 7
-        paramOptPipeContinuousDuctHeight = 8
     End Enum
 
     Public Enum eGeometry
@@ -1179,55 +675,14 @@ Partial Module SolveMod
         APS_ANS_SizingModeADS = 1
     End Enum
 
-    Public Enum OutputFormID
-        Pipe_OptimOutput = 7
-    End Enum
-
-    Public Enum costcalcmodeEnum
-        costcalcDoNotCalc = 0
-    End Enum
-
-    Public Enum enumHexDetailOutput
-        hexdetailoutNone = 0
-    End Enum
-
-    Public Enum enumMultiScenarioOutput
-        multiscenoutTable = 0
-        multiscenoutDotPlot = 1
-    End Enum
-
     Public Enum refdensityEnum
         Standard = 0
         UserSpecified = 1
     End Enum
 
-    Public Enum PumpCurveTypeEnum
-        Polynomial = 0
-        RawData = 1
-    End Enum
-
-    Public Enum PumpPowerTypeEnum
-        Calculate = 0
-        Specify = 1
-    End Enum
-
     Public Enum valveSourceEnum
         valveSourceHandbook = 0
         valveSourceEquivLength = 1
-    End Enum
-
-    Public Enum DBCategoryEnum
-        dbCategoryGeneral = 0
-        dbCategoryCEP = 1
-    End Enum
-
-    Public Enum scaletableEnum
-        scaletablePower = 1
-        scaletableCv = 2
-    End Enum
-
-    Public Enum globalmultEnum
-        globalmultNone = 0
     End Enum
 
     Public Enum editEnum
@@ -1280,14 +735,6 @@ Partial Module SolveMod
         HexHexType = 3
         ValveDifferentialPressureUsDs = 4
         JctReplaceThermalWithStd = 5
-    End Enum
-
-    ''' <summary>
-    ''' A junction's first and second pipe.
-    ''' </summary>
-    Public Enum JctEndNumEnum
-        j1 = 1
-        j2 = 2
     End Enum
 
     Public Enum TRANSIENT_FLAG
