@@ -194,12 +194,16 @@ Public Module GlobalMod
         fsJacketed = 1
     End Enum
 
+    ''' <summary>
+    ''' A pipe's HeatTransferModel: 0 adiabatic, 1 isothermal, 2 and 5 exchange with the ambient,
+    ''' 3 a given heat flux, 4 a given heat rate.
+    ''' </summary>
     Public Enum HeatTransferModelEnum
-        ISOTHERMAL_TEMP = 0
-        HEAT_FLUX = 1
-        HEAT_ADDITION = 2
-        AMBIENT_PIPE_HEAT = 3
-        BARE_SURFACE_HEAT = 4
+        ISOTHERMAL_TEMP = 1
+        AMBIENT_PIPE_HEAT = 2
+        HEAT_FLUX = 3
+        HEAT_ADDITION = 4
+        BARE_SURFACE_HEAT = 5
     End Enum
 
     ''' <summary>

@@ -91,15 +91,15 @@ Partial Module SOLVMOD2
                 ' Relief valve types not listed here return 0.
                 Select Case ReliefValveType(JctFlowIndex)
 
-                    Case ReliefValveType.PIPELINE_PUMP_TYPE
+                    Case ReliefEnum.PIPELINE_PUMP_TYPE
                         GetChokedJctStagPressureDrop = JctObj(JctFlowIndex).OutputPressureStag - P_Exit(JctFlowIndex)
                         Exit Function
 
-                    Case ReliefValveType.VENT_TO_ATMOSPHERE
+                    Case ReliefEnum.VENT_TO_ATMOSPHERE
                         GetChokedJctStagPressureDrop = PipeObj(PipeIndex).OutputPressureStag(PipeFlowIndex) - P_Exit(JctFlowIndex)
                         Exit Function
 
-                    Case ReliefValveType.CAPACITY_REGULATOR
+                    Case ReliefEnum.CAPACITY_REGULATOR
                         GetChokedJctStagPressureDrop = PipeObj(PipeIndex).OutputPressureStag(PipeFlowIndex) - PipeObj(JctPipeFlowIndex).OutputPressureStag(JctIndex)
                         Exit Function
 

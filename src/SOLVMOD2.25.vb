@@ -495,7 +495,7 @@ Partial Module SOLVMOD2
                     JctOut(1) = CurPipe
                     ' Only steady runs compute an efficiency here. The transient case leaves
                     ' PumpEff as it stands.
-                    Select Case MDI_Form.AnalysisType
+                    Select Case FORMMDI.AnalysisType
                         Case analysisTypeEnum.analysisTypeSteady
                             GetPumpSumOutputVars(ePumpSumType.pumpsumSingleJct, JctOut, PropVal, pumpsumOutputEnum.pumpsumPumpEff, "", 1, False, False, -1, False)
                             PumpEff = CSng(PropVal(1))
@@ -506,7 +506,7 @@ Partial Module SOLVMOD2
                     ' A warning is raised only when efficiency is above both 100% and the special
                     ' output threshold.
                     If ((PumpEff > 100) And (PumpEff > GetSpecialOutputFlags(eOutputVariable.PumpEff, True))) Then
-                        My.Forms.OutputForm.WarningLevel = eWarningLevel.Yellow
+                        FORMOutput.WarningLevel = eWarningLevel.Yellow
                         chTmp = "***" & LanguageObj.GetLangString(LangGroupEnum.langgroupGENERAL, "WARNING") & "*** " & LanguageObj.GetLangString(LangGroupEnum.langgroupPUMP_INFO, "Junction xxxx Compressor/Fan has an efficiency of yyyy", JctObj(CurPipe).NumberAndName(False, eTagLang.DisplayTag, True), FormattedNumber(PumpEff, PumpEff, PumpEff, COMPDATA.OutputData.Digits)) & "%." & " " & LanguageObj.GetLangString(LangGroupEnum.langgroupPUMP_INFO, "This is over 100%. This may be due to a density sufficiently greater than the basis of the power input data or an error in the power input data. This affects only the output values for efficiency and power.")
                         FORMOutput.LST_GeneralWarnings.Items.Add(chTmp)
                     End If

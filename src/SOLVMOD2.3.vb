@@ -199,10 +199,10 @@ Partial Module SOLVMOD2
             On Error GoTo ErrorHandler
         End If
         If ShowIterateFormMessages = True Then
-            IterateForm.LST_Message.Items.Add("Setting up input...")
+            FORMIterate.LST_Message.Items.Add("Setting up input...")
 
             'Scroll to the bottom
-            IterateForm.LST_Message.TopIndex = IterateForm.LST_Message.Items.Count - 1
+            FORMIterate.LST_Message.TopIndex = FORMIterate.LST_Message.Items.Count - 1
             ' Lets the message list repaint before the long setup starts.
             Application.DoEvents()
         End If

@@ -494,7 +494,7 @@ Partial Module SolveMod
                     If JctType = 0 Then
                         .Tag = FORMOutput.GridTagJct
                     Else
-                        .Tag = FORMOutput(JctType)
+                        .Tag = JunctionTypeText(JctType)
                     End If
 
                     .ColData(0) = 0 'So scroll bar will show.

@@ -51,7 +51,7 @@ Module SolveMod
                 End If
             End With
         Next j
-        If (GeneralDebugFlag = gendebugInterCancel) Then
+        If (GeneralDebugFlag = gendebugEnum.gendebugInterCancel) Then
             WriteDebugLineToFile("Leaving ClearModelStatus Error = " & Err.Description)
         End If
     End Sub

@@ -39,20 +39,13 @@ Partial Module SolveMod
 #Region "Relaxation"
 
     ''' <summary>
-    ''' Sets the flow and pressure relaxation: automatic relaxation (type 0) starts from full
-    ''' steps and is lowered by CheckFlowSolutionProgress; otherwise the user's values are used.
-    ''' Either way the record of the lowest flow changes starts again.
+    ''' Sets the flow and pressure relaxation to full steps (the model keeps no relaxation of its
+    ''' own; automatic relaxation, type 0, lowers the flow relaxation in CheckFlowSolutionProgress)
+    ''' and starts the record of the lowest flow changes again.
     ''' </summary>
     Public Sub SetRelaxationParams(ByVal ResetProgress As Boolean)
-        If SolutionData.RelaxationType = eRelaxationType.AUTO_RELAX Then
-            FlowRelax = 1.0!
-            PressureRelax = 1.0!
-        Else
-            FlowRelax = SolutionData.FlowRelaxation
-            PressureRelax = SolutionData.PressureRelaxation
-            If FlowRelax <= 0 Or FlowRelax > 1 Then FlowRelax = 1.0!
-            If PressureRelax <= 0 Or PressureRelax > 1 Then PressureRelax = 1.0!
-        End If
+        FlowRelax = 1.0!
+        PressureRelax = 1.0!
         LowestAbsFlowChange = 1.0E+30
         LowestRelFlowChange = 1.0E+30
         NumIterationsSinceFlowChangeLowered = 0
@@ -742,15 +735,332 @@ Partial Module SolveMod
         BeginNonRestartableValues = 100
     End Enum
 
-    ' Done states of legs and junctions in the leg walks (LegDoneStatus, JctDoneStatus).
-    Public Const judNotDone As Integer = 0
-    Public Const judDone As Integer = 1
-    Public Const judGreater As Integer = 2
 
     ''' <summary>
     ''' The column of JctConstant that holds a junction's loss factor.
     ''' </summary>
     Public Const LossConst As Integer = 1
+
+#End Region
+
+
+#Region "More solver constants"
+
+    ' Done states of legs and junctions in the leg walks (LegDoneStatus, JctDoneStatus).
+    Public Const judNotDone As Integer = 0
+    Public Const judDone As Integer = 1
+
+    ' Event comparison operators, as TestEvent numbers them.
+    Public Const judGreater As Integer = 0
+    Public Const judEqual As Integer = 2
+
+    ' Junction types an event may name.
+    Public Const judValve As Integer = 8
+    Public Const judControlValve As Integer = 9
+    Public Const judCheckValve As Integer = 10
+    Public Const judPump As Integer = 17
+    Public Const judReliefValve As Integer = 21
+
+    ' Event parameters (EventParameter of a junction's transient event).
+    Public Const eventTime As Integer = 0
+    Public Const eventTimeSinceLastEvent As Integer = 1
+    Public Const eventPipePressureStatic As Integer = 2
+    Public Const eventPipePressureStag As Integer = 3
+    Public Const eventPipeFlow As Integer = 4
+    Public Const eventPipeHeat As Integer = 5
+    Public Const eventJctPressureStatic As Integer = 6
+    Public Const eventJctPressureStag As Integer = 7
+    Public Const eventJctFlow As Integer = 8
+    Public Const eventJctHeat As Integer = 9
+    Public Const eventPumpSpeed As Integer = 10
+    Public Const eventCheckValveState As Integer = 11
+    Public Const eventReliefValveState As Integer = 12
+    Public Const eventControlValveState As Integer = 13
+    Public Const eventPipePressureDiffStatic As Integer = 14
+    Public Const eventPipePressureDiffStag As Integer = 15
+    Public Const eventJctPressureDiffStatic As Integer = 16
+    Public Const eventJctPressureDiffStag As Integer = 17
+    Public Const eventPipeLiquidHoldupFraction As Integer = 18
+    Public Const eventPipeVapeHoldupFraction As Integer = 19
+    Public Const eventJctLiquidPressureDiffStatic As Integer = 20
+    Public Const eventJctVaporPressureDiffStatic As Integer = 21
+    Public Const eventTankPressure As Integer = 22
+    Public Const eventValveDiff As Integer = 23
+    Public Const eventValveOpening As Integer = 24
+    Public Const eventValveClosure As Integer = 25
+
+    ' Component numbers of COMPDATA.NumberOfComponentTypes: the junction type numbers.
+    Public Const COMPNUM_SHUTOFFVLV As Integer = 8
+    Public Const COMPNUM_CTRLVLV As Integer = 9
+    Public Const COMPNUM_CHKVLV As Integer = 10
+    Public Const COMPNUM_HEATEXCH As Integer = 15
+    Public Const COMPNUM_PUMP As Integer = 17
+    Public Const COMPNUM_3WAYVLV As Integer = 18
+    Public Const COMPNUM_RELIEFVLV As Integer = 21
+
+    Public Enum CompType
+        Tank = 2
+        ComponentType_ShutoffVlv = 8
+        ControlValve = 9
+        RegValve = 9
+        ComponentType_CtrlVlv = 9
+        CheckValve = 10
+        ComponentType_ChkVlv = 10
+        Hex = 15
+        ComponentType_HeatExch = 15
+        Pump = 17
+        ComponentType_Pump = 17
+        ThreeWayControlValve = 18
+        ComponentType_3WayVlv = 18
+        ReliefValve = 21
+        ePRV = 21
+        ComponentType_ReliefVlv = 21
+    End Enum
+
+    Public Enum CompTypesEnum
+        ComponentType_Tank = 2
+        ComponentType_PressureKnown = 4
+        ComponentType_HexchOption = 15
+        ComponentType_Pump = 17
+        ComponentType_ReliefValve = 21
+    End Enum
+
+    Public Enum compTypeEnum
+        comptypeTANK = 2
+    End Enum
+
+    Public Enum CurrentComponentType
+        HeatExch = 15
+        Pump = 17
+    End Enum
+
+    ''' <summary>
+    ''' Pipe solution states of pipes whose temperature is known from a stagnant (no flow) region;
+    ''' their temperatures are shown as text.
+    ''' </summary>
+    Public Const PSS_Known_Temperature_Velocity_Density As Integer = 12
+    Public Const PSS_Known_Temperature_Diverging_Density As Integer = 13
+    Public Const PSS_Known_Temperature_Converging_Density As Integer = 14
+
+    ''' <summary>
+    ''' A pipe's inlet end, as its results are indexed.
+    ''' </summary>
+    Public Enum INCHARS
+        INCHARACTER = 1
+        OUTCHARACTER = 2
+    End Enum
+
+    ''' <summary>
+    ''' A junction's pipes: the first is upstream, the second downstream.
+    ''' </summary>
+    Public Enum PipeConnectEnum
+        Upstream = 1
+        Downstream = 2
+    End Enum
+
+    Public Enum PositionEnum
+        JuncFlows = 0
+        JuncFlows_Input = 1
+    End Enum
+
+    ''' <summary>
+    ''' Where an assigned flow junction sits (JFlowKnown.Position).
+    ''' </summary>
+    Public Enum FlowKnownPositionEnum
+        Entrance = 0
+        ExitBoundary = 1
+    End Enum
+
+    Public Enum eLossType
+        KLoss = 0
+        KvLoss = 1
+        LKValues = 2
+    End Enum
+
+    Public Enum alternateLossMethodEnum
+        alternateLossMethodNone = 0
+        alternateLossMethodEquivLength_English = 1
+        alternateLossMethodEquivLength_Metric = 2
+    End Enum
+
+    Public Enum PipeHeatTransferEnum
+        HeatTemperature = 0
+        HeatLoss = 1
+        HeatRateModeled = 2
+        HeatLossBurial = 3
+    End Enum
+
+    Public Enum PipeSpecialConditionSolverEnum
+        Open_Pipe = 0
+        Closed_Pipe = 1
+    End Enum
+
+    ''' <summary>
+    ''' The pump configuration's curve fit (CurveFitType): polynomial (quadratic) or cubic.
+    ''' </summary>
+    Public Enum HeadFlowType
+        Quadratic = 0
+        Cubic = 1
+    End Enum
+
+    Public Const specialconditionNone As Integer = 0
+    ''' <summary>Stagnation of a known pressure: the pressure given is the stagnation one.</summary>
+    Public Const StagnatePressure As Integer = 1
+    ' Property models of non-settling slurries (off).
+    Public Const VariablePropertiesNSL As Integer = 2
+    Public Const VariablePropertiesNSLandTime As Integer = 3
+
+    ''' <summary>The tags handed out to pipes and junctions; deleted tags are forgotten.</summary>
+    Public Class CTagRegister
+        Public Sub CleanUpDeletedTags(ByVal KeepDeleted As Boolean)
+        End Sub
+    End Class
+    Public JctTagRegister As New CTagRegister
+    Public PipeTagRegister As New CTagRegister
+
+#End Region
+
+#Region "More solver routines"
+
+    ''' <summary>
+    ''' The junctions' energy balance: their enthalpies from the pipes flowing in (when heat
+    ''' transfer is modeled).
+    ''' </summary>
+    Public Sub CalcPipeJctEnergy(ByVal FromArchive As Boolean, Optional ByVal SkipIfIsothermal As Boolean = True)
+        If OUTPUT.IsHeatTransferModeled() Then SOLVMOD2.CalcJctEnthalpies(SkipIfIsothermal)
+    End Sub
+
+    ''' <summary>
+    ''' The separator character of a debug output file.
+    ''' </summary>
+    Public Function GetSepTypeCharacter(ByVal SepType As sepTypeEnum) As String
+        Select Case SepType
+            Case sepTypeEnum.SepTypeComma : Return ","
+            Case sepTypeEnum.sepTypeTab : Return vbTab
+            Case sepTypeEnum.septypeCRLF : Return vbCrLf
+            Case Else : Return " "
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' A number's text without trailing decimal zeros ("2.500" gives "2.5", "3.00" gives "3").
+    ''' </summary>
+    Public Function RemoveDecimalZeroes(ByVal Text As String) As String
+        Dim Sep As String = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
+        If Not Text.Contains(Sep) OrElse Text.ToUpper.Contains("E") Then Return Text
+        Text = Text.TrimEnd("0"c)
+        If Text.EndsWith(Sep) Then Text = Text.Substring(0, Text.Length - Sep.Length)
+        Return Text
+    End Function
+
+    ''' <summary>
+    ''' The largest value of Values(Index) over the time steps (MaxFlag) or the smallest
+    ''' (MinFlag) of the output arrays held here, for the design alert text; the solver keeps
+    ''' only the current step, so that value is the one in Values.
+    ''' </summary>
+    Public Sub FindMaxMinLimitInArrayD(ByRef Values() As Double, ByVal Index As Integer, ByVal FirstStep As Integer, ByVal Which As MaxMinEnum, ByRef Result As Double, ByRef TimeIndex As Integer, ByVal Units As Object, ByRef ResultText As String, ByVal Convert As Boolean, ByVal Limit As Object)
+        Result = Values(Index)
+        TimeIndex = FirstStep
+        ResultText = ToSTR(Result)
+    End Sub
+
+    ''' <summary>
+    ''' The smallest positive root of the polynomial sum Coef(i) x^i, i = 0..NumCoef-1 (the flow
+    ''' at which a pump curve's head reaches zero), or 0 when there is none.
+    ''' </summary>
+    Public Function FindPumpCurveZero(ByRef Coef() As Single, ByVal NumCoef As Integer) As Single
+        Dim Poly = Function(x As Double) As Double
+                       Dim Sum As Double = 0
+                       For i As Integer = NumCoef - 1 To 0 Step -1
+                           Sum = Sum * x + Coef(i)
+                       Next
+                       Return Sum
+                   End Function
+        Dim Lo As Double = 0, Hi As Double, Step1 As Double = 0.001
+        Dim FLo As Double = Poly(0)
+        ' Step out geometrically until the sign changes, then bisect.
+        Hi = Step1
+        Do While Hi < 1.0E+9
+            If Math.Sign(Poly(Hi)) <> Math.Sign(FLo) Then Exit Do
+            Lo = Hi
+            Hi = Hi * 2
+        Loop
+        If Hi >= 1.0E+9 Then Return 0
+        For k As Integer = 1 To 200
+            Dim Mid As Double = (Lo + Hi) / 2
+            If Math.Sign(Poly(Mid)) = Math.Sign(FLo) Then Lo = Mid Else Hi = Mid
+        Next
+        Return CSng((Lo + Hi) / 2)
+    End Function
+
+    ''' <summary>
+    ''' True when pipes of the scenario have additional losses; the program keeps none (the loss
+    ''' items come with a later issue).
+    ''' </summary>
+    Public Function AddnlLossExist(ByVal ScenarioIndex As Integer) As Boolean
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' The Hedstrom number of a Bingham plastic; the program's fluids are Newtonian, so it is not
+    ''' applicable.
+    ''' </summary>
+    Public Function HedstromNumber(ByVal PipeIndex As Integer) As Double
+        Return GetSpecialOutputFlags(SPECIALFLAG_TEXT, False)
+    End Function
+
+    ''' <summary>
+    ''' The names of the roughness kinds given by the pipe material data (5 and 6).
+    ''' </summary>
+    Public Function GetRoughText(ByVal RoughnessType As Integer) As String
+        Select Case RoughnessType
+            Case 5 : Return "Material"
+            Case 6 : Return "Material (worst case)"
+            Case Else : Return ""
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' The name of a pipe's cross-section.
+    ''' </summary>
+    Public Function GeometryText(ByVal Geometry As Integer) As String
+        Select Case Geometry
+            Case eGeometry.eCylinder : Return "Cylindrical Pipe"
+            Case eGeometry.eDuctRectangle : Return "Rectangular Duct"
+            Case eGeometry.eNonCylinderRectangle : Return "Non-Circular"
+            Case Else : Return ""
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' The pipes of a junction ("P1, P2, P3"); Other is not used.
+    ''' </summary>
+    Public Function ConnectPipeText(ByVal JctIndex As Integer, ByRef Other As Integer) As String
+        Dim Text As String = ""
+        With JctObj(JctIndex)
+            For n As Integer = 1 To .NumberOfPipes
+                If .PipeIndex(n) > 0 Then
+                    If Len(Text) > 0 Then Text &= ", "
+                    Text &= "P" & ToSTR(PipeObj(.PipeIndex(n)).Number)
+                End If
+            Next
+        End With
+        Return Text
+    End Function
+
+    ''' <summary>
+    ''' The compressor/fan summary table is not filled by this edition; the junction table shows
+    ''' each compressor's results.
+    ''' </summary>
+    Public Sub DispGenPumpData(ByVal SetupOutput As Boolean, ByVal TimeStep As Integer)
+    End Sub
+
+    ''' <summary>
+    ''' The junction loss table is not filled by this edition; its tab is removed.
+    ''' </summary>
+    Public Sub PrintJunctionLossToGrid(ByVal SetupOutput As Boolean, ByVal TimeStep As Integer)
+        If SetupOutput Then CommonControls.RemoveTabFromTabStrip(FORMOutput.TAB_JunctionOutput, "Junction_Loss_Table")
+    End Sub
 
 #End Region
 
