@@ -165,6 +165,9 @@ Partial Module SolveMod
         MULTIFLUID_ERROR = -39
         GSC_SETUP_ERROR = -40
         FORCE_SET_ERROR = -41
+        ' Thresholds, not codes: every code at or below them is a property error or a fatal error.
+        PROPERTY_ERROR = -48
+        FATAL_SOLVER_ERROR = -49
         '   Fatal errors
         STMCALC_ERROR = -50
         TRANSIENT_ITERATION_ERROR = -51
