@@ -968,7 +968,7 @@ Partial Module SolveMod
     ''' The smallest positive root of the polynomial sum Coef(i) x^i, i = 0..NumCoef-1 (the flow
     ''' at which a pump curve's head reaches zero), or 0 when there is none.
     ''' </summary>
-    Public Function FindPumpCurveZero(ByRef Coef() As Single, ByVal NumCoef As Integer) As Single
+    Public Function FindPumpCurveZero(ByVal Coef() As Single, ByVal NumCoef As Integer) As Single
         Dim Poly = Function(x As Double) As Double
                        Dim Sum As Double = 0
                        For i As Integer = NumCoef - 1 To 0 Step -1
