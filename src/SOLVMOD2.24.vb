@@ -22,7 +22,7 @@ Partial Module SOLVMOD2
         bool_Renamed = False
 
         For i = 1 To MaxJctIndex
-            If JctObj(i).JctType = GlobalMod.JctTypeEnum.special_jun Then
+            If JctObj(i).JctType = JUNCTION.JctTypeEnum.special_jun Then
                 With JctObj(i)
                     Pipe = .Pipeindex(GlobalMod.ValveLegEnum.upstreamPipe)
                     If (.JValve.SpecialLossType And (.JValve.LossType = ValveLossTypeEnum.special)) <> 0 Then

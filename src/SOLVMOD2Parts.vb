@@ -219,7 +219,7 @@ Partial Module SOLVMOD2
     End Enum
 
     Public Enum ePSMMethodType
-        Static = 1
+        [Static] = 1
         Mixing = 2
     End Enum
 
@@ -335,6 +335,11 @@ Partial Module SOLVMOD2
         scsBackFlowPreventerShowsAsClosed = 5
     End Enum
 
+    ''' <summary>What GetPumpSumOutputVars' first argument asks for: one junction's row.</summary>
+    Public Enum ePumpSumType
+        pumpsumSingleJct = 1
+    End Enum
+
     Public Enum e_InterpolationType
         LinearInterpolation = 0
     End Enum
@@ -409,22 +414,22 @@ Partial Module SOLVMOD2
         For k = 0 To NumSegs
             With SolveMod.InternalPipeResults(PipeIndex, k)
                 Select Case ParamNum
-                    Case 1 : v = .X * UNITS.Convert_From_Feet(Units)
-                    Case 2 : v = UNITS.ConvertTemperature(.T, "", Units)
-                    Case 3 : v = UNITS.ConvertTemperature(.T_o, "", Units)
-                    Case 4 : v = UNITS.ConvertPressure(.p, "", Units, -1)
-                    Case 5 : v = UNITS.ConvertPressure(.Po, "", Units, -1)
+                    Case 1 : v = .X * CodeBase.UNITS.Convert_From_Feet(Units)
+                    Case 2 : v = CodeBase.UNITS.ConvertTemperature(.T, "", Units)
+                    Case 3 : v = CodeBase.UNITS.ConvertTemperature(.T_o, "", Units)
+                    Case 4 : v = CodeBase.UNITS.ConvertPressure(.p, "", Units, -1)
+                    Case 5 : v = CodeBase.UNITS.ConvertPressure(.Po, "", Units, -1)
                     Case 6 : v = .rho
                     Case 7 : v = .Rho_o
                     Case 8 : v = .M
-                    Case 9 : v = .V * UNITS.Convert_From_FPS(Units)
+                    Case 9 : v = .V * CodeBase.UNITS.Convert_From_FPS(Units)
                     Case 10 : v = .H
                     Case 11 : v = .Ho
                     Case 12 : v = .ReNum
                     Case 13 : v = .Q
                     Case 14 : v = .Z
                     Case 15 : v = .GAMMA
-                    Case 16 : v = .A * UNITS.Convert_From_FPS(Units)
+                    Case 16 : v = .A * CodeBase.UNITS.Convert_From_FPS(Units)
                     Case 17 : v = .F
                     Case 18 : v = .U_Total
                     Case 19 : v = .HT_coeff
@@ -435,7 +440,7 @@ Partial Module SOLVMOD2
                     Case 24 : v = .kt
                     Case 25 : v = .mu
                     Case 26 : v = .cp
-                    Case 27 : v = UNITS.ConvertTemperature(.wallTemp, "", Units)
+                    Case 27 : v = CodeBase.UNITS.ConvertTemperature(.wallTemp, "", Units)
                     Case Else : v = 0
                 End Select
             End With
