@@ -56,30 +56,23 @@ Partial Module SolveMod
 #Region "Connections, legs and equations"
 
     ''' <summary>
-    ''' Turns the pipe numbers each junction lists (JctObj.PipeNumber, signed: + the pipe leaves
-    ''' the junction, - it enters) into indexes: the junction's PipeIndexSigned and each pipe's
-    ''' UpstreamJctIndex and DownstreamJctIndex. Index 0 does every object of ObjType.
+    ''' Sets each pipe's UpstreamJctIndex and DownstreamJctIndex from the pipes its junctions list
+    ''' (JctObj.PipeIndexSigned: + the pipe leaves the junction, - it enters it). Index 0 does
+    ''' every pipe; junctions keep their lists as they are.
     ''' </summary>
     Public Sub SetSolverObjConnectionIndexes(ByVal ObjType As COMPDATA.objtypesEnum, ByVal Index As Integer)
-        Dim J As Integer, N As Integer, PipeNum As Integer, PipeIndex As Integer
-        Dim DoPipes As Boolean = (ObjType <> COMPDATA.objtypesEnum.objtypeJct)
-        Dim DoJcts As Boolean = (ObjType <> COMPDATA.objtypesEnum.objtypePipe)
-
-        If DoPipes Then
-            For PipeIndex = If(Index > 0, Index, 1) To If(Index > 0, Index, MaxPipeIndex)
-                PipeObj(PipeIndex).UpstreamJctIndex = 0
-                PipeObj(PipeIndex).DownstreamJctIndex = 0
-            Next
-        End If
+        Dim J As Integer, N As Integer, Signed As Integer, PipeIndex As Integer
+        If ObjType = COMPDATA.objtypesEnum.objtypeJct Then Exit Sub
+        For PipeIndex = If(Index > 0, Index, 1) To If(Index > 0, Index, MaxPipeIndex)
+            PipeObj(PipeIndex).UpstreamJctIndex = 0
+            PipeObj(PipeIndex).DownstreamJctIndex = 0
+        Next
         For J = 1 To MaxJctIndex
             For N = 1 To JctObj(J).NumberOfPipes
-                PipeNum = JctObj(J).PipeNumber(N)
-                PipeIndex = WORKMOD.PipeIndexFromTag(Math.Abs(PipeNum))
-                If DoJcts And (Index = 0 Or Index = J) Then
-                    JctObj(J).PipeIndexSigned(N) = Math.Sign(PipeNum) * PipeIndex
-                End If
-                If DoPipes And PipeIndex > 0 And (Index = 0 Or Index = PipeIndex) Then
-                    If PipeNum > 0 Then
+                Signed = JctObj(J).PipeIndexSigned(N)
+                PipeIndex = Math.Abs(Signed)
+                If PipeIndex > 0 And PipeIndex <= MaxPipeIndex And (Index = 0 Or Index = PipeIndex) Then
+                    If Signed > 0 Then
                         PipeObj(PipeIndex).UpstreamJctIndex = J
                     Else
                         PipeObj(PipeIndex).DownstreamJctIndex = J
@@ -92,8 +85,10 @@ Partial Module SolveMod
     ''' <summary>
     ''' Builds SolverLegObj: legs start at every junction that ends legs, then at any pipe left
     ''' (loops through plain two-pipe junctions), open pipes before closed ones; CreateLegsRecursive
-    ''' follows each leg and its branches. Then every pipe learns its leg (PipeInWhichLeg) and every
-    ''' leg end junction its legs (LegsAtJctSigned: + the leg ends there, - it starts there).
+    ''' follows each leg and its branches. Then every pipe learns its leg (PipeInWhichLeg), every
+    ''' junction inside a leg that leg (JctInWhichLeg), and every leg end junction its legs
+    ''' (LegsAtJctSigned: + the leg ends there, - it starts there, as FVector and the Jacobian read
+    ''' them) and how many of them are open (NumOpenLegsAtJct).
     ''' </summary>
     Public Sub SetupSolverLegObjects(ByRef IncludeClosed As Boolean)
         Dim PipeDone() As Boolean
@@ -127,6 +122,7 @@ Partial Module SolveMod
 
         For J = 1 To MaxJctIndex
             JctObj(J).NumLegsAtJct = 0
+            JctObj(J).NumOpenLegsAtJct = 0
             JctObj(J).JctInWhichLeg = 0
         Next J
         For LegIndex = 1 To NumSolverLegObjs
@@ -150,6 +146,7 @@ Partial Module SolveMod
         With JctObj(JctIndex)
             .NumLegsAtJct = .NumLegsAtJct + 1
             .LegsAtJctSigned(.NumLegsAtJct) = SignedLegIndex
+            If SolverLegObj(Math.Abs(SignedLegIndex)).LegType <> CLegObject.legtypeEnum.legtypeClosed Then .NumOpenLegsAtJct = .NumOpenLegsAtJct + 1
         End With
     End Sub
 
