@@ -21,7 +21,7 @@ Partial Module SolveMod
         Dim DeltaP As Double
 		Dim PipeI As Integer
         Dim EndI As Integer
-        Dim ConvFactor As Single
+        Dim ConvFactor As Double
         Dim TransValue As Double
 		Dim TransValueJct As Double
 		Dim TempEnd As Double
