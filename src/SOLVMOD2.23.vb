@@ -91,15 +91,15 @@ Partial Module SOLVMOD2
                 ' Relief valve types not listed here return 0.
                 Select Case ReliefValveType(JctFlowIndex)
 
-                    Case ReliefEnum.PIPELINE_PUMP_TYPE
+                    Case ReliefValveTypeEnum.PIPELINE_PUMP_TYPE
                         GetChokedJctStagPressureDrop = JctObj(JctFlowIndex).OutputPressureStag - P_Exit(JctFlowIndex)
                         Exit Function
 
-                    Case ReliefEnum.VENT_TO_ATMOSPHERE
+                    Case ReliefValveTypeEnum.VENT_TO_ATMOSPHERE
                         GetChokedJctStagPressureDrop = PipeObj(PipeIndex).OutputPressureStag(PipeFlowIndex) - P_Exit(JctFlowIndex)
                         Exit Function
 
-                    Case ReliefEnum.CAPACITY_REGULATOR
+                    Case ReliefValveTypeEnum.CAPACITY_REGULATOR
                         GetChokedJctStagPressureDrop = PipeObj(PipeIndex).OutputPressureStag(PipeFlowIndex) - PipeObj(JctPipeFlowIndex).OutputPressureStag(JctIndex)
                         Exit Function
 

@@ -55,29 +55,12 @@ Partial Module SOLVMOD2
     Public Const DATABASE_ACCESS As Integer = 3
     Public Const FPROP_DATABASE_SOURCE As Integer = 5
 
-    Public Enum DatabaseEnum
-        USE_AFT_STANDARD = 1
-        ArrowInternal = 1
-        Chempak = 2
-        USE_USER_DEFINED = 3
-        XSTEAM = 4
-        USE_COST180 = 5
-    End Enum
-
     ''' <summary>The errors from FATAL_SOLVER_ERROR (-50) down stop the solver.</summary>
     Public Const CODE_BASE_ERROR As Integer = -50
 
     ' Spray and relief junction loss kinds and curve fits.
     Public Const SETPOINT_FLOW_TYPE As Integer = 1
     Public Const POLYNOMIAL_CURVE_FIT_TYPE As Integer = 0
-    Public Const RAW_DATA_CURVE_FIT_TYPE As Integer = 1
-    Public Const SPRAY_STEP_FUNCTION As Integer = 2
-    Public Const RELIEFVALVE_CONSTANT As Integer = 1
-    Public Const RELIEFVALVE_FUNCTION_ARROW As Integer = 7
-    Public Const REACTOR_POP_OFF_RELIEF_VALVE_JCT_TYPE As Integer = 21
-    Public Const POP_OFF_VALVE As Integer = 3
-    ''' <summary>NetFlowIntoJunction's flow type of open junctions.</summary>
-    Public Const OPEN_JUNCTION_STATUS As Integer = 1
     ''' <summary>Start index of the raw data sets' log-x interpolation.</summary>
     Public Const XLOG_LIN_INTERPOLATION_METHOD As Integer = 2
     ' Heat transfer models beyond GlobalMod.HeatTransferModelEnum.
@@ -91,24 +74,9 @@ Partial Module SOLVMOD2
     ''' <summary>The equation of state parameter (Z) of the axial point results.</summary>
     Public Const EOS_ID As Integer = 14
 
-    ''' <summary>
-    ''' Relief valve kinds, as ReliefValveType returns them (JReliefValve.ValveType).
-    ''' </summary>
-    Public Enum ReliefEnum
-        PIPELINE_PUMP_TYPE = 1
-        TO_ATM = 2
-        VENT_TO_ATMOSPHERE = 2
-        CAPACITY_REGULATOR = 3
-    End Enum
-
     Public Enum EndType
         StartPoint = 1
         EndPoint = 2
-    End Enum
-
-    Public Enum JunctionLocationType
-        Input = 1
-        Output = 2
     End Enum
 
     Public Enum LegParams
@@ -138,11 +106,6 @@ Partial Module SOLVMOD2
         OutFlow = CLegObject.leggroupEnum.leggroupOutflow
     End Enum
 
-    Public Enum JuncStatusEnum
-        JuncStatusOK = 0
-        JuncStatusNoSolution = 1
-    End Enum
-
     ''' <summary>
     ''' JPump.ThermalEffType: how a compressor's heat is judged.
     ''' </summary>
@@ -152,51 +115,28 @@ Partial Module SOLVMOD2
         Diabatic = 2
     End Enum
 
-    ''' <summary>Whether a control pressure is static (0) or stagnation (1).</summary>
+    ' Whether a known pressure is a stagnation pressure: the junctions keep it as a Boolean
+    ' (JPresKnown.Stagnation, JPump.ControlPressureStagnation), True (-1) for stagnation.
     Public Enum TotalControl
         StaticControl = 0
-        StagnationControl = 1
+        StagnationControl = -1
     End Enum
 
     Public Enum Stagnation
         Static_Known = 0
-        Stagnation_Known = 1
+        Stagnation_Known = -1
     End Enum
 
     Public Const End_Known As Integer = Stagnation.Stagnation_Known
 
-    Public Enum ControlEnum
-        ControlPRESSURE = 0
-        ControlFLOW = 1
-    End Enum
-
-    Public Enum PumpType
-        PumpCurvePump = 0
-        ConstantFlowPump = 1
-        ElectricDriveCompressor = 3
-    End Enum
-
-    Public Enum PumpControlTypeEnum
-        ControlTypePressure = 0
-        ControlTypeFlowrate = 1
-    End Enum
-
-    Public Enum PumpPressureTypes
-        HEAD = 0
-        PRESSURE = 1
-    End Enum
-
-    Public Enum CurveFitTypes
-        POLYNOMIAL = 0
-        RAW_DATA = 1
-    End Enum
-
-    Public Enum ComponentClassEnum
-        CompNamePump = 17
-    End Enum
-
-    Public Enum eCompFanType
-        comptypePumpCurves = 0
+    ''' <summary>
+    ''' Relief valve kinds, as ReliefValveType returns them (JReliefValve.ValveType): 1 in line,
+    ''' 2 venting to the atmosphere, 3 to a closed system.
+    ''' </summary>
+    Public Enum ReliefValveTypeEnum
+        PIPELINE_PUMP_TYPE = 1
+        VENT_TO_ATMOSPHERE = 2
+        CAPACITY_REGULATOR = 3
     End Enum
 
     Public Enum eSolutionStatus
@@ -205,12 +145,6 @@ Partial Module SOLVMOD2
 
     Public Enum eTagLang
         DisplayTag = 1
-    End Enum
-
-    ''' <summary>FORMOutput.WarningLevel colours.</summary>
-    Public Enum eWarningLevel
-        Yellow = 2
-        Red = 3
     End Enum
 
     Public Enum eOutputVariable
@@ -233,11 +167,6 @@ Partial Module SOLVMOD2
         METHOD_2 = 2
     End Enum
 
-    Public Enum GammaSourceEnum
-        CalculatedGamma = 0
-        FixedGamma = 1
-    End Enum
-
     Public Enum FractionUnitsEnum
         MASS_FRACTIONS = 0
         MOLE_FRACTIONS = 1
@@ -256,20 +185,6 @@ Partial Module SOLVMOD2
     Public Enum AutoDetectEntryEnum
         AUTO_ENTRY_NEW = 0
         AUTO_ENTRY_SAVED = 1
-    End Enum
-
-    Public Enum CvKvParams
-        CV_TYPE = 0
-        KV_TYPE = 7
-    End Enum
-
-    Public Enum SprayParams
-        TYPE_NOZZLE = 0
-        TYPE_SPARGER = 1
-    End Enum
-
-    Public Enum JunctionSpecialConditionParams
-        SPECIAL_SOLVER_SET = 3
     End Enum
 
     ''' <summary>
@@ -308,12 +223,6 @@ Partial Module SOLVMOD2
         CheckFlapClosed = 6
     End Enum
 
-    Public Enum e_ValveType
-        vtypeRelief = 1
-        vtypePressureRelief = 2
-        vtypeCheck = 10
-    End Enum
-
     Public Enum e_iPipeEnd
         UpStream = 1
         PipeLeg = 1
@@ -347,31 +256,6 @@ Partial Module SOLVMOD2
 #End Region
 
 #Region "Routines of SOLVMOD2"
-
-    ''' <summary>
-    ''' True when New differs from Old by more than the relative Tolerance (absolute near zero).
-    ''' </summary>
-    Public Function ChangedAlotDouble(ByVal NewValue As Double, ByVal OldValue As Double, ByVal Tolerance As Double) As Boolean
-        If OldValue = 0 Then Return Math.Abs(NewValue) > Tolerance
-        Return Math.Abs((NewValue - OldValue) / OldValue) > Tolerance
-    End Function
-
-    ''' <summary>
-    ''' Value with Digits significant digits; Style 1 uses scientific notation.
-    ''' </summary>
-    Public Function FormatNum(ByVal Value As Double, ByVal Digits As Integer, ByVal Style As Integer) As String
-        If Style = 1 Then Return Value.ToString("E" & CStr(Math.Max(Digits - 1, 0)))
-        Return Value.ToString("G" & CStr(Digits))
-    End Function
-
-    ''' <summary>
-    ''' Reports an error caught in a routine: logged, and shown unless running in batch.
-    ''' </summary>
-    Public Sub HandleError(ByVal ShowMessage As Boolean, ByVal RoutineName As String, ByVal ErrNumber As Integer, ByVal ErrDescription As String, ByVal ErrSource As String)
-        Dim Text As String = "Error " & CStr(ErrNumber) & " in " & RoutineName & ": " & ErrDescription
-        Debug.WriteLine(Text & " (" & ErrSource & ")")
-        If ShowMessage And Not BatchMode Then MsgBox(Text, MsgBoxStyle.Exclamation, AFTAppName)
-    End Sub
 
     ''' <summary>
     ''' The line y = A x + B through (X1, Y1) and (X2, Y2); a vertical line gives A = 0, B = Y1.

@@ -670,11 +670,6 @@ Partial Module SolveMod
         UserSpecified = 1
     End Enum
 
-    Public Enum valveSourceEnum
-        valveSourceHandbook = 0
-        valveSourceEquivLength = 1
-    End Enum
-
     Public Enum editEnum
         EditNone = 0
     End Enum
