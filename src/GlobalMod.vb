@@ -383,7 +383,7 @@ Public Module GlobalMod
     Public GSCManager As New CGSCManager
 
     ''' <summary>
-    ''' The junction index of the N-th junction (from 1) of a junction type, or 0.
+    ''' The N-th junction (from 1) of a junction type in index order, or Nothing.
     ''' </summary>
     Private Function NthJctOfType(ByVal JctType As Integer, ByVal N As Integer) As CJctCommon
         Dim Count As Integer
