@@ -21,7 +21,6 @@ Public Class AFTGrid
     Public Sub InitAFTGrid(ByVal FormName As String, ByVal ReadOnlyGrid As Boolean)
         Me.FormName = FormName
         If Rows < 1 Then Rows = 1
-        FixedRows = 1
         If Not ReadOnlyGrid Then Editable = C1.Win.C1FlexGrid.Classic.EditableSettings.flexEDKbdMouse
         TopBorders.Clear()
     End Sub

@@ -20,7 +20,7 @@ Public Class AFTListBox
         EndUpdate()
     End Sub
 
-    Public Sub AFTListAdd(ByVal Name As String, ByVal Value As Integer)
+    Public Sub AFTListAdd(ByVal Name As String, Optional ByVal Value As Integer = -1)
         Items.Add(New AFTListItem(Name, Value))
     End Sub
 

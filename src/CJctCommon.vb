@@ -105,6 +105,22 @@ Public Class CJctCommon
     Public InitialCost As Double
     Public SolverCost As Double
     Public SpecialCondition As Integer
+    ''' <summary>The special condition during a transient time step (transient runs are off here).</summary>
+    Public SpecialConditionForTimeStep As Integer
+    ''' <summary>The times of the junction's transient event messages.</summary>
+    Public TransientMessageTime(0) As Single
+
+    ''' <summary>This junction's index in JctObj.</summary>
+    Public ReadOnly Property JctIndex() As Integer
+        Get
+            Return Array.IndexOf(JctObj, Me)
+        End Get
+    End Property
+
+    ''' <summary>Clears the concentrations of the NumFluids pure fluids for a new run.</summary>
+    Public Sub InitializeConcentrations(ByVal NumFluids As Integer)
+        ReDim mvarOutputConc(NumFluids)
+    End Sub
     Public DesignFactorInput As Double = 1.0#
     Public SystemCurveIsFixedFlow As Boolean
 

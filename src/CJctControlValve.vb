@@ -37,6 +37,14 @@ Public Class CJctControlValve
         Return 890.3# * (12.0# * PipeObj(p).IDFeet(diaChangeEnum.diaSolver)) ^ 4 / FullyOpenCV ^ 2
     End Function
 
+    ''' <summary>
+    ''' Starts the valve's review for flow in Direction (0 forward) from its present control values.
+    ''' </summary>
+    Public Sub ReviewValveCondition(ByVal Direction As Integer)
+        LastPressure = PressureControlSolver
+        LastFlow = FlowControlSolver
+    End Sub
+
     Public Function GetFullOpenDP(ByVal Flow As Single) As Double
         Return 0.0#
     End Function

@@ -48,6 +48,29 @@ Public Class CJctPump
         Return PumpConfig(Index)
     End Function
 
+    ''' <summary>The index in JctObj of the junction this compressor/fan belongs to.</summary>
+    Public ReadOnly Property ParentJctIndex() As Integer
+        Get
+            For J As Integer = 1 To UBound(JctObj)
+                If JctObj(J) IsNot Nothing AndAlso JctObj(J).JPump Is Me Then Return J
+            Next
+            Return 0
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Starts the solver's values from the steady speed; ForceUpdate also clears the operating point
+    ''' found by an earlier run.
+    ''' </summary>
+    Public Sub InitializeSolverVariables(ByVal ForceUpdate As Boolean)
+        Speed = SpeedSolver
+        If ForceUpdate Then
+            PumpFlowSolver = 0
+            PressureRiseSolver = 0
+            HeadRiseSolver = 0
+        End If
+    End Sub
+
     Public Function NumConfigs() As Integer
         Return UBound(PumpConfig)
     End Function

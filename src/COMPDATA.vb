@@ -216,7 +216,8 @@ Public Module COMPDATA
     Public Class CSystemData
         Public DatabaseSource As Integer = DatabaseSourceEnum.PhysPropDB
         Public NumberOfProjectFluids As Integer = 1
-        Public ProjectFluid() As CFluid
+        ' ProjectFluid(1 to NumberOfProjectFluids); entry 0 is unused.
+        Public ProjectFluid As New List(Of CFluid)
         Public Gravity As Double = 1
         Public AccelerationSource As Integer
         Public GammaSource As Integer = GammaSourceEnum.CalculatedGamma
@@ -247,9 +248,10 @@ Public Module COMPDATA
         Public STPTemperature As Double = 60
         Public STPTemperatureUnits As String = "deg. F"
 
+        ''' <summary>A new model's fluid is the program's standard air.</summary>
         Public Sub New()
-            ReDim ProjectFluid(1)
-            ProjectFluid(1) = New CFluid
+            ProjectFluid.Add(Nothing)
+            ProjectFluid.Add(If(FLUID.LoadStandardFluid("Air"), New CFluid))
         End Sub
     End Class
 
@@ -553,6 +555,7 @@ Public Module COMPDATA
     Public ScenarioMgr As New CScenarioManager
     Public DesignAlertMgr As New CDesignAlertManager
     Public RawDataManager As New CRawDataManager
+    Public AddLossMgr As New CAddLossManager
     Public UniquePipeSet As CUniquePipeManager
     Public PipeCostDatabase As New CCostDatabase
     Public DatabaseObj() As CDatabaseObject = {New CDatabaseObject}

@@ -577,6 +577,24 @@ Public Class CPipe
 
 #Region "Solver data and results"
     ''' <summary>Concentration of pure fluid Index in the pipe.</summary>
+    ''' <summary>Clears the concentrations of the NumFluids pure fluids for a new run.</summary>
+    Public Sub InitializeConcentrations(ByVal NumFluids As Integer)
+        ReDim mvarOutputConc(NumFluids)
+    End Sub
+
+    ''' <summary>
+    ''' The length of pipe whose friction equals the pipe's added losses (K D / fT), with fT the
+    ''' fully turbulent friction factor of its roughness.
+    ''' </summary>
+    Public ReadOnly Property PipeTotalEquivLengthFeet() As Double
+        Get
+            Dim D As Double = IDFeet(diaChangeEnum.diaSolver)
+            If D <= 0 Then Return 0
+            Dim fT As Double = 0.25 / Math.Log10(Math.Max(eps, 0.000005 * D) / (3.7 * D)) ^ 2
+            Return AddLossK() * D / fT
+        End Get
+    End Property
+
     Public Property OutputConc(ByVal Index As Integer) As Double
         Get
             If Index > UBound(mvarOutputConc) Then Return 0

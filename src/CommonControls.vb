@@ -19,11 +19,11 @@ Public Module CommonControls
 
     ''' <summary>
     ''' Aligns the cells of column Col, and with FixedRows above 0 also its fixed (header) cells.
-    ''' The alignments are C1 TextAlignEnum values.
+    ''' The alignments are C1 TextAlignEnum values; without FixedAlignment the header takes Alignment.
     ''' </summary>
-    Public Sub SetGridColAlignment(ByVal Grid As Object, ByVal Alignment As Object, ByVal Col As Integer, ByVal FixedRows As Integer, ByVal FixedAlignment As Object)
+    Public Sub SetGridColAlignment(ByVal Grid As Object, ByVal Alignment As Object, ByVal Col As Integer, ByVal FixedRows As Integer, Optional ByVal FixedAlignment As Object = Nothing)
         Grid.ColAlignment(Col) = CInt(Alignment)
-        If FixedRows > 0 Then Grid.FixedAlignment(Col) = CInt(FixedAlignment)
+        If FixedRows > 0 Then Grid.FixedAlignment(Col) = CInt(If(FixedAlignment, Alignment))
     End Sub
 
     ''' <summary>Back color of the cells from (Row1, Col1) to (Row2, Col2); one cell without Row2, Col2.</summary>

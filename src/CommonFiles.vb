@@ -8,7 +8,7 @@ Public Module CommonFiles
     ''' <summary>
     ''' Appends a line to the debug file debug.txt in the logs folder.
     ''' </summary>
-    Public Sub WriteDebugLineToFile(ByVal Text As String, ByVal Indent As Integer, ByVal Prefix As String, ByVal NewLines As Integer, ByVal Flag As Integer)
+    Public Sub WriteDebugLineToFile(ByVal Text As String, Optional ByVal Indent As Integer = 0, Optional ByVal Prefix As String = "", Optional ByVal NewLines As Integer = 1, Optional ByVal Flag As Integer = 0)
         Try
             Dim folder As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "logs")
             IO.Directory.CreateDirectory(folder)

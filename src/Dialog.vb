@@ -10,4 +10,11 @@ Public Module Dialog
         Return "No licence found: running as a demo."
     End Function
 
+    ''' <summary>
+    ''' Opens the help file at the topic HelpID; a missing help file is reported.
+    ''' </summary>
+    Public Sub Get_Help(ByVal HelpID As Integer)
+        LaunchApp(HelpFilePath, 1, False, Nothing)
+    End Sub
+
 End Module

@@ -620,4 +620,89 @@ Public Module GlobalMod
         langgroupCONSTRAINTS = 15
     End Enum
 
+    Public Enum CurveFitTypeEnum
+        cfPolynomial_Natural = CurveFitEnum.POLY
+        cfRawDataSet = CurveFitEnum.INTERP
+        PumpCurveFitPolynomial = curvefittypeEnums.curvefittypePolynomial
+        PumpCurveFitRawData = curvefittypeEnums.curvefittypeXYInterpolation
+    End Enum
+
+    ''' <summary>
+    ''' Which of a pipe's diameters is meant: as entered, as the solver uses it (after sizing),
+    ''' and the solver's flow diameter (the hydraulic diameter of a non-round pipe).
+    ''' </summary>
+    Public Enum diaChangeEnum
+        diaInput = 0
+        diaSolver = 1
+        diaSolverReduced = 2
+    End Enum
+
+    ''' <summary>
+    ''' The ends of a pipe as the per-end output arrays of CPipe index them.
+    ''' </summary>
+    Public Enum PipeEndEnum
+        UpstreamPipeEnd = 1
+        DownstreamPipeEnd = 2
+        fromNode = 1
+        toNode = 2
+        pipeendInput = 1
+    End Enum
+
+    ' Junction types (numbers as in JUNCTION)
+    Public Enum JunctionEnum
+        jctTypeBranch = 1
+        JctTypeTank = 2
+        JctTypeFlowKnown = 3
+        JctTypePressureKnown = 4
+        JVALVE = 8
+        JCONTROLVALVE = 9
+        jctTypeControlValve = 9
+        JCHECKVALVE = 10
+        jctTypeCheckValve = 10
+        JctTypeSpray = 16
+        Pump = 17
+        jctTypePump = 17
+        JctTypeThreeWayValve = 18
+        JRELIEFVALVE = 21
+        JctTypeReliefValve = 21
+    End Enum
+
+    ' The pipes of a valve
+    Public Enum ValveLegEnum
+        upstreamPipe = 1
+        downstreamPipe = 2
+    End Enum
+
+    ' Compressor kinds
+    Public Enum PumpTypes
+        COMPRESSOR = 0
+        FAN = 10
+        PERCENT_INCREASE = 11
+    End Enum
+
+    ' A junction's state as the solver sees it
+    Public Enum jctstatusEnum
+        jctstatusOpen = 0
+        jctstatusClosed = 1
+        jctstatusInadequate = 2
+    End Enum
+
+    ' Model status of a control valve: 2 held fully closed, 6 held fully open (0 controlling)
+    Public Enum ModelingStatus
+        FULLY_CLOSED = 2
+        FULLY_OPEN = 6
+    End Enum
+
+    ' Why a control valve could not control (JControlValve.SolverFailureState, 0 none)
+    Public Enum CVFailedCause
+        CVFailedNone = 0
+        CVFailedInletAddPressureNeeded = 1
+        CVFailedOutletAddPressureNeeded = 2
+        CVFailedInletBacklowPressureDrops = 3
+        CVFailedInletBacklowAddPressureNeeded = 4
+        CVFailedOutletBackflowPressureDrops = 5
+        CVFailedOutletBackflowAddPressureNeeded = 6
+        CVFailedSonicWhenFullyOpen = 7
+    End Enum
+
 End Module
