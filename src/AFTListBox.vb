@@ -51,10 +51,10 @@ Public Class AFTListBox
     End Sub
 
     ''' <summary>
-    ''' Selects the entry with this text (a String) or at this index (a number).
+    ''' Selects the entry with this text (a String) or with this number (any other key).
     ''' </summary>
     Public Sub AFTListSetSelectedItem(ByVal Key As Object)
-        Dim index As Integer = If(TypeOf Key Is String, AFTListItem.IndexOf(Items, Key), CInt(Key))
+        Dim index As Integer = AFTListItem.IndexOf(Items, Key)
         If index < 0 Or index >= Items.Count Then Exit Sub
         If SelectionMode = SelectionMode.One Then SelectedIndex = index Else SetSelected(index, True)
     End Sub

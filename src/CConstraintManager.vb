@@ -1,15 +1,16 @@
 ''' <summary>
-''' The design-requirement (constraint) sets for one kind of object.
+''' The design-requirement (constraint) sets for one kind of object, numbered from 1 in the order
+''' they were made; deleting a set renumbers the sets after it.
 ''' </summary>
 Public Class CConstraintManager
 
     Private mvarObjectType As Integer
-    Private mvarNumConstraintSets As Integer
+    Private mvarSets As New List(Of CConstraintSet)
 
     ''' <summary>The number of design-requirement sets.</summary>
     Public ReadOnly Property NumConstraintSets() As Integer
         Get
-            Return mvarNumConstraintSets
+            Return mvarSets.Count
         End Get
     End Property
 
@@ -19,6 +20,77 @@ Public Class CConstraintManager
     ''' </summary>
     Public Sub InitializeConstraintTypes(ByVal ObjectType As Integer)
         mvarObjectType = ObjectType
+    End Sub
+
+    ''' <summary>Set Index (from 1), or Nothing outside 1 to NumConstraintSets.</summary>
+    Public ReadOnly Property ConstraintSet(ByVal Index As Integer) As CConstraintSet
+        Get
+            If Index < 1 Or Index > NumConstraintSets Then Return Nothing
+            Return mvarSets(Index - 1)
+        End Get
+    End Property
+
+    ''' <summary>Adds a set named SetName and returns its index.</summary>
+    Public Function CreateConstraintSet(ByVal SetName As String) As Integer
+        mvarSets.Add(New CConstraintSet With {.SetName = SetName})
+        Return mvarSets.Count
+    End Function
+
+    Public Sub DeleteConstraintSet(ByVal Index As Integer)
+        If Index < 1 Or Index > NumConstraintSets Then Exit Sub
+        mvarSets.RemoveAt(Index - 1)
+    End Sub
+
+    ''' <summary>Lists the set names, each with its index as the entry's number.</summary>
+    Public Sub LoadConstraintList(ByVal List As AFTListBox)
+        List.BindStart()
+        For i As Integer = 1 To NumConstraintSets
+            List.AFTListAdd(mvarSets(i - 1).SetName, i)
+        Next
+        List.BindEnd()
+    End Sub
+
+    ''' <summary>Writes set Index as "Design Requirement NewIndex =name".</summary>
+    Public Sub WriteConstraintSet(ByVal Index As Integer, ByVal FileNum As Integer, ByVal NewIndex As Integer)
+        If Index < 1 Or Index > NumConstraintSets Then Exit Sub
+        PrintLine(FileNum, "Design Requirement " & CStr(NewIndex) & " =" & mvarSets(Index - 1).SetName)
+    End Sub
+
+    ''' <summary>
+    ''' Reads, from the line after the [DESIGN REQUIREMENTS] heading, the "Number Design
+    ''' Requirement =N" line and the N set lines WriteConstraintSet wrote, and adds each set whose
+    ''' name is not blank and not in use already. ErrorFlag is 1 when the count line is missing,
+    ''' else 0.
+    ''' </summary>
+    Public Sub ReadConstraintSetsFromFile(ByVal FileNum As Integer, ByRef ErrorFlag As Integer)
+        Dim Line As String, Count As Integer, SetName As String
+
+        ErrorFlag = 1
+        If EOF(FileNum) Then Exit Sub
+        Line = LineInput(FileNum)
+        If Not Line.Trim.StartsWith("Number Design Requirement", StringComparison.OrdinalIgnoreCase) Or InStr(Line, "=") = 0 Then Exit Sub
+        Count = CInteger(Mid(Line, InStr(Line, "=") + 1), False)
+        ErrorFlag = 0
+        For i As Integer = 1 To Count
+            If EOF(FileNum) Then Exit For
+            Line = LineInput(FileNum)
+            SetName = Trim(Mid(Line, InStr(Line, "=") + 1))
+            If SetName <> "" And Not mvarSets.Exists(Function(s) s.SetName = SetName) Then CreateConstraintSet(SetName)
+        Next
+    End Sub
+
+End Class
+
+''' <summary>One named design-requirement set.</summary>
+Public Class CConstraintSet
+
+    Public Property SetName As String = ""
+
+    ''' <summary>
+    ''' Clears the set's requirement parameters. The screens that define them are not in this
+    ''' program, so a set holds only its name.
+    ''' </summary>
+    Public Sub ClearConstraintParams()
     End Sub
 
 End Class

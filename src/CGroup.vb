@@ -305,7 +305,7 @@ Friend Class CGroup
         If (I <= 0) Or (ParseError <> 0) Then
             mvarFluidType = -1
         Else
-            mvarFluidType = -1
+            mvarFluidType = I
         End If
         Call GetIntegerData(DataString, ParsePos, SepChar, I, ParseError)
         ' A missing or negative group type leaves GroupType as it was.

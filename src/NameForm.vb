@@ -22,7 +22,7 @@ Partial Friend Class NameForm
 		TXT_Phone.Visible = True
 		LBL_Location.Visible = True
 		TXT_Location.Visible = True
-		Me.Text = RENVEVIAAppName & " User Log Contact Information"
+		Me.Text = AFTAppName & " User Log Contact Information"
 		LBL_Header.Text = "Contact &Name"
     End Sub
 
@@ -45,14 +45,14 @@ Partial Friend Class NameForm
 			' Each forbidden character is tested alone against the untrimmed text; an unset list
 			' skips the loop.
 			If InStr(TXT_Name.Text, Mid(CharsNotAllowed, Counter, 1)) > 0 Then
-				MsgBox("The name cannot contain any of the following characters: " & CharsNotAllowed, MsgBoxStyle.Exclamation, RENVEVIAAppName)
+				MsgBox("The name cannot contain any of the following characters: " & CharsNotAllowed, MsgBoxStyle.Exclamation, AFTAppName)
 				Exit Sub
 			End If
 		Next 
 		
 		'Check that a name was entered
 		If Len(Trim(TXT_Name.Text)) = 0 Then
-			MsgBox("No name was entered.", MsgBoxStyle.Exclamation, RENVEVIAAppName)
+			MsgBox("No name was entered.", MsgBoxStyle.Exclamation, AFTAppName)
 			Exit Sub
 		End If
 		
@@ -60,7 +60,7 @@ Partial Friend Class NameForm
 		If DontAllowOnlyNumeric Then
 			' Surrounding spaces are ignored, so " 0.1 " is rejected.
 			If (IsNumeric(Trim(TXT_Name.Text))) Then
-				MsgBox("The name cannot be only numeric.", MsgBoxStyle.Exclamation, RENVEVIAAppName)
+				MsgBox("The name cannot be only numeric.", MsgBoxStyle.Exclamation, AFTAppName)
 				Exit Sub
 			End If
 		End If

@@ -272,25 +272,42 @@ Public Class SizingDesignRequirementsUC
         Call READMOD.NewFileOpen(FileNum, FileName, OpenMode.Input)
 
         ' Check for the header. If the header is not there, it may not be a valid file
-        Call READMOD.NEWFindHeading(FileNum, "[DESIGN REQUIREMENTS]", Answer)
-        ' A nonzero Answer means the heading was not found; the file is closed before leaving.
-        If (Answer) Then
+        ' The file is closed before leaving.
+        If Not ReadDesignRequirements(FileNum) Then
             Beep()
             MsgBox("This is not a valid Design Requirement file", MsgBoxStyle.Exclamation, AFTAppName)
             Call READMOD.NewFileClose(FileNum)
             Exit Sub
         End If
 
-        ' Read in all of the constraint sets
-        With PipeConstraints
-            ' The list is rebuilt after reading so the loaded sets appear in it.
-            .ReadConstraintSetsFromFile(FileNum, Answer)
-            ' Now read in the list of constraint names
-            .LoadConstraintList(LST_ConstraintDataSets)
-        End With
+        ' The list is rebuilt after reading so the loaded sets appear in it.
+        PipeConstraints.LoadConstraintList(LST_ConstraintDataSets)
 
         Call READMOD.NewFileClose(FileNum)
     End Sub
+
+    ''' <summary>
+    ''' Reads the [DESIGN REQUIREMENTS] section from the open file FileNum, searching on from its
+    ''' current line, and adds its sets; False when the heading is not found. ReplaceSets (the model
+    ''' file) first deletes the sets there are.
+    ''' </summary>
+    Friend Shared Function ReadDesignRequirements(ByVal FileNum As Integer, Optional ByVal ReplaceSets As Boolean = False) As Boolean
+        Dim Answer As Integer
+
+        If ReplaceSets Then
+            Do While PipeConstraints.NumConstraintSets > 0
+                PipeConstraints.DeleteConstraintSet(1)
+            Loop
+        End If
+
+        Call READMOD.NEWFindHeading(FileNum, "[DESIGN REQUIREMENTS]", Answer)
+        ' A nonzero Answer means the heading was not found.
+        If (Answer) Then Return False
+
+        ' Read in all of the constraint sets
+        PipeConstraints.ReadConstraintSetsFromFile(FileNum, Answer)
+        Return True
+    End Function
 
     Private Sub LoadConstraintTypes()
         ' Loads the types of constraints which could be available.
@@ -375,9 +392,9 @@ Public Class SizingDesignRequirementsUC
     Private Sub SaveConstraintSet(ByVal Index As Integer)
         ' Saves a selected constraint set
         Dim ConstraintIndex As Integer, FileNum As Integer
-        Dim NewIndex As Integer, Answer As Integer
-        Dim TempString As String, ErrorMessage As String, FileName As String
-        Dim CheckIndex As Integer, EndIndex As Integer
+        Dim Answer As Integer
+        Dim ErrorMessage As String, FileName As String
+        Dim EndIndex As Integer
 
         ' Errors are always suppressed here, so the Err.Number check below catches dialog errors.
         On Error Resume Next
@@ -432,6 +449,21 @@ Public Class SizingDesignRequirementsUC
 
         ' Write the header at the beginning of the file
         PrintLine(FileNum, AFTAppNameVer & " Constraint Sets")
+        WriteDesignRequirements(FileNum, EndIndex, ConstraintIndex)
+
+        ' Close output file
+        FileClose(FileNum)
+
+    End Sub
+
+    ''' <summary>
+    ''' Writes the [DESIGN REQUIREMENTS] section of sets EndIndex to ConstraintIndex to the open
+    ''' file FileNum; the model file writes all sets (1 to NumConstraintSets).
+    ''' </summary>
+    Friend Shared Sub WriteDesignRequirements(ByVal FileNum As Integer, ByVal EndIndex As Integer, ByVal ConstraintIndex As Integer)
+        Dim TempString As String
+        Dim CheckIndex As Integer, NewIndex As Integer
+
         ' This heading must match the one LoadConstraintSet searches for, or saved files will be
         ' rejected as invalid.
         PrintLine(FileNum, "[DESIGN REQUIREMENTS]")
@@ -447,10 +479,6 @@ Public Class SizingDesignRequirementsUC
             NewIndex = CheckIndex - EndIndex + 1
             PipeConstraints.WriteConstraintSet(CheckIndex, FileNum, NewIndex)
         Next
-
-        ' Close output file
-        FileClose(FileNum)
-
     End Sub
 
     ' This sets the index of the combo boxes to default values.  This should not be used
