@@ -74,6 +74,16 @@ Friend Class GroupManagerForm
         Next
     End Sub
 
+    ''' <summary>
+    ''' Mono keeps the message boxes a closed dialog showed as its owned forms; this dialog, left to
+    ''' the collector by its callers, would then lay them out from the finalizer thread.
+    ''' </summary>
+    Private Sub GroupManagerForm_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
+        For Each Owned As Form In OwnedForms
+            Owned.Owner = Nothing
+        Next
+    End Sub
+
     Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
         Dim GroupName As String = Trim(TXT_GroupName.Text)
         Dim g As Integer

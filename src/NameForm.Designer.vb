@@ -51,7 +51,7 @@ Partial Friend Class NameForm
         Me.BTN_Cancel.Location = New System.Drawing.Point(126, 69)
         Me.BTN_Cancel.Name = "BTN_Cancel"
         Me.BTN_Cancel.RightToLeft = System.Windows.Forms.RightToLeft.No
-        Me.BTN_Cancel.Size = New System.Drawing.Size(90, 21)
+        Me.BTN_Cancel.Size = New System.Drawing.Size(90, 22)
         Me.BTN_Cancel.TabIndex = 5
         Me.BTN_Cancel.Text = "&Cancel"
         Me.BTN_Cancel.UseVisualStyleBackColor = False
@@ -64,7 +64,7 @@ Partial Friend Class NameForm
         Me.BTN_OK.Location = New System.Drawing.Point(30, 69)
         Me.BTN_OK.Name = "BTN_OK"
         Me.BTN_OK.RightToLeft = System.Windows.Forms.RightToLeft.No
-        Me.BTN_OK.Size = New System.Drawing.Size(90, 21)
+        Me.BTN_OK.Size = New System.Drawing.Size(90, 22)
         Me.BTN_OK.TabIndex = 4
         Me.BTN_OK.Text = "&OK"
         Me.BTN_OK.UseVisualStyleBackColor = False

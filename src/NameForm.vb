@@ -84,6 +84,15 @@ Partial Friend Class NameForm
 		End With
 	End Sub
 	
+	Private Sub NameForm_FormClosed(ByVal eventSender As System.Object, ByVal eventArgs As FormClosedEventArgs) Handles MyBase.FormClosed
+		' Mono keeps a closed dialog's owner, and the message boxes it showed as its owned forms; a
+		' dialog left to the collector then lays them out from the finalizer thread, ending the program.
+		For Each Owned As Form In OwnedForms
+			Owned.Owner = Nothing
+		Next
+		Owner = Nothing
+	End Sub
+	
 	Private Sub NameForm_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
 		Dim KeyCode As Integer = eventArgs.KeyCode
 		' Modifier bits sit above bit 16: Ctrl+K gives &H2004B \ &H10000 = 2.

@@ -70,8 +70,12 @@ Public Class SizingTests
         Assert.Equal(0, unanswered)
     End Sub
 
-    ''' <summary>A model of Count pipes numbered 10, 20, ...; no groups and no design requirements.</summary>
+    ''' <summary>
+    ''' A model of Count pipes numbered 10, 20, ...; no groups and no design requirements; no main
+    ''' window (the start-up test closes the one it made).
+    ''' </summary>
     Private Shared Sub NewModel(count As Integer)
+        FORMMDI = Nothing
         WORKMOD.InitializeProjectObjects()
         ReDim Preserve PipeObj(count)
         For p As Integer = 1 To count
