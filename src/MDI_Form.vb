@@ -13,6 +13,7 @@ Public Class MDI_Form
     Friend tb_View As New ToolStripMenuItem("&View")
     Friend tb_View_SelectGraphData As New ToolStripMenuItem("Select &Graph Data...") With {.Enabled = False}
     Friend tb_Analysis As New ToolStripMenuItem("&Analysis")
+    Friend WithEvents tb_Analysis_RunModel As New ToolStripMenuItem("&Run Model", Nothing, Nothing, Keys.Control Or Keys.R)
     Friend tb_Analysis_OptimizationControl As New ToolStripMenuItem("&Optimization Control...")
     Friend tb_Analysis_CostSettings As New ToolStripMenuItem("&Cost Settings...")
     Friend tb_Tools As New ToolStripMenuItem("&Tools")
@@ -53,7 +54,7 @@ Public Class MDI_Form
         StartPosition = FormStartPosition.CenterScreen
         tb_File.DropDownItems.AddRange(New ToolStripItem() {tb_File_SmartPlant, New ToolStripSeparator, tb_File_Exit})
         tb_View.DropDownItems.Add(tb_View_SelectGraphData)
-        tb_Analysis.DropDownItems.AddRange(New ToolStripItem() {tb_Analysis_OptimizationControl, tb_Analysis_CostSettings})
+        tb_Analysis.DropDownItems.AddRange(New ToolStripItem() {tb_Analysis_RunModel, New ToolStripSeparator, tb_Analysis_OptimizationControl, tb_Analysis_CostSettings})
         tb_Tools.DropDownItems.Add(TB_DEVELOPER_SOLVERERRORTRAPPING)
         TB_DEVELOPER_SOLVERERRORTRAPPING.Visible = Not EXE_Mode
         tb_Help.DropDownItems.AddRange(New ToolStripItem() {tb_Help_Overview, tb_Help_ChangeDemoOption, tb_Help_HowtoOrder, tb_Help_WebLatest_Release, New ToolStripSeparator, tb_Help_About})
@@ -151,6 +152,10 @@ Public Class MDI_Form
 
     Friend Sub MNU_HelpOverview()
         LaunchApp(HelpFilePath, 1, False, Nothing)
+    End Sub
+
+    Private Sub tb_Analysis_RunModel_Click(sender As Object, e As EventArgs) Handles tb_Analysis_RunModel.Click
+        SolveMod.StartSolver()
     End Sub
 
     Private Sub tb_Help_Overview_Click(sender As Object, e As EventArgs) Handles tb_Help_Overview.Click
