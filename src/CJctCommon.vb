@@ -622,4 +622,17 @@ Public Class CJctCommon
         Return 0.0#
     End Function
 
+    ''' <summary>The junction's position in the workspace (pixels at 100 % zoom).</summary>
+    Public XLocation As Single
+    Public YLocation As Single
+
+    ''' <summary>
+    ''' Moves the elevation kept for pipe number OldNum to NewNum when that pipe is renumbered.
+    ''' </summary>
+    Public Sub RenumberPipeElevation(ByVal OldNum As Integer, ByVal NewNum As Integer)
+        If Not mvarPipeElevation.ContainsKey(OldNum) Then Exit Sub
+        mvarPipeElevation(NewNum) = mvarPipeElevation(OldNum)
+        mvarPipeElevation.Remove(OldNum)
+    End Sub
+
 End Class
