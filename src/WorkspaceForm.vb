@@ -25,6 +25,8 @@ Partial Public Class WorkspaceForm
     Private Const JctSize As Single = 16
     Private Const GridStep As Single = 100
     Private mvarZoom As Single = 1
+    ''' <summary>The object popup shown last; the next click in the workspace closes it (its own focus loss may not come under Mono).</summary>
+    Private mvarPopup As PopupDisplayForm
 
     Public Sub New()
         FormBorderStyle = FormBorderStyle.None
@@ -214,6 +216,7 @@ Partial Public Class WorkspaceForm
     ''' main data. Shown at ScreenPt; it closes itself on a click or when it loses the focus.
     ''' </summary>
     Friend Function ShowObjectPopup(ByVal ObjType As Integer, ByVal Index As Integer, ByVal ScreenPt As Point) As PopupDisplayForm
+        ClosePopup()
         Dim Popup As New PopupDisplayForm
         Dim Lines As New List(Of String)
         If ObjType = COMPDATA.objtypesEnum.objtypePipe Then
@@ -238,15 +241,23 @@ Partial Public Class WorkspaceForm
             End With
         End If
         Popup.lblDesc.Text = String.Join(vbCrLf, Lines)
+        Popup.AutoSizeMode = AutoSizeMode.GrowAndShrink
         Popup.StartPosition = FormStartPosition.Manual
         Popup.Location = ScreenPt
-        AddHandler Popup.Deactivate, Sub() If Popup.Visible Then Popup.Close()
-        Popup.Show(FindForm().TopLevelControl)
+        Popup.Show(TryCast(TopLevelControl, Form))
+        Popup.Activate()
+        mvarPopup = Popup
         Return Popup
     End Function
 
+    Private Sub ClosePopup()
+        If mvarPopup IsNot Nothing AndAlso Not mvarPopup.IsDisposed Then mvarPopup.Close()
+        mvarPopup = Nothing
+    End Sub
+
     Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
         MyBase.OnMouseDown(e)
+        ClosePopup()
         If e.Button <> MouseButtons.Left Then Exit Sub
         Dim ObjType As Integer, Index As Integer
         ObjectAt(e.Location, ObjType, Index)
