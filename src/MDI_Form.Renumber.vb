@@ -35,7 +35,13 @@ Partial Public Class MDI_Form
                 Tool.FormBorderStyle = FormBorderStyle.FixedToolWindow
                 Tool.StartPosition = FormStartPosition.Manual
                 Tool.Location = New Point(Math.Max(0, Right - Tool.Width - 20), Top + 80)
-                AddHandler Tool.FormClosed, Sub() If FORMWorkspace.RenumberTool IsNot Nothing Then SetForRenumber(False)
+                AddHandler Tool.FormClosed,
+                    Sub()
+                        If FORMWorkspace.RenumberTool Is Tool Then
+                            FORMWorkspace.RenumberTool = Nothing
+                            FORMWorkspace.Cursor = Cursors.Default
+                        End If
+                    End Sub
                 FORMWorkspace.RenumberTool = Tool
                 Tool.Show(Me)
             End If

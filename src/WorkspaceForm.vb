@@ -109,7 +109,8 @@ Partial Public Class WorkspaceForm
                 h = Math.Max(h, p.Y)
             Next
         End If
-        AutoScrollMinSize = New Size(CInt((w + GridStep) * mvarZoom), CInt((h + GridStep) * mvarZoom))
+        Dim Needed As New Size(CInt((w + GridStep) * mvarZoom), CInt((h + GridStep) * mvarZoom))
+        If AutoScrollMinSize <> Needed Then AutoScrollMinSize = Needed
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
