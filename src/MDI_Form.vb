@@ -2,7 +2,7 @@
 ''' The main window: the menu bar and the dock layer that holds the five primary windows as tabs
 ''' and the Scenario Manager panel.
 ''' </summary>
-Public Class MDI_Form
+Partial Public Class MDI_Form
     Inherits Form
 
     Friend MainMenu As New MenuStrip
@@ -10,7 +10,9 @@ Public Class MDI_Form
     Friend tb_File_SmartPlant As New ToolStripMenuItem("Import Smart&Plant...")
     Friend WithEvents tb_File_Exit As New ToolStripMenuItem("E&xit")
     Friend tb_Edit As New ToolStripMenuItem("&Edit")
+    Friend WithEvents tb_Edit_Renumber As New ToolStripMenuItem("&Renumber")
     Friend tb_View As New ToolStripMenuItem("&View")
+    Friend WithEvents tb_View_Zoom As New ToolStripMenuItem("&Zoom...")
     Friend tb_View_SelectGraphData As New ToolStripMenuItem("Select &Graph Data...") With {.Enabled = False}
     Friend tb_Analysis As New ToolStripMenuItem("&Analysis")
     Friend WithEvents tb_Analysis_RunModel As New ToolStripMenuItem("&Run Model", Nothing, Nothing, Keys.Control Or Keys.R)
@@ -54,6 +56,8 @@ Public Class MDI_Form
         StartPosition = FormStartPosition.CenterScreen
         tb_File.DropDownItems.AddRange(New ToolStripItem() {tb_File_SmartPlant, New ToolStripSeparator, tb_File_Exit})
         tb_View.DropDownItems.Add(tb_View_SelectGraphData)
+        tb_Edit.DropDownItems.Add(tb_Edit_Renumber)
+        tb_View.DropDownItems.Add(tb_View_Zoom)
         tb_Analysis.DropDownItems.AddRange(New ToolStripItem() {tb_Analysis_RunModel, New ToolStripSeparator, tb_Analysis_OptimizationControl, tb_Analysis_CostSettings})
         tb_Tools.DropDownItems.Add(TB_DEVELOPER_SOLVERERRORTRAPPING)
         TB_DEVELOPER_SOLVERERRORTRAPPING.Visible = Not EXE_Mode
@@ -156,6 +160,14 @@ Public Class MDI_Form
 
     Private Sub tb_Analysis_RunModel_Click(sender As Object, e As EventArgs) Handles tb_Analysis_RunModel.Click
         SolveMod.StartSolver()
+    End Sub
+
+    Private Sub tb_Edit_Renumber_Click(sender As Object, e As EventArgs) Handles tb_Edit_Renumber.Click
+        SetForRenumber(True)
+    End Sub
+
+    Private Sub tb_View_Zoom_Click(sender As Object, e As EventArgs) Handles tb_View_Zoom.Click
+        ShowZoomDialog(If(PrimaryWindowActive = PrimaryWindowEnum.VISUAL_REPORT_WINDOW, 5, 1))
     End Sub
 
     Private Sub tb_Help_Overview_Click(sender As Object, e As EventArgs) Handles tb_Help_Overview.Click
