@@ -140,13 +140,12 @@ Public Module FLUID
     End Function
 
     ''' <summary>
-    ''' Position (from 1) of a fluid name in the program's fluid data, or 0.
+    ''' Position (from 1) of a fluid name among the custom fluids the program holds, or 0.
     ''' </summary>
     Public Function GetCustomFluidIndex(ByVal Name As String) As Integer
-        Dim Names As List(Of String) = GetStandardFluidNames()
         Dim i As Integer
-        For i = 0 To Names.Count - 1
-            If StrComp(Names(i), Trim(Name), CompareMethod.Text) = 0 Then Return i + 1
+        For i = 0 To CustomFluids.Count - 1
+            If StrComp(CustomFluids(i).FluidName, Trim(Name), CompareMethod.Text) = 0 Then Return i + 1
         Next i
         Return 0
     End Function
@@ -281,5 +280,9 @@ Public Module FLUID
     End Sub
 
 #End Region
+
+    ' The custom fluids the user enters (Bayer liquors): one program-wide list, which the model
+    ' file keeps. GetCustomFluidIndex counts from 1 in it.
+    Public CustomFluids As New List(Of CFluid)
 
 End Module
