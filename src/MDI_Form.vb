@@ -19,6 +19,7 @@ Partial Public Class MDI_Form
     Friend tb_Analysis_OptimizationControl As New ToolStripMenuItem("&Optimization Control...")
     Friend tb_Analysis_CostSettings As New ToolStripMenuItem("&Cost Settings...")
     Friend tb_Tools As New ToolStripMenuItem("&Tools")
+    Friend WithEvents tb_Tools_BayerLiquors As New ToolStripMenuItem("&Bayer Liquors...")
     Friend TB_DEVELOPER_SOLVERERRORTRAPPING As New ToolStripMenuItem("Solver Error Trapping")
     Friend tb_Help As New ToolStripMenuItem("&Help")
     Friend WithEvents tb_Help_Overview As New ToolStripMenuItem("&Overview...")
@@ -59,7 +60,7 @@ Partial Public Class MDI_Form
         tb_Edit.DropDownItems.Add(tb_Edit_Renumber)
         tb_View.DropDownItems.Add(tb_View_Zoom)
         tb_Analysis.DropDownItems.AddRange(New ToolStripItem() {tb_Analysis_RunModel, New ToolStripSeparator, tb_Analysis_OptimizationControl, tb_Analysis_CostSettings})
-        tb_Tools.DropDownItems.Add(TB_DEVELOPER_SOLVERERRORTRAPPING)
+        tb_Tools.DropDownItems.AddRange(New ToolStripItem() {tb_Tools_BayerLiquors, TB_DEVELOPER_SOLVERERRORTRAPPING})
         TB_DEVELOPER_SOLVERERRORTRAPPING.Visible = Not EXE_Mode
         tb_Help.DropDownItems.AddRange(New ToolStripItem() {tb_Help_Overview, tb_Help_ChangeDemoOption, tb_Help_HowtoOrder, tb_Help_WebLatest_Release, New ToolStripSeparator, tb_Help_About})
         MainMenu.Items.AddRange(New ToolStripItem() {tb_File, tb_Edit, tb_View, tb_Analysis, tb_Tools, tb_Help})
@@ -168,6 +169,10 @@ Partial Public Class MDI_Form
 
     Private Sub tb_View_Zoom_Click(sender As Object, e As EventArgs) Handles tb_View_Zoom.Click
         ShowZoomDialog(If(PrimaryWindowActive = PrimaryWindowEnum.VISUAL_REPORT_WINDOW, 5, 1))
+    End Sub
+
+    Private Sub tb_Tools_BayerLiquors_Click(sender As Object, e As EventArgs) Handles tb_Tools_BayerLiquors.Click
+        BayerLiquorCommands.ShowBayerLiquorCommand()
     End Sub
 
     Private Sub tb_Help_Overview_Click(sender As Object, e As EventArgs) Handles tb_Help_Overview.Click
