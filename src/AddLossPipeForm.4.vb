@@ -127,7 +127,7 @@ Partial Friend Class AddLossPipeForm
         End Select
     End Sub
 
-    Private Sub ChngQuantity(ByRef List1 As AFTInterfaceDLL.AFTListBox, ByVal NewQuantity As String)
+    Private Sub ChngQuantity(ByRef List1 As AFTListBox, ByVal NewQuantity As String)
 
         If List1.SelectedIndex < 0 Then Exit Sub
 
@@ -406,7 +406,7 @@ Partial Friend Class AddLossPipeForm
 	''' position 6: the leading tab plus 0.30. With fewer than two tabs, an empty item or a negative
 	''' Index, the result is 0.
 	''' </summary>
-	Private Function Get_K(ByRef List1 As AFTInterfaceDLL.AFTListBox, ByVal Index As Integer) As Single
+	Private Function Get_K(ByRef List1 As AFTListBox, ByVal Index As Integer) As Single
 		
 		'returns the K value selected
 		Dim iSpaceNum As Integer

@@ -30,18 +30,18 @@ Partial Friend Class AddLossPipeForm
 			' Every add below sits between BindStart and BindEnd.
 			.BindStart()
 			' Scan through the categories
-			For ACat = CAddLoss.addlossCatEnum.addlossCatElbow To CAddLoss.addlossCatEnum.addlossCatValve
+			For ACat = CAddLoss.addlossCatEnum.addlossCatElbow To CAddLoss.addlossCatEnum.addlossCatFlange
 				' If there are any K-Factors for this category, report it here
 				If mvarCatCount(ACat) > 0 Then
 					' Print out the category name
-					If .RENVEVIAList.Count > 0 Then
+					If .AFTList.Count > 0 Then
 						' A blank separator, tagged -1, goes only between sections, never before
 						' the first.
-						.RENVEVIAListAdd("", -1)
+						.AFTListAdd("", -1)
 					End If
 					' Headers are tagged with the negated category value so they are not read as
 					' item indices, which are tagged with J.
-					.RENVEVIAListAdd(ToUpperRENVEVIA(COMPDATA.AddLossMgr.GetAddLossCatText(ACat, 0)), -CInt(ACat))
+					.AFTListAdd(ToUpperAFT(COMPDATA.AddLossMgr.GetAddLossCatText(ACat, 0)), -CInt(ACat))
 					Select Case ACat
 						Case CAddLoss.addlossCatEnum.addlossCatChkValve
 							For I = 1 To GRD_AddLoss_CheckValves.Rows - 1
@@ -70,7 +70,7 @@ Partial Friend Class AddLossPipeForm
 										' Each line is name, tab, K, tab, quantity, indented four
 										' spaces; SetListTabs lines up the columns afterwards.
 										strDisplay = strDisplay + vbTab + GRD_AddLoss_CheckValves.TextMatrix(I, 1)
-										.RENVEVIAListAdd("    " + strDisplay, J)
+										.AFTListAdd("    " + strDisplay, J)
 										' A Darby 3K source marks the loss as flow-dependent,
 										' which shows the dynamic-loss label.
 										If COMPDATA.AddLossMgr.AddLossItem(J).Source = CAddLoss.addlossSourceEnum.addlossSourceDarby3K Then
@@ -93,7 +93,7 @@ Partial Friend Class AddLossPipeForm
 											strDisplay = strDisplay + vbTab + VB6.Format(GRD_AddLoss_Bends.Cell(CellPropertySettings.flexcpData, I, 2), "###0.00")
 										End If
 										strDisplay = strDisplay + vbTab + GRD_AddLoss_Bends.TextMatrix(I, 1)
-										.RENVEVIAListAdd("    " + strDisplay, J)
+										.AFTListAdd("    " + strDisplay, J)
 										If COMPDATA.AddLossMgr.AddLossItem(J).Source = CAddLoss.addlossSourceEnum.addlossSourceDarby3K Then
 											bDynamic = True
 										End If
@@ -114,7 +114,7 @@ Partial Friend Class AddLossPipeForm
 											strDisplay = strDisplay + vbTab + VB6.Format(GRD_AddLoss_EntranceExits.Cell(CellPropertySettings.flexcpData, I, 2), "###0.00")
 										End If
 										strDisplay = strDisplay + vbTab + GRD_AddLoss_EntranceExits.TextMatrix(I, 1)
-										.RENVEVIAListAdd("    " + strDisplay, J)
+										.AFTListAdd("    " + strDisplay, J)
 									End If
 								End If
 							Next I
@@ -132,7 +132,7 @@ Partial Friend Class AddLossPipeForm
 											strDisplay = strDisplay + vbTab + VB6.Format(GRD_AddLoss_Flanges.Cell(CellPropertySettings.flexcpData, I, 2), "###0.00")
 										End If
 										strDisplay = strDisplay + vbTab + GRD_AddLoss_Flanges.TextMatrix(I, 1)
-										.RENVEVIAListAdd("    " + strDisplay, J)
+										.AFTListAdd("    " + strDisplay, J)
 									End If
 								End If
 							Next I
@@ -150,7 +150,7 @@ Partial Friend Class AddLossPipeForm
 											strDisplay = strDisplay + vbTab + VB6.Format(GRD_AddLoss_Orifices.Cell(CellPropertySettings.flexcpData, I, 2), "###0.00")
 										End If
 										strDisplay = strDisplay + vbTab + GRD_AddLoss_Orifices.TextMatrix(I, 1)
-										.RENVEVIAListAdd("    " + strDisplay, J)
+										.AFTListAdd("    " + strDisplay, J)
 									End If
 								End If
 							Next I
@@ -168,7 +168,7 @@ Partial Friend Class AddLossPipeForm
 											strDisplay = strDisplay + vbTab + VB6.Format(GRD_AddLoss_Others.Cell(CellPropertySettings.flexcpData, I, 2), "###0.00")
 										End If
 										strDisplay = strDisplay + vbTab + GRD_AddLoss_Others.TextMatrix(I, 1)
-										.RENVEVIAListAdd("    " + strDisplay, J)
+										.AFTListAdd("    " + strDisplay, J)
 									End If
 								End If
 							Next I
@@ -186,7 +186,7 @@ Partial Friend Class AddLossPipeForm
 											strDisplay = strDisplay + vbTab + VB6.Format(GRD_AddLoss_Valves.Cell(CellPropertySettings.flexcpData, I, 2), "###0.00")
 										End If
 										strDisplay = strDisplay + vbTab + GRD_AddLoss_Valves.TextMatrix(I, 1)
-										.RENVEVIAListAdd("    " + strDisplay, J)
+										.AFTListAdd("    " + strDisplay, J)
 										If COMPDATA.AddLossMgr.AddLossItem(J).Source = CAddLoss.addlossSourceEnum.addlossSourceDarby3K Then
 											bDynamic = True
 										End If
@@ -199,13 +199,13 @@ Partial Friend Class AddLossPipeForm
 			' Special losses are listed only when their total K is above zero, after all fitting
 			' categories.
 			If mvarTotalCatK(0) > 0 Then
-				If .RENVEVIAList.Count > 0 Then
-					.RENVEVIAListAdd("", -1)
+				If .AFTList.Count > 0 Then
+					.AFTListAdd("", -1)
 				End If
-				.RENVEVIAListAdd(ToUpperRENVEVIA(COMPDATA.AddLossMgr.GetAddLossCatText(CAddLoss.addlossCatEnum.addlossCatSpecial, 1)), ACStartTag)
+				.AFTListAdd(ToUpperAFT(COMPDATA.AddLossMgr.GetAddLossCatText(CAddLoss.addlossCatEnum.addlossCatSpecial, 1)), ACStartTag)
 				For I = 0 To LST_PipeLosses.Items.Count - 1
 					' Lines are copied as shown in LST_PipeLosses, in the same order.
-					.RENVEVIAListAdd("    " + VB6.GetItemString(LST_PipeLosses, I), ACStartTag + I + 1)
+					.AFTListAdd("    " + VB6.GetItemString(LST_PipeLosses, I), ACStartTag + I + 1)
 				Next I
 			End If
 			.BindEnd()

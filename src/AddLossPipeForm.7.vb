@@ -24,9 +24,9 @@ Partial Friend Class AddLossPipeForm
         Dim claid As Integer
         Dim result As String = ""
         ' Categories are written in the numeric order of addlossCatEnum, from addlossCatElbow to
-        ' addlossCatValve, not in the order of the Case blocks below. A category is skipped whole
+        ' addlossCatFlange, not in the order of the Case blocks below. A category is skipped whole
         ' when its mvarCatCount entry is not above zero, whatever quantities its grid holds.
-        For itemCount = CAddLoss.addlossCatEnum.addlossCatElbow To CAddLoss.addlossCatEnum.addlossCatValve
+        For itemCount = CAddLoss.addlossCatEnum.addlossCatElbow To CAddLoss.addlossCatEnum.addlossCatFlange
             If mvarCatCount(itemCount) > 0 Then
                 ' The seven cases repeat one row scan over different grids, so any change to the
                 ' ID:quantity token must be made in each of them.
@@ -42,7 +42,7 @@ Partial Friend Class AddLossPipeForm
                                 ' Test for a quanitity
                                 If CInteger(.TextMatrix(ItemIndex, 1), False) > 0 Then
                                     ' Is this item in use ?
-                                    If Left(.RowData(ItemIndex), 1) = "i" Then
+                                    If Strings.Left(.RowData(ItemIndex), 1) = "i" Then
                                         ' Get the pointer to the AddLossItem
                                         CatIndex = CInteger(RightX(.RowData(ItemIndex), 1), False)
                                         ' The token holds the item's ID rather than its grid row
@@ -71,7 +71,7 @@ Partial Friend Class AddLossPipeForm
                                 ' Test for a quanitity
                                 If CInteger(.TextMatrix(ItemIndex, 1), False) > 0 Then
                                     ' Is this item in use ?
-                                    If Left(.RowData(ItemIndex), 1) = "i" Then
+                                    If Strings.Left(.RowData(ItemIndex), 1) = "i" Then
                                         ' Get the pointer to the AddLossItem
                                         CatIndex = CInteger(RightX(.RowData(ItemIndex), 1), False)
                                         claid = COMPDATA.AddLossMgr.AddLossItem(CatIndex).ID
@@ -94,7 +94,7 @@ Partial Friend Class AddLossPipeForm
                                 ' Test for a quanitity
                                 If CInteger(.TextMatrix(ItemIndex, 1), False) > 0 Then
                                     ' Is this item in use ?
-                                    If Left(.RowData(ItemIndex), 1) = "i" Then
+                                    If Strings.Left(.RowData(ItemIndex), 1) = "i" Then
                                         ' Get the pointer to the AddLossItem
                                         CatIndex = CInteger(RightX(.RowData(ItemIndex), 1), False)
                                         claid = COMPDATA.AddLossMgr.AddLossItem(CatIndex).ID
@@ -117,7 +117,7 @@ Partial Friend Class AddLossPipeForm
                                 ' Test for a quanitity
                                 If CInteger(.TextMatrix(ItemIndex, 1), False) > 0 Then
                                     ' Is this item in use ?
-                                    If Left(.RowData(ItemIndex), 1) = "i" Then
+                                    If Strings.Left(.RowData(ItemIndex), 1) = "i" Then
                                         ' Get the pointer to the AddLossItem
                                         CatIndex = CInteger(RightX(.RowData(ItemIndex), 1), False)
                                         claid = COMPDATA.AddLossMgr.AddLossItem(CatIndex).ID
@@ -140,7 +140,7 @@ Partial Friend Class AddLossPipeForm
                                 ' Test for a quanitity
                                 If CInteger(.TextMatrix(ItemIndex, 1), False) > 0 Then
                                     ' Is this item in use ?
-                                    If Left(.RowData(ItemIndex), 1) = "i" Then
+                                    If Strings.Left(.RowData(ItemIndex), 1) = "i" Then
                                         ' Get the pointer to the AddLossItem
                                         CatIndex = CInteger(RightX(.RowData(ItemIndex), 1), False)
                                         claid = COMPDATA.AddLossMgr.AddLossItem(CatIndex).ID
@@ -163,7 +163,7 @@ Partial Friend Class AddLossPipeForm
                                 ' Test for a quanitity
                                 If CInteger(.TextMatrix(ItemIndex, 1), False) > 0 Then
                                     ' Is this item in use ?
-                                    If Left(.RowData(ItemIndex), 1) = "i" Then
+                                    If Strings.Left(.RowData(ItemIndex), 1) = "i" Then
                                         ' Get the pointer to the AddLossItem
                                         CatIndex = CInteger(RightX(.RowData(ItemIndex), 1), False)
                                         claid = COMPDATA.AddLossMgr.AddLossItem(CatIndex).ID
@@ -186,7 +186,7 @@ Partial Friend Class AddLossPipeForm
                                 ' Test for a quanitity
                                 If CInteger(.TextMatrix(ItemIndex, 1), False) > 0 Then
                                     ' Is this item in use ?
-                                    If Left(.RowData(ItemIndex), 1) = "i" Then
+                                    If Strings.Left(.RowData(ItemIndex), 1) = "i" Then
                                         ' Get the pointer to the AddLossItem
                                         CatIndex = CInteger(RightX(.RowData(ItemIndex), 1), False)
                                         claid = COMPDATA.AddLossMgr.AddLossItem(CatIndex).ID
@@ -267,10 +267,10 @@ Partial Friend Class AddLossPipeForm
     End Sub
 
     Private Sub LST_Summary_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles LST_Summary.SelectedIndexChanged
-        If Not IsNothing(LST_Summary.DataSource) Then
+        If LST_Summary.SelectedIndex >= 0 Then
             ' Only entries whose Name starts with a space can be deleted, and every other entry
-            ' turns the button off. With no DataSource the button keeps whatever state it had.
-            If Left(LST_Summary.AFTList(LST_Summary.SelectedIndex).Name, 1) <> " " Then
+            ' turns the button off. With no selection the button keeps whatever state it had.
+            If Strings.Left(LST_Summary.AFTList(LST_Summary.SelectedIndex).Name, 1) <> " " Then
                 BTN_DeleteSummary.Enabled = False
             Else
                 If Len(LST_Summary.AFTList(LST_Summary.SelectedIndex).Name) = 0 Then

@@ -32,7 +32,7 @@ Partial Friend Class AddLossPipeForm
 
 			' Category, FlangeTextI, TextI, A, K and ID are read back as the fields of the parsed
 			' entry. A negative FlangeTextI ends the loop.
-			COMPDATA.AddLossMgr.ParseLossString(LineCount, mvarLossDataString, Category, FlangeTextI, TextI, A, K, ID)
+			COMPDATA.AddLossMgr.ParseLossString(LineCount, LossDataString, Category, FlangeTextI, TextI, A, K, ID)
 
 			If FlangeTextI > -1 Then
 
@@ -240,11 +240,11 @@ Partial Friend Class AddLossPipeForm
 									KLbl = VB6.Format(KFactor, "###0.00")
 									' The list text is tab-separated as description, K and count,
 									' and the item data keeps the area-change code 1 to 4.
-									LST_PipeLosses.RENVEVIAListAdd("Contraction to Smaller Area, " & T & ", AR=" & ToSTR(K) & vbTab & KLbl & vbTab & ToSTR(TextI), FlangeTextI)
+									LST_PipeLosses.AFTListAdd("Contraction to Smaller Area, " & T & ", AR=" & ToSTR(K) & vbTab & KLbl & vbTab & ToSTR(TextI), FlangeTextI)
 								Case 2
 									KFactor = Calc_PipeAreaChange_K(FlangeTextI, CInt(A), K)
 									KLbl = VB6.Format(KFactor, "###0.00")
-									LST_PipeLosses.RENVEVIAListAdd("Expansion to Pipe Area, " & T & ", AR=" & ToSTR(K) & vbTab & KLbl & vbTab & ToSTR(TextI), FlangeTextI)
+									LST_PipeLosses.AFTListAdd("Expansion to Pipe Area, " & T & ", AR=" & ToSTR(K) & vbTab & KLbl & vbTab & ToSTR(TextI), FlangeTextI)
 								Case 3
 									' For codes 3 and 4 the K is divided by AR squared, e.g. a
 									' base K of 0.60 with AR 2 gives 0.15. An AR of 0 divides by
@@ -252,11 +252,11 @@ Partial Friend Class AddLossPipeForm
 									' error.
 									KFactor = Calc_PipeAreaChange_K(FlangeTextI, CInt(A), K) / K ^ 2
 									KLbl = VB6.Format(KFactor, "###0.00")
-									LST_PipeLosses.RENVEVIAListAdd("Contraction to Pipe Area, " & T & ", AR=" & ToSTR(K) & vbTab & KLbl & vbTab & ToSTR(TextI), FlangeTextI)
+									LST_PipeLosses.AFTListAdd("Contraction to Pipe Area, " & T & ", AR=" & ToSTR(K) & vbTab & KLbl & vbTab & ToSTR(TextI), FlangeTextI)
 								Case 4
 									KFactor = Calc_PipeAreaChange_K(FlangeTextI, CInt(A), K) / K ^ 2
 									KLbl = VB6.Format(KFactor, "###0.00")
-									LST_PipeLosses.RENVEVIAListAdd("Expansion to Larger Area, " & T & ", AR=" & ToSTR(K) & vbTab & KLbl & vbTab & ToSTR(TextI), FlangeTextI)
+									LST_PipeLosses.AFTListAdd("Expansion to Larger Area, " & T & ", AR=" & ToSTR(K) & vbTab & KLbl & vbTab & ToSTR(TextI), FlangeTextI)
 							End Select
 
 						Case 800

@@ -676,7 +676,7 @@ Partial Friend Class AddLossPipeForm
             End If
 
             ' 0 is passed for contraction; the expansion handler passes 1.
-            Call ChangeImage(0)
+            Call ChangeImage(0, 0)
 
         End If
 
@@ -707,7 +707,7 @@ Partial Friend Class AddLossPipeForm
 
             End If
 
-            Call ChangeImage(1)
+            Call ChangeImage(1, 0)
 
         End If
 

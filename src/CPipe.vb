@@ -420,9 +420,9 @@ Public Class CPipe
     End Property
 
     ''' <summary>
-    ''' The total K of the pipe's loss data string: area changes (codes 1 to 4, K on the pipe's
-    ''' area basis) and the additional K (code 800), each times its quantity. Fittings (ID:quantity)
-    ''' take their K from the loss item database, which this program does not have yet.
+    ''' The total K of the pipe's loss data string: fittings (ID:quantity, the loss item's K for the
+    ''' pipe's diameter; flow-dependent 3-K items and flanges add none), area changes (codes 1 to 4,
+    ''' K on the pipe's area basis) and the additional K (code 800), each times its quantity.
     ''' </summary>
     Public Function AddLossK(Optional ByVal DoTT As Boolean = False) As Double
         Dim Total As Double
@@ -431,7 +431,12 @@ Public Class CPipe
         Dim Quantity, Angle, AR, K As Double
         For Each Token As String In Split(Trim(PipeLossString & ""), " ")
             Parts = Split(Token, ":")
-            If UBound(Parts) = 3 Then
+            If UBound(Parts) = 1 Then
+                Dim Item As CAddLoss = COMPDATA.AddLossMgr.AddLossItem(CInt(Val(Parts(0))))
+                If Item IsNot Nothing AndAlso Not Item.IsDynamicK AndAlso Item.Category <> CAddLoss.addlossCatEnum.addlossCatFlange Then
+                    Total = Total + Item.CalcLossForItem(-1, IDFeet(diaChangeEnum.diaSolver), 0) * Val(Parts(1))
+                End If
+            ElseIf UBound(Parts) = 3 Then
                 Code = CInt(Val(Parts(0)))
                 Quantity = Val(Parts(1))
                 Angle = Val(Replace(Parts(2), ",", "."))
@@ -439,7 +444,7 @@ Public Class CPipe
                 If Code = 800 Then
                     If Angle > 0 Then Total = Total + Angle * Quantity
                 ElseIf Code >= 1 And Code <= 4 And AR > 0 Then
-                    K = AreaChangeK(Code, Angle, AR)
+                    K = Calc_PipeAreaChange_K(Code, CInt(Angle), CSng(AR))
                     If Code >= 3 Then K = K / AR ^ 2
                     Total = Total + K * Quantity
                 End If
@@ -454,21 +459,23 @@ Public Class CPipe
     End Function
 
     ''' <summary>
-    ''' K of an area change on the smaller area's velocity: codes 1 and 3 contractions, 2 and 4
+    ''' K of an area change on the larger area's velocity: codes 1 and 3 contractions, 2 and 4
     ''' expansions; AR is the area ratio (larger over smaller, or its inverse), Angle the included
-    ''' angle in degrees (outside 1 to 179 abrupt). Crane TP-410 formulas.
+    ''' angle in degrees (outside 1 to 179 abrupt). Crane TP-410 formulas (K2 = K1 / beta^4).
+    ''' Codes 1 and 2 (AR below 1) have the pipe as the larger area; for 3 and 4 callers divide by
+    ''' AR^2 to have it on the pipe's (smaller) area.
     ''' </summary>
-    Private Shared Function AreaChangeK(ByVal Code As Integer, ByVal Angle As Double, ByVal AR As Double) As Double
+    Friend Shared Function AreaChangeK(ByVal Code As Integer, ByVal Angle As Double, ByVal AR As Double) As Double
         Dim Beta2 As Double = If(AR > 1, 1 / AR, AR)
         Dim HalfAngle As Double
         If Angle < 1 Or Angle > 179 Then Angle = 180
         HalfAngle = Angle / 2 * Math.PI / 180
         If Code = 1 Or Code = 3 Then
-            If Angle <= 45 Then Return 0.8 * Math.Sin(HalfAngle) * (1 - Beta2)
-            Return 0.5 * Math.Sqrt(Math.Sin(HalfAngle)) * (1 - Beta2)
+            If Angle <= 45 Then Return 0.8 * Math.Sin(HalfAngle) * (1 - Beta2) / Beta2 ^ 2
+            Return 0.5 * Math.Sqrt(Math.Sin(HalfAngle)) * (1 - Beta2) / Beta2 ^ 2
         End If
-        If Angle <= 45 Then Return 2.6 * Math.Sin(HalfAngle) * (1 - Beta2) ^ 2
-        Return (1 - Beta2) ^ 2
+        If Angle <= 45 Then Return 2.6 * Math.Sin(HalfAngle) * (1 - Beta2) ^ 2 / Beta2 ^ 2
+        Return (1 - Beta2) ^ 2 / Beta2 ^ 2
     End Function
 #End Region
 

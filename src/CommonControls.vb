@@ -148,13 +148,13 @@ Public Module CommonControls
     End Sub
 
     ''' <summary>
-    ''' The position (from 0, in tab order) of the checked option button in a container; Default
-    ''' when none is checked.
+    ''' The number of the checked option button in a container: its Tag when that is a number,
+    ''' else its position (from 0, in tab order); Default when none is checked.
     ''' </summary>
     Public Function GetOption(ByVal Container As Control, ByVal DefaultValue As Integer) As Integer
         Dim options As List(Of RadioButton) = Container.Controls.OfType(Of RadioButton).OrderBy(Function(o) o.TabIndex).ToList
         For i As Integer = 0 To options.Count - 1
-            If options(i).Checked Then Return i
+            If options(i).Checked Then Return If(IsNumeric(options(i).Tag), CInt(options(i).Tag), i)
         Next
         Return DefaultValue
     End Function
@@ -218,6 +218,52 @@ Public Module CommonControls
     ''' <summary>Sets the form's height so that its client area ends Margin pixels below the control.</summary>
     Public Sub SetFormHeight(ByVal Frm As Form, ByVal LastControl As Control, ByVal Margin As Integer)
         Frm.ClientSize = New Size(Frm.ClientSize.Width, LastControl.Bottom + Margin)
+    End Sub
+
+    ''' <summary>
+    ''' Shows the rows (below the header row) of a grid that pass a test and hides the others
+    ''' (height 0); rows the test does not look at stay as they are. Mode 2: rows whose RowData
+    ''' starts with Key show when their cell in column Col is not empty. Mode 3: rows whose cell data
+    ''' in column Col is a letter show when Key holds that letter. With FavoriteCol 0 or more a row
+    ''' also needs the check box in that column checked. With ExpandNodes 1 the outline nodes
+    ''' (subtotal rows) holding a shown row are expanded and the others collapsed.
+    ''' </summary>
+    Public Sub CollapseGridToUsed(ByVal Grid As Object, ByVal Mode As Integer, ByVal Col As Integer, ByVal Key As String,
+                                  ByVal ExpandNodes As Integer, ByVal FavoriteCol As Integer)
+        Dim Node As Integer = -1
+        Dim NodeUsed As Boolean
+        For r As Integer = 1 To CInt(Grid.Rows) - 1
+            If Grid.IsSubtotal(r) Then
+                If ExpandNodes = 1 And Node >= 0 Then Grid.IsCollapsed(Node) = Not NodeUsed
+                Node = r
+                NodeUsed = False
+                Continue For
+            End If
+            Dim Tested As Boolean, Show As Boolean
+            If Mode = 2 Then
+                Tested = CStr(If(Grid.RowData(r), "")).StartsWith(Key)
+                Show = CStr(Grid.TextMatrix(r, Col)) <> ""
+            Else
+                Dim Letter As String = CStr(If(Grid.Cell(2, r, Col), ""))
+                Tested = Letter <> ""
+                Show = Tested AndAlso InStr(Key, Letter) > 0
+            End If
+            If Not Tested Then Continue For
+            If FavoriteCol >= 0 Then Show = Show And CInt(Grid.Cell(1, r, FavoriteCol)) = 1
+            Grid.RowHeight(r) = If(Show, CInt(Grid.Font.Height) + 6, 0)
+            NodeUsed = NodeUsed Or Show
+        Next
+        If ExpandNodes = 1 And Node >= 0 Then Grid.IsCollapsed(Node) = Not NodeUsed
+    End Sub
+
+    ''' <summary>
+    ''' Enables the page a tab control shows and disables the others, so that the Tab key stays on
+    ''' the page shown.
+    ''' </summary>
+    Public Sub DisableTabs(ByVal Tabs As TabControl)
+        For Each Page As TabPage In Tabs.TabPages
+            Page.Enabled = Page Is Tabs.SelectedTab
+        Next
     End Sub
 
 End Module
