@@ -276,8 +276,8 @@ Partial Friend Class AddLossPipeForm
 
         ' Summary
         Place(LBL_ComponentTitle_Summary, _FRM_TabFolder_0, "Component", 8, 6, 200, 16)
-        Place(LBL_KTitle_Summary, _FRM_TabFolder_0, "K", 480, 6, 60, 16)
-        Place(LBL_QuantityTitle_Summary, _FRM_TabFolder_0, "Quantity", 560, 6, 70, 16)
+        Place(LBL_KTitle_Summary, _FRM_TabFolder_0, "K", 490, 6, 60, 16)
+        Place(LBL_QuantityTitle_Summary, _FRM_TabFolder_0, "Quantity", 558, 6, 70, 16)
         Place(LST_Summary, _FRM_TabFolder_0, "", 8, 24, 640, 330)
         Place(BTN_DeleteSummary, _FRM_TabFolder_0, "Delete", 660, 24, 108, 26)
         Place(BTN_Clear, _FRM_TabFolder_0, "Clear All", 660, 56, 108, 26)
@@ -302,7 +302,7 @@ Partial Friend Class AddLossPipeForm
                        OPT_GridShowAll_Valves, OPT_GridCollapseToUsed_Valves, OPT_GridCollapseAll_Valves, GRD_AddLoss_Valves,
                        LBL_ItemLossHeader_Valves, LBL_ItemLoss_Valves, LBL_LossK_Valves, IMG_Component_Valves, LBL_ItemInfo_Valves,
                        LBL_TitleTotalK_Valves, LBL_TotalK_Valves, {LBL_K1_Valves, LBL_LossK1_Valves, LBL_Ki_Valves, LBL_LossKi_Valves, LBL_Kd_Valves, LBL_LossKd_Valves})
-        Place(IMG_Butterfly, _FRM_TabFolder_2, "", 594, 112, 176, 130)
+        Place(IMG_Butterfly, _FRM_TabFolder_2, "", 654, 112, 116, 100)
         IMG_Butterfly.Visible = False
         LayOutLossPage(_FRM_TabFolder_3, CAddLoss.addlossCatEnum.addlossCatChkValve, FRM_Source_CheckValves,
                        {CHK_CheckValve_User, CHK_CheckValve_Crane, CHK_CheckValve_Idelchik, CHK_CheckValve_Miller}, {"User", "Crane", "Idelchik", "Miller"}, CHK_CheckValve_Darby3K,
@@ -370,8 +370,8 @@ Partial Friend Class AddLossPipeForm
         IMG_Component_AreaChanges.Image = My.Resources.AddLoss_AreaChange00
         ToolTip1.SetToolTip(IMG_Component_AreaChanges, "Double-click for the literature source")
         Place(LBL_ComponentTitle_AreaChanges, _FRM_TabFolder_5, "Area Changes in the Pipe", 260, 132, 200, 16)
-        Place(LBL_KTitle_AreaChanges, _FRM_TabFolder_5, "K", 590, 132, 50, 16)
-        Place(LBL_QuantityTitle_AreaChanges, _FRM_TabFolder_5, "Quantity", 660, 132, 70, 16)
+        Place(LBL_KTitle_AreaChanges, _FRM_TabFolder_5, "K", 652, 132, 50, 16)
+        Place(LBL_QuantityTitle_AreaChanges, _FRM_TabFolder_5, "Quantity", 719, 132, 50, 16)
         Place(LST_PipeLosses, _FRM_TabFolder_5, "", 260, 150, 508, 190)
         Place(LBL_EditQuant, _FRM_TabFolder_5, "Quantity:", 260, 351, 60, 16)
         Place(TXT_EditQuant, _FRM_TabFolder_5, "", 322, 348, 50, 20)
@@ -416,6 +416,11 @@ Partial Friend Class AddLossPipeForm
         AddHandler BTN_SetAsDefault.Click, AddressOf BTN_SetAsDefault_Click
         AddHandler BTN_UserDefault.Click, AddressOf BTN_UserDefault_Click
         AddHandler IMG_Component_AreaChanges.DoubleClick, AddressOf IMG_Component_AreaChanges_DoubleClick
+        For Each List As AFTListBox In {LST_Summary, LST_PipeLosses}
+            List.DrawMode = DrawMode.OwnerDrawFixed
+            List.ItemHeight = 16
+            AddHandler List.DrawItem, AddressOf DrawTabbedListItem
+        Next
 
         AcceptButton = BTN_OK
         CancelButton = BTN_Cancel
@@ -429,6 +434,22 @@ Partial Friend Class AddLossPipeForm
         Text = "Pipe Fittings & Losses"
         ResumeLayout(False)
         LoadFlag = False
+    End Sub
+
+    ''' <summary>
+    ''' Draws an entry of the summary or area change list: its parts between tabs start at the
+    ''' list's tab stops (dialog units, 1.5 pixels each), as Windows draws them.
+    ''' </summary>
+    Private Sub DrawTabbedListItem(ByVal sender As Object, ByVal e As DrawItemEventArgs)
+        e.DrawBackground()
+        If e.Index < 0 Then Exit Sub
+        Dim List As ListBox = DirectCast(sender, ListBox)
+        Dim Parts() As String = List.GetItemText(List.Items(e.Index)).Split(CChar(vbTab))
+        For i As Integer = 0 To Math.Min(Parts.Length, List.CustomTabOffsets.Count + 1) - 1
+            Dim X As Integer = If(i = 0, 0, CInt(List.CustomTabOffsets(i - 1) * 1.5))
+            TextRenderer.DrawText(e.Graphics, Parts(i), e.Font, New Point(e.Bounds.X + X, e.Bounds.Y + 1), e.ForeColor, TextFormatFlags.NoPrefix)
+        Next
+        e.DrawFocusRectangle()
     End Sub
 
     ''' <summary>Puts a control into Parent at (X, Y) with that size and text, next in Parent's tab order.</summary>
@@ -473,23 +494,23 @@ Partial Friend Class AddLossPipeForm
         Place(ShowAll, Folder, "Show all", 8, Y, 165, 20)
         Place(ShowUsed, Folder, "Show used only", 8, Y + 22, 165, 20)
         Place(CollapseAll, Folder, "Collapse all", 8, Y + 44, 165, 20)
-        Place(Grid, Folder, "", 184, 6, 400, 400)
+        Place(Grid, Folder, "", 184, 6, 462, 400)
         Grid.Tag = CInt(Category)
-        Place(ItemLossHeader, Folder, "Selected item", 594, 6, 176, 16)
-        Place(ItemLoss, Folder, "K:", 594, 26, 70, 16)
-        Place(LossK, Folder, "", 668, 26, 100, 16)
+        Place(ItemLossHeader, Folder, "Selected item", 654, 6, 116, 16)
+        Place(ItemLoss, Folder, "K:", 654, 26, 56, 16)
+        Place(LossK, Folder, "", 712, 26, 60, 16)
         ItemLoss.Visible = False
         LossK.Visible = False
         For i As Integer = 0 To ThreeK.Length - 1
-            Place(ThreeK(i), Folder, If(i Mod 2 = 0, {"K1:", "Ki:", "Kd:"}(i \ 2), ""), If(i Mod 2 = 0, 594, 630), 48 + 20 * (i \ 2), If(i Mod 2 = 0, 34, 130), 16)
+            Place(ThreeK(i), Folder, If(i Mod 2 = 0, {"K1:", "Ki:", "Kd:"}(i \ 2), ""), If(i Mod 2 = 0, 654, 690), 48 + 20 * (i \ 2), If(i Mod 2 = 0, 34, 80), 16)
             ThreeK(i).Visible = False
         Next
-        Place(Picture, Folder, "", 594, 112, 176, 130)
+        Place(Picture, Folder, "", 654, 112, 116, 100)
         Picture.SizeMode = PictureBoxSizeMode.Zoom
         Picture.Visible = False
-        Place(ItemInfo, Folder, "Double-click the picture for the literature source.", 594, 248, 176, 44)
-        Place(TitleTotalK, Folder, "Total K:", 594, 384, 70, 16)
-        Place(TotalK, Folder, "0.00", 668, 384, 100, 16)
+        Place(ItemInfo, Folder, "Double-click the picture for the literature source.", 654, 216, 116, 48)
+        Place(TitleTotalK, Folder, "Total K:", 654, 384, 56, 16)
+        Place(TotalK, Folder, "0.00", 712, 384, 60, 16)
     End Sub
 
 End Class

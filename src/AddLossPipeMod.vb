@@ -18,6 +18,7 @@ Public Module AddLossPipeMod
             Form.Text = "Pipe Fittings & Losses - Pipe " & Pipe.NumberAndName(False, 1, True)
             Form.LBL_PipeNumber.Text = ToSTR(Pipe.Number)
             Form.LBL_PipeName.Text = Pipe.Name
+            Form.LBL_PipeSpec.Text = Trim(Pipe.Material & " " & Pipe.Size & " " & Pipe.MaterialType)
             Form.LBL_PipeDiameter.Text = Format(Pipe.IDFeet(diaChangeEnum.diaSolver) * 12, "0.000") & " in"
             Form.LBL_Diameter_Feet.Text = Format(Pipe.IDFeet(diaChangeEnum.diaSolver), "0.0000") & " feet"
             Form.LBL_BaseArea.Text = Format(Pipe.Area(diaChangeEnum.diaSolver) * 144, "0.000") & " in2"

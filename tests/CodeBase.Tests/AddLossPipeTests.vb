@@ -1,0 +1,147 @@
+Imports System.Threading
+Imports System.Windows.Forms
+Imports C1.Win.C1FlexGrid.Classic
+
+''' <summary>
+''' Pipe fittings and losses: the window opened for a pipe the way its command opens it, driven as
+''' a user drives it, and the K the pipe then gives the solver.
+''' </summary>
+Public Class AddLossPipeTests
+
+    ' A 4 in. schedule 40 pipe: fT of clean commercial steel 0.25 / log10(0.00015 / (3.7 D))^2.
+    Private Const D As Double = 4.026 / 12
+    Private Shared ReadOnly fT As Double = 0.25 / Math.Log10(0.00015 / (3.7 * D)) ^ 2
+
+    Private Shared Function NewPipe(ByVal LossString As String) As CPipe
+        GlobalMod.LanguageObj = New CLanguage
+        WORKMOD.InitializeProjectObjects()
+        ReDim Preserve PipeObj(1)
+        PipeObj(1) = New CPipe With {.Number = 1, .Name = "Main", .PipeLossString = LossString}
+        PipeObj(1).IDFeet(diaChangeEnum.diaInput) = D
+        Return PipeObj(1)
+    End Function
+
+    ''' <summary>
+    ''' Opens the window for pipe 1 through EditPipeFittingsAndLosses; Drive works in it while it is
+    ''' shown (Drive closes it). Errors in Drive are handed back.
+    ''' </summary>
+    Private Shared Sub EditPipe(ByVal Drive As Action(Of AddLossPipeForm))
+        Dim Failure As Exception = Nothing
+        Dim t As New Thread(
+            Sub()
+                Dim Timer As New Windows.Forms.Timer With {.Interval = 100}
+                AddHandler Timer.Tick,
+                    Sub()
+                        For Each f As Form In Application.OpenForms
+                            Dim Form As AddLossPipeForm = TryCast(f, AddLossPipeForm)
+                            If Form IsNot Nothing AndAlso Form.Visible Then
+                                Timer.Stop()
+                                Try
+                                    Drive(Form)
+                                Catch ex As Exception
+                                    Failure = ex
+                                    Form.Close()
+                                End Try
+                                Exit For
+                            End If
+                        Next
+                    End Sub
+                Timer.Start()
+                Try
+                    EditPipeFittingsAndLosses(1)
+                Catch ex As Exception
+                    Failure = ex
+                End Try
+                Timer.Stop()
+            End Sub)
+        t.SetApartmentState(ApartmentState.STA)
+        t.Start()
+        t.Join()
+        If Failure IsNot Nothing Then Throw New Exception("In the fittings and losses window", Failure)
+    End Sub
+
+    ''' <summary>Types Text into the quantity cell of the grid row of loss item ID, as a user does.</summary>
+    Private Shared Sub TypeQuantity(ByVal Grid As C1FlexGridClassic, ByVal ID As Integer, ByVal Text As String)
+        Dim Row As Integer = Enumerable.Range(1, Grid.Rows - 1).First(Function(r) CStr(Grid.RowData(r)) = "i" & ID)
+        Grid.Row = Row
+        Grid.Col = 1
+        Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        GetType(C1.Win.C1FlexGrid.C1FlexGrid).GetMethod("StartEdit", Flags).Invoke(Grid, {Text})
+        GetType(C1.Win.C1FlexGrid.C1FlexGrid).GetMethod("FinishEdit", Flags).Invoke(Grid, {True})
+    End Sub
+
+    <Fact>
+    Public Sub LossesChosenForAPipeGoIntoItsKAndComeBackWhenReopened()
+        Dim Pipe As CPipe = NewPipe("")
+        Dim Summary As New List(Of String)
+        EditPipe(
+            Sub(Form)
+                Form.TAB_Losses.SelectedTab = Form.TAB_Bends
+                TypeQuantity(Form.GRD_AddLoss_Bends, 100001, "2")
+                Form.TAB_Losses.SelectedTab = Form.TAB_Valves
+                TypeQuantity(Form.GRD_AddLoss_Valves, 204001, "1")
+                Form.TAB_Losses.SelectedTab = Form.TAB_AreaChanges
+                Form.OPT_AreaChangeType_Exp_to_LargerArea.Checked = True
+                Form.CMB_AreaChangeAreaRatio.SelectedIndex = Form.CMB_AreaChangeAreaRatio.FindStringExact("2.00")
+                Form.BTN_AddLoss.PerformClick()
+                Form.TAB_Losses.SelectedTab = Form.TAB_Summary
+                Form.TXT_AdditionalLoss.Text = "0.5"
+                Form.BTN_OK.PerformClick()
+            End Sub)
+        Assert.Equal("100001:2 204001:1 4:1:180:2 800:1:0.5:-1", Pipe.PipeLossString)
+        ' Two 90 deg. elbows 30 fT each, a gate valve 8 fT, an abrupt expansion to twice the area
+        ' (1 - 1/2)^2 = 0.25 on the pipe's velocity, and 0.5.
+        Dim K As Double = 68 * fT + 0.25 + 0.5
+        Assert.Equal(K, Pipe.AddLossK(), 3)
+
+        EditPipe(
+            Sub(Form)
+                Assert.Equal(Format(K, "Fixed"), Form.LBL_TotalLossFactor.Text)
+                For i As Integer = 0 To Form.LST_Summary.Items.Count - 1
+                    Summary.Add(Form.LST_Summary.GetItemText(Form.LST_Summary.Items(i)))
+                Next
+                Form.BTN_OK.PerformClick()
+            End Sub)
+        Assert.Equal("100001:2 204001:1 4:1:180:2 800:1:0.5:-1", Pipe.PipeLossString)
+        Assert.Contains("BENDS", Summary)
+        Assert.Contains("VALVES", Summary)
+    End Sub
+
+    <Fact>
+    Public Sub EveryCategoryIsSummarisedAndKept()
+        Dim Losses As String = "100001:1 205001:1 300001:1 400004:1 500002:1 602001:1 700001:4"
+        Dim Pipe As CPipe = NewPipe(Losses)
+        Dim Summary As New List(Of String)
+        EditPipe(
+            Sub(Form)
+                For i As Integer = 0 To Form.LST_Summary.Items.Count - 1
+                    Summary.Add(Form.LST_Summary.GetItemText(Form.LST_Summary.Items(i)))
+                Next
+                Form.BTN_OK.PerformClick()
+            End Sub)
+        Assert.Equal({"BENDS", "VALVES", "CHECK VALVES", "ORIFICES", "ENTRANCES/EXITS", "OTHER", "FLANGES"},
+                     Summary.Where(Function(s) s <> "" And Not s.StartsWith(" ")).ToArray)
+        Assert.Equal(Losses, Pipe.PipeLossString)
+        ' Flanges add no K.
+        Assert.Equal((30 + 340 + 100) * fT + 29.69 + 0.5 + 1.65, Pipe.AddLossK(), 3)
+    End Sub
+
+    <Fact>
+    Public Sub AreaChangeKOnThePipesVelocity()
+        ' Abrupt contraction into the pipe from twice its area: 0.5 (1 - 1/2) = 0.25.
+        Assert.Equal(0.25, NewPipe("3:1:180:2").AddLossK(), 4)
+        ' 30 deg. cone from half the area into the pipe: 2.6 sin 15 deg. (1 - 0.5)^2 / 0.5^2.
+        Assert.Equal(2.6 * Math.Sin(Math.PI / 12), NewPipe("2:1:30:0.5").AddLossK(), 4)
+        ' The window shows the same K for an area change as the pipe gives.
+        Assert.Equal(CSng(0.25), Calc_PipeAreaChange_K(3, 180, 2) / 4)
+    End Sub
+
+    <Fact>
+    Public Sub UnknownLossItemAddsNothingAndIsDropped()
+        Dim Pipe As CPipe = NewPipe("999999:3 800:1:0.5:-1")
+        Assert.Equal(0.5, Pipe.AddLossK(), 4)
+        EditPipe(Sub(Form) Form.BTN_OK.PerformClick())
+        Assert.Equal("800:1:0.5:-1", Pipe.PipeLossString)
+    End Sub
+
+End Class
