@@ -279,10 +279,11 @@ Err_Renamed:
                                     SerialNumber = CommonStrings.RightX(.RowData(iLoop), 1)
                                     FoundItemSerialNumber = False
                                     If CommonNumbers.CInteger(SerialNumber, FoundItemSerialNumber) = mCatNumber Then
-                                        .TextMatrix(iLoop, 1) = ""
+                                        .Row = iLoop : .Col = 1 : .TextMatrix(iLoop, 1) = ""
                                         ' Writing the cell from code raises no edit event, so the
-                                        ' grid's AfterEdit handler is called directly to run the
-                                        ' same handling as a user clearing the cell.
+                                        ' cell is made current and the grid's AfterEdit handler,
+                                        ' which works on the current cell, is called directly to run
+                                        ' the same handling as a user clearing the cell.
                                         Call GRD_AddLoss_Bends_AfterEdit(GRD_AddLoss_Bends, New C1.Win.C1FlexGrid.RowColEventArgs(iLoop, 1))
 
                                     End If
@@ -298,7 +299,7 @@ Err_Renamed:
                                     SerialNumber = CommonStrings.RightX(.RowData(iLoop), 1)
                                     FoundItemSerialNumber = False
                                     If CommonNumbers.CInteger(SerialNumber, FoundItemSerialNumber) = mCatNumber Then
-                                        .TextMatrix(iLoop, 1) = ""
+                                        .Row = iLoop : .Col = 1 : .TextMatrix(iLoop, 1) = ""
                                         Call GRD_AddLoss_Valves_AfterEdit(GRD_AddLoss_Valves, New C1.Win.C1FlexGrid.RowColEventArgs(iLoop, 1))
                                     End If
                                 End If
@@ -312,7 +313,7 @@ Err_Renamed:
                                     SerialNumber = CommonStrings.RightX(.RowData(iLoop), 1)
                                     FoundItemSerialNumber = False
                                     If CommonNumbers.CInteger(SerialNumber, FoundItemSerialNumber) = mCatNumber Then
-                                        .TextMatrix(iLoop, 1) = ""
+                                        .Row = iLoop : .Col = 1 : .TextMatrix(iLoop, 1) = ""
                                         Call GRD_AddLoss_CheckValves_AfterEdit(GRD_AddLoss_CheckValves, New C1.Win.C1FlexGrid.RowColEventArgs(iLoop, 1))
 
                                     End If
@@ -328,7 +329,7 @@ Err_Renamed:
                                     SerialNumber = CommonStrings.RightX(.RowData(iLoop), 1)
                                     FoundItemSerialNumber = False
                                     If CommonNumbers.CInteger(SerialNumber, FoundItemSerialNumber) = mCatNumber Then
-                                        .TextMatrix(iLoop, 1) = ""
+                                        .Row = iLoop : .Col = 1 : .TextMatrix(iLoop, 1) = ""
                                         Call GRD_AddLoss_Orifices_AfterEdit(GRD_AddLoss_Orifices, New C1.Win.C1FlexGrid.RowColEventArgs(iLoop, 1))
 
                                     End If
@@ -343,7 +344,7 @@ Err_Renamed:
                                     SerialNumber = CommonStrings.RightX(.RowData(iLoop), 1)
                                     FoundItemSerialNumber = False
                                     If CommonNumbers.CInteger(SerialNumber, FoundItemSerialNumber) = mCatNumber Then
-                                        .TextMatrix(iLoop, 1) = ""
+                                        .Row = iLoop : .Col = 1 : .TextMatrix(iLoop, 1) = ""
                                         Call GRD_AddLoss_EntranceExits_AfterEdit(GRD_AddLoss_EntranceExits, New C1.Win.C1FlexGrid.RowColEventArgs(iLoop, 1))
 
                                     End If
@@ -358,7 +359,7 @@ Err_Renamed:
                                     SerialNumber = CommonStrings.RightX(.RowData(iLoop), 1)
                                     FoundItemSerialNumber = False
                                     If CommonNumbers.CInteger(SerialNumber, FoundItemSerialNumber) = mCatNumber Then
-                                        .TextMatrix(iLoop, 1) = ""
+                                        .Row = iLoop : .Col = 1 : .TextMatrix(iLoop, 1) = ""
                                         Call GRD_AddLoss_Others_AfterEdit(GRD_AddLoss_Others, New C1.Win.C1FlexGrid.RowColEventArgs(iLoop, 1))
 
                                     End If
@@ -373,7 +374,7 @@ Err_Renamed:
                                     SerialNumber = CommonStrings.RightX(.RowData(iLoop), 1)
                                     FoundItemSerialNumber = False
                                     If CommonNumbers.CInteger(SerialNumber, FoundItemSerialNumber) = mCatNumber Then
-                                        .TextMatrix(iLoop, 1) = ""
+                                        .Row = iLoop : .Col = 1 : .TextMatrix(iLoop, 1) = ""
                                         Call GRD_AddLoss_Flanges_AfterEdit(GRD_AddLoss_Flanges, New C1.Win.C1FlexGrid.RowColEventArgs(iLoop, 1))
 
                                     End If

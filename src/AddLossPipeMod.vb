@@ -23,7 +23,11 @@ Public Module AddLossPipeMod
             Form.LBL_Diameter_Feet.Text = Format(Pipe.IDFeet(diaChangeEnum.diaSolver), "0.0000") & " feet"
             Form.LBL_BaseArea.Text = Format(Pipe.Area(diaChangeEnum.diaSolver) * 144, "0.000") & " in2"
             Form.SetInitialInfo()
-            If Form.ShowDialog() = DialogResult.OK Then Pipe.PipeLossString = Form.BuildLossDataString()
+            If Form.ShowDialog() = DialogResult.OK Then
+                Dim LossString As String = Form.BuildLossDataString()
+                If LossString <> Pipe.PipeLossString Then ModelSavedFlag = False
+                Pipe.PipeLossString = LossString
+            End If
         End Using
     End Sub
 

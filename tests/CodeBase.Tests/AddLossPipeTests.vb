@@ -127,6 +127,19 @@ Public Class AddLossPipeTests
     End Sub
 
     <Fact>
+    Public Sub ItemDeletedFromTheSummaryLeavesThePipe()
+        Dim Pipe As CPipe = NewPipe("100001:2 204001:1")
+        EditPipe(
+            Sub(Form)
+                Form.LST_Summary.SelectedIndex = 1
+                Form.BTN_DeleteSummary.PerformClick()
+                Assert.Equal(Format(8 * fT, "Fixed"), Form.LBL_TotalLossFactor.Text)
+                Form.BTN_OK.PerformClick()
+            End Sub)
+        Assert.Equal("204001:1", Pipe.PipeLossString)
+    End Sub
+
+    <Fact>
     Public Sub AreaChangeKOnThePipesVelocity()
         ' Abrupt contraction into the pipe from twice its area: 0.5 (1 - 1/2) = 0.25.
         Assert.Equal(0.25, NewPipe("3:1:180:2").AddLossK(), 4)
