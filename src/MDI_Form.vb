@@ -11,6 +11,7 @@ Partial Public Class MDI_Form
     Friend WithEvents tb_File_Exit As New ToolStripMenuItem("E&xit")
     Friend tb_Edit As New ToolStripMenuItem("&Edit")
     Friend WithEvents tb_Edit_Renumber As New ToolStripMenuItem("&Renumber")
+    Friend WithEvents tb_Edit_PipeFittings As New ToolStripMenuItem("Pipe &Fittings && Losses...")
     Friend tb_View As New ToolStripMenuItem("&View")
     Friend WithEvents tb_View_Zoom As New ToolStripMenuItem("&Zoom...")
     Friend tb_View_SelectGraphData As New ToolStripMenuItem("Select &Graph Data...") With {.Enabled = False}
@@ -57,7 +58,7 @@ Partial Public Class MDI_Form
         StartPosition = FormStartPosition.CenterScreen
         tb_File.DropDownItems.AddRange(New ToolStripItem() {tb_File_SmartPlant, New ToolStripSeparator, tb_File_Exit})
         tb_View.DropDownItems.Add(tb_View_SelectGraphData)
-        tb_Edit.DropDownItems.Add(tb_Edit_Renumber)
+        tb_Edit.DropDownItems.AddRange(New ToolStripItem() {tb_Edit_PipeFittings, tb_Edit_Renumber})
         tb_View.DropDownItems.Add(tb_View_Zoom)
         tb_Analysis.DropDownItems.AddRange(New ToolStripItem() {tb_Analysis_RunModel, New ToolStripSeparator, tb_Analysis_OptimizationControl, tb_Analysis_CostSettings})
         tb_Tools.DropDownItems.AddRange(New ToolStripItem() {tb_Tools_BayerLiquors, TB_DEVELOPER_SOLVERERRORTRAPPING})
@@ -165,6 +166,19 @@ Partial Public Class MDI_Form
 
     Private Sub tb_Edit_Renumber_Click(sender As Object, e As EventArgs) Handles tb_Edit_Renumber.Click
         SetForRenumber(True)
+    End Sub
+
+    ''' <summary>
+    ''' Fittings and losses of the pipe selected in the workspace.
+    ''' </summary>
+    Private Sub tb_Edit_PipeFittings_Click(sender As Object, e As EventArgs) Handles tb_Edit_PipeFittings.Click
+        Dim pipe As Integer = 0
+        If SelectPipeArray IsNot Nothing Then pipe = SelectPipeArray.FirstOrDefault(Function(i) i > 0)
+        If pipe = 0 Then
+            MsgBox("Select a pipe in the Workspace first.", MsgBoxStyle.Information, AFTAppName)
+        Else
+            EditPipeFittingsAndLosses(pipe)
+        End If
     End Sub
 
     Private Sub tb_View_Zoom_Click(sender As Object, e As EventArgs) Handles tb_View_Zoom.Click
