@@ -456,8 +456,9 @@ Public Module OUTPUT
         Return COMPDATA.PipeOutputParams(ParamID).DefaultUnits
     End Function
 
-    ''' <summary>True when any pipe exchanges heat with its surroundings (heat transfer model other than adiabatic).</summary>
+    ''' <summary>True when the solve carries temperatures (a gas always has them, unless the energy balance is off) or any pipe exchanges heat with its surroundings.</summary>
     Public Function IsHeatTransferModeled() As Boolean
+        If COMPDATA.SolutionData.EnergyBalance Then Return True
         If PipeObj Is Nothing Then Return False
         For i As Integer = 1 To UBound(PipeObj)
             If PipeObj(i) IsNot Nothing AndAlso PipeObj(i).HeatTransferModel <> 0 Then Return True

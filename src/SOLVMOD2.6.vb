@@ -24,7 +24,7 @@ Partial Module SOLVMOD2
             P1 = PressureLimit(P1)
             a_s = CSng(SteamCalcProp(FLUID.stmcalcPropEnum.stmcalcPressure, FLUID.stmcalcPropEnum.stmcalcTemperature, FLUID.stmcalcPropEnum.stmcalcSonicVelocity, P1, T1))
         Else
-            If COMPDATA.SystemData.SonicSpeedAccuracy = 2 Then
+            If COMPDATA.SystemData.SonicSpeedAccuracy = 2 Or COMPDATA.SystemData.DatabaseSource <> 2 Then
                 a_s = CSng(a_calc(T1, Z1, GAMMA, Rg))
             Else
                 P1 = PressureLimit(P1)

@@ -218,6 +218,8 @@ Partial Module SolveMod
         JctCanSetLegPressure = False
         With JctObj(JctIndex)
             Select Case .JctType
+                Case CJctCommon.jcttypeEnum.jctTypeTank, CJctCommon.jcttypeEnum.jctSOURCE
+                    JctCanSetLegPressure = .IsReferencePressure()
                 Case CJctCommon.jcttypeEnum.jctTypeXpointer
                     JctCanSetLegPressure = True
                 Case CJctCommon.jcttypeEnum.jctTypeCheckValve
