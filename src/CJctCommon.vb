@@ -622,4 +622,8 @@ Public Class CJctCommon
         Return 0.0#
     End Function
 
+    ''' <summary>The centre of the junction's icon in the workspace, in pixels (the model file keeps it).</summary>
+    Public XLocation As Single
+    Public YLocation As Single
+
 End Class

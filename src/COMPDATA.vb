@@ -260,7 +260,7 @@ Public Module COMPDATA
         ' 2 Mach number march (3 length march, 4 and 5 the two combined, 6 lumped adiabatic, 7 lumped isothermal)
         Public SolutionMethod As Integer = 2
         Public MatrixMethod As Integer
-        Public FlowType As Integer
+        Public FlowType As Integer = 1
         Public AbsFlow As Double = 0.0001
         Public AbsFlowType As Integer
         Public RelFlow As Double = 0.0001

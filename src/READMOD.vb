@@ -113,4 +113,254 @@ Public Module READMOD
         Loop
     End Sub
 
+    ''' <summary>
+    ''' LoadHeadingData for a file read through AFTFile: loads the lines of the section Heading
+    ''' (up to the next heading or blank line) for GetInputLine; NumberOfRecords gets their count,
+    ''' -1 when the heading is missing.
+    ''' </summary>
+    Public Sub LoadHeadingDataFromFile(ByVal File As AFTFile, ByVal Heading As String, ByRef NumberOfRecords As Integer)
+        SectionLines.Clear()
+        NumberOfRecords = -1
+        File.CurrentLine = 0
+        If File.Find(ToUpperAFT(Heading.Trim), False) < 0 Then Exit Sub
+        File.Readline()
+        Do While Not File.EOF
+            Dim line As String = File.Readline()
+            If line.Trim.StartsWith("[") Or line.Trim = "" Then Exit Do
+            SectionLines.Add(line)
+        Loop
+        NumberOfRecords = SectionLines.Count
+    End Sub
+
+    ''' <summary>
+    ''' Reads the model file FileName (written by WRITEMOD.WriteModelFile) and makes it the model
+    ''' in the workspace. Nothing changes when the file cannot be read: ErrorText then says why and
+    ''' the result is False.
+    ''' </summary>
+    Public Function ReadModelFile(ByVal FileName As String, ByRef ErrorText As String) As Boolean
+        Dim Msg As String = ""
+        Dim File As New AFTFile(newFreeFile(), FileName, Msg)
+        ErrorText = ""
+        If Msg <> "" Then
+            ErrorText = Msg
+            Return False
+        End If
+        If File.EOF OrElse Not String.Equals(File.Readline.Trim, WRITEMOD.ModelFileHeader(), StringComparison.OrdinalIgnoreCase) Then
+            ErrorText = "The file is not a " & AFTAppName & " model file."
+            Return False
+        End If
+
+        Dim System As New CSystemData, Solution As New CSolutionData, Parameters As New CParameterData
+        Dim Records As List(Of Dictionary(Of String, String))
+        Dim Jcts As New List(Of CJctCommon), Pipes As New List(Of CPipe)
+        Dim Key As String, Value As String = "", Found As Integer, Desc As String = ""
+        Try
+            LoadHeadingDataFromFile(File, "[SYSTEM]", Found)
+            GetInputLine("Fluid", Found, Value, Desc)
+            If Found > 0 Then
+                System.ProjectFluid(1) = FLUID.LoadStandardFluid(Value)
+                If System.ProjectFluid(1) Is Nothing Then Throw New FormatException("The fluid " & Value & " is not in the fluid data.")
+            End If
+            SetObjectData(System, SectionPairs(), "[SYSTEM]")
+            LoadHeadingDataFromFile(File, "[SOLUTION]", Found)
+            SetObjectData(Solution, SectionPairs(), "[SOLUTION]")
+            LoadHeadingDataFromFile(File, "[UNITS]", Found)
+            For Each Pair As KeyValuePair(Of String, String) In SectionPairs()
+                Parameters.PreferredUnits(CInt(Pair.Key.Replace("PreferredUnits", ""))) = Pair.Value
+            Next
+
+            Records = ReadRecords(File, "[JUNCTIONS]", "NumberOfJunctions", "Junction")
+            For Each Data As Dictionary(Of String, String) In Records
+                Dim Jct As New CJctCommon
+                SetObjectData(Jct, Data, "Junction " & Data("Number"))
+                Jct.JctElevation(0) = RecordNumber(Data, "Elevation")
+                Dim TypeData As New Dictionary(Of String, String)
+                For Each Key In Data.Keys
+                    If Key.StartsWith("Data.") Then TypeData(Key.Substring(5)) = Data(Key)
+                Next
+                SetObjectData(Jct.SpecificJunctionType, TypeData, "Junction " & Jct.Number)
+                If Jcts.Exists(Function(j) j.Number = Jct.Number) Then Throw New FormatException("Junction " & Jct.Number & " is given twice.")
+                Jcts.Add(Jct)
+            Next
+
+            Records = ReadRecords(File, "[PIPES]", "NumberOfPipes", "Pipe")
+            If Records.Count > MaxAllowedPipes And MaxAllowedPipes > 0 Then Throw New FormatException("The model has " & Records.Count & " pipes; this edition allows " & MaxAllowedPipes & ".")
+            For Each Data As Dictionary(Of String, String) In Records
+                Dim Pipe As New CPipe
+                SetObjectData(Pipe, Data, "Pipe " & Data("Number"))
+                Pipe.IDFeet(diaChangeEnum.diaInput) = RecordNumber(Data, "IDFeet")
+                Pipe.DuctWidthFeet(diaChangeEnum.diaInput) = RecordNumber(Data, "DuctWidthFeet")
+                Pipe.DuctHeightFeet(diaChangeEnum.diaInput) = RecordNumber(Data, "DuctHeightFeet")
+                Pipe.eps(diaChangeEnum.diaInput) = RecordNumber(Data, "RoughnessFeet")
+                Pipe.RoughnessSelect(diaChangeEnum.diaInput) = RecordNumber(Data, "Roughness")
+                Pipe.RoughnessUnitsSelect(diaChangeEnum.diaInput) = If(Data.ContainsKey("RoughnessUnits"), Data("RoughnessUnits"), "")
+                Pipe.DesignFactor(diaChangeEnum.diaInput) = If(Data.ContainsKey("DesignFactor"), RecordNumber(Data, "DesignFactor"), 1)
+                For Each Key In New String() {"Upstream", "Downstream"}
+                    Dim JctNumber As Integer = CInt(RecordNumber(Data, Key))
+                    Dim J As Integer = Jcts.FindIndex(Function(jj) jj.Number = JctNumber) + 1
+                    If J = 0 Then Throw New FormatException("Pipe " & Pipe.Number & " connects to junction " & JctNumber & ", which the model does not have.")
+                    Jcts(J - 1).NumberOfPipes += 1
+                    Jcts(J - 1).PipeIndexSigned(Jcts(J - 1).NumberOfPipes) = If(Key = "Upstream", 1, -1) * (Pipes.Count + 1)
+                    If Key = "Upstream" Then Pipe.UpstreamJctIndex = J Else Pipe.DownstreamJctIndex = J
+                Next
+                If Pipes.Exists(Function(pp) pp.Number = Pipe.Number) Then Throw New FormatException("Pipe " & Pipe.Number & " is given twice.")
+                Pipes.Add(Pipe)
+            Next
+        Catch ex As Exception When TypeOf ex Is FormatException Or TypeOf ex Is InvalidCastException Or TypeOf ex Is OverflowException Or TypeOf ex Is KeyNotFoundException
+            ErrorText = ex.Message
+            Return False
+        End Try
+
+        ' The file is good: it becomes the model.
+        WORKMOD.SetupNewProject()
+        SystemData = System
+        SolutionData = Solution
+        ParameterData = Parameters
+        Jcts.Insert(0, New CJctCommon)
+        Pipes.Insert(0, New CPipe)
+        JctObj = Jcts.ToArray
+        PipeObj = Pipes.ToArray
+        MaxJctIndex = UBound(JctObj)
+        MaxPipeIndex = UBound(PipeObj)
+        For i As Integer = 1 To MaxPipeIndex
+            PipeObj(i).SetEndElevationsToJcts()
+        Next
+        LoadHeadingDataFromFile(File, "[GROUPS]", Found)
+        WkspGroups.ReadAllGroups(File.Number, Desc)
+        File.Close()
+        ProjectDir = IO.Path.GetDirectoryName(IO.Path.GetFullPath(FileName))
+        ProjectName = IO.Path.GetFileName(FileName)
+        ModelSavedFlag = True
+        GRAPHICS.GraphicsChange = True
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' The records ItemKey 1 to n of a section whose count is under CountKey, each as its
+    ''' "Key=Value" fields (tab separated).
+    ''' </summary>
+    Private Function ReadRecords(ByVal File As AFTFile, ByVal Heading As String, ByVal CountKey As String, ByVal ItemKey As String) As List(Of Dictionary(Of String, String))
+        Dim Records As New List(Of Dictionary(Of String, String))
+        Dim Found As Integer, Value As String = "", Desc As String = ""
+        LoadHeadingDataFromFile(File, Heading, Found)
+        GetInputLine(CountKey, Found, Value, Desc)
+        If Found = 0 Then Throw New FormatException("The section " & Heading & " or its " & CountKey & " is missing.")
+        For i As Integer = 1 To CInt(Value)
+            GetInputLine(ItemKey & " " & i, Found, Value, Desc)
+            If Found = 0 Then Throw New FormatException(ItemKey & " " & i & " is missing.")
+            Dim Data As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+            For Each Field As String In Value.Split(ControlChars.Tab)
+                Dim eq As Integer = Field.IndexOf("="c)
+                If eq > 0 Then Data(Field.Substring(0, eq).Trim) = Field.Substring(eq + 1)
+            Next
+            If Not Data.ContainsKey("Number") Then Throw New FormatException(ItemKey & " " & i & " has no number.")
+            RecordNumber(Data, "Number")
+            Records.Add(Data)
+        Next
+        Return Records
+    End Function
+
+    Private Function RecordNumber(ByVal Data As Dictionary(Of String, String), ByVal Key As String) As Double
+        Dim Value As Double
+        If Not Data.ContainsKey(Key) Then Return 0
+        If Not Double.TryParse(Data(Key), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, Value) Then
+            Throw New FormatException(Key & " of " & If(Data.ContainsKey("Number"), "object " & Data("Number"), "a record") & " is not a number: " & Data(Key))
+        End If
+        Return Value
+    End Function
+
+    ''' <summary>The "Key = value" lines of the loaded section.</summary>
+    Private Function SectionPairs() As Dictionary(Of String, String)
+        Dim Pairs As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        For Each Line As String In SectionLines
+            Dim eq As Integer = Line.IndexOf("="c)
+            If eq > 0 Then Pairs(Line.Substring(0, eq).Trim) = Line.Substring(eq + 1).Trim
+        Next
+        Return Pairs
+    End Function
+
+    ''' <summary>
+    ''' Sets the fields of Target named in Data (the fields WRITEMOD.ObjectFields writes); other
+    ''' keys are left for the caller. Where names the record in error messages.
+    ''' </summary>
+    Private Sub SetObjectData(ByVal Target As Object, ByVal Data As Dictionary(Of String, String), ByVal Where As String)
+        For Each Field As Reflection.FieldInfo In WRITEMOD.ObjectFields(Target)
+            If Data.ContainsKey(Field.Name) Then
+                Dim Text As String = Data(Field.Name)
+                Try
+                    If Field.FieldType.IsArray Then
+                        Dim Parts() As String = Text.Split(";"c)
+                        Dim Values As Array = Array.CreateInstance(Field.FieldType.GetElementType, Parts.Length)
+                        For i As Integer = 0 To Parts.Length - 1
+                            Values.SetValue(Convert.ChangeType(Parts(i), Field.FieldType.GetElementType, Globalization.CultureInfo.InvariantCulture), i)
+                        Next
+                        Field.SetValue(Target, Values)
+                    Else
+                        Field.SetValue(Target, Convert.ChangeType(Text, Field.FieldType, Globalization.CultureInfo.InvariantCulture))
+                    End If
+                Catch ex As Exception When TypeOf ex Is FormatException Or TypeOf ex Is InvalidCastException Or TypeOf ex Is OverflowException
+                    Throw New FormatException(Where & ": " & Field.Name & " cannot be " & Text & ".")
+                End Try
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Opens the model file FileName as the user's model, within the demo's limits (option 1 opens
+    ''' no files, option 3 only the example models); a file that cannot be read is reported and the
+    ''' model in the workspace stays. True when the file was opened.
+    ''' </summary>
+    Public Function OpenModelFile(ByVal FileName As String) As Boolean
+        Dim ErrorText As String = ""
+        If DemoType = 1 Then
+            MsgBox("Demo Option 1 does not open model files. Demo Option 3 opens the example models.", MsgBoxStyle.Information, AFTAppName)
+            Return False
+        End If
+        If DemoType = 3 AndAlso Not String.Equals(IO.Path.GetDirectoryName(IO.Path.GetFullPath(FileName)).TrimEnd("\"c, "/"c), ExamplesFolder().TrimEnd("\"c, "/"c), StringComparison.OrdinalIgnoreCase) Then
+            MsgBox("Demo Option 3 opens only the example models in " & ExamplesFolder() & ".", MsgBoxStyle.Information, AFTAppName)
+            Return False
+        End If
+        Cursor.Current = Cursors.WaitCursor
+        Dim Opened As Boolean = ReadModelFile(FileName, ErrorText)
+        Cursor.Current = Cursors.Default
+        If Not Opened Then
+            MsgBox("The model file " & FileName & " could not be opened:" & vbCrLf & vbCrLf & ErrorText, MsgBoxStyle.Exclamation, AFTAppName)
+            Return False
+        End If
+        If FORMMDI IsNot Nothing Then
+            FORMMDI.Text = AFTAppName & " - Demo Option " & DemoType & " - " & ProjectName
+            If FORMWorkspace IsNot Nothing Then FORMWorkspace.Invalidate()
+        End If
+        Return True
+    End Function
+
+    ''' <summary>The folder of the example models beside the program.</summary>
+    Public Function ExamplesFolder() As String
+        Return IO.Path.Combine(My.Application.Info.DirectoryPath, "Examples")
+    End Function
+
+    ''' <summary>File, Open...: asks for a model file and opens it.</summary>
+    Public Sub OpenProjectDialog()
+        If DemoType = 1 Then
+            OpenModelFile("")
+            Exit Sub
+        End If
+        With FORMMDI.CMDialogOpen
+            .Title = "Open Model"
+            .Filter = "Model Files (*." & WRITEMOD.ModelFileExtension & ")|*." & WRITEMOD.ModelFileExtension & "|All Files (*.*)|*.*"
+            .FilterIndex = 1
+            .DefaultExt = WRITEMOD.ModelFileExtension
+            .CheckPathExists = True
+            .FileName = ""
+            .InitialDirectory = If(DemoType = 3, ExamplesFolder(), ProjectDir)
+            If .ShowDialog(FORMMDI) <> DialogResult.OK Then Exit Sub
+            OpenModelFile(.FileName)
+        End With
+    End Sub
+
+    ''' <summary>Opens the model ProjectName in ProjectDir again (batch runs of a file list).</summary>
+    Public Sub OldProject()
+        OpenModelFile(IO.Path.Combine(ProjectDir, ProjectName))
+    End Sub
+
 End Module

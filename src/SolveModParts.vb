@@ -519,24 +519,6 @@ Partial Module SolveMod
 #Region "Files"
 
     ''' <summary>
-    ''' Models are not saved by this edition; the run goes on with the model as it is.
-    ''' </summary>
-    Public Sub SaveProjectDialog(ByRef SaveFlag As Boolean)
-        SaveFlag = False
-        ModelSavedFlag = False
-    End Sub
-
-    Public Sub SaveProjectAsDialog(ByRef Cancelled As Boolean)
-        Cancelled = False
-    End Sub
-
-    Public Sub OldProject()
-    End Sub
-
-    Public Sub SaveBuildFile(ByVal FileNum As Integer, ByVal Mode As Integer, ByVal Quiet As Boolean)
-    End Sub
-
-    ''' <summary>
     ''' Writes the output window's general lists to a text file.
     ''' </summary>
     Public Sub SaveOutputFile(ByVal FileName As String, ByVal Window As Integer)

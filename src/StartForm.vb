@@ -339,6 +339,7 @@ Friend Class StartForm
             End If
 
             VERSION.SetupDemo()
+            If CommandLineFile.EndsWith("." & WRITEMOD.ModelFileExtension, StringComparison.OrdinalIgnoreCase) Then READMOD.OpenModelFile(CommandLineFile)
             If GlobalMod.GeneralDebugFlag = GlobalMod.gendebugEnum.gendebugStatup Then WriteDebugLineToFile("Unloading Start Form", 0, "", 1, 0)
 
 

@@ -63,6 +63,7 @@ Public Module VERSION
         End If
         If DemoType = 1 Then MaxAllowedPipes = 5 Else MaxAllowedPipes = 99999
         FORMMDI.Text = AFTAppName & " - Demo Option " & DemoType & " - " & ProjectName
+        If DemoType = 3 AndAlso chooser.FileToOpen <> "" Then READMOD.OpenModelFile(chooser.FileToOpen)
         chooser.Dispose()
     End Sub
 
