@@ -58,6 +58,7 @@ Public Class AFTFile
                     lineslist.Add(aux.ToString)
                 End If
             End While
+            aFTtextComplete.Close()
             mLines = lineslist.ToArray
 
             mName = path

@@ -48,7 +48,7 @@ Public Class CScenarioManager
     Public NumMSOutputScenarios As Integer
     Public MSOutputScenarioIndex() As Integer = {0}
     Public MSOutputScenarioColor() As Color = {Color.White}
-    Public MSOutputScenarioError() As Integer = {0}
+    Public MSOutputScenarioError() As Integer = {0, 0}
 
     Public ReadOnly Property NumScenarios() As Integer
         Get

@@ -101,11 +101,9 @@ Public Module CommonControls
 
     ''' <summary>Removes the page of that name from a tab control, if it has one.</summary>
     Public Sub RemoveTabFromTabStrip(ByVal Tabs As Object, ByVal PageName As String)
-        For i As Integer = CInt(Tabs.TabPages.Count) - 1 To 0 Step -1
-            Dim page As Control = CType(Tabs.TabPages(i), Control)
-            If String.Equals(page.Name, PageName, StringComparison.OrdinalIgnoreCase) Then
-                Tabs.TabPages.Remove(page)
-            End If
+        Dim Pages As TabControl.TabPageCollection = CType(Tabs, TabControl).TabPages
+        For i As Integer = Pages.Count - 1 To 0 Step -1
+            If String.Equals(Pages(i).Name, PageName, StringComparison.OrdinalIgnoreCase) Then Pages.RemoveAt(i)
         Next
     End Sub
 

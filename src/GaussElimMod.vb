@@ -20,8 +20,20 @@ Public Module GaussElimMod
         End Select
     End Function
 
+    ' The largest entry of the matrix being solved: a pivot below 1E-12 of it is round-off of zero.
+    Private MatrixScale As Double
+
+    Private Sub SetMatrixScale(ByVal DF(,) As Double, ByVal N As Integer)
+        MatrixScale = 0
+        For i As Integer = 1 To N
+            For j As Integer = 1 To N
+                MatrixScale = Math.Max(MatrixScale, Math.Abs(DF(i, j)))
+            Next
+        Next
+    End Sub
+
     Private Function IsSingular(ByVal Pivot As Double) As Boolean
-        Return Pivot = 0 OrElse Double.IsNaN(Pivot) OrElse Double.IsInfinity(Pivot)
+        Return Math.Abs(Pivot) <= 0.000000000001 * MatrixScale OrElse Double.IsNaN(Pivot) OrElse Double.IsInfinity(Pivot)
     End Function
 
     Private Sub SetMatrixError()
@@ -30,6 +42,7 @@ Public Module GaussElimMod
 
     ''' <summary>Gauss elimination in the given row order, then back substitution.</summary>
     Public Sub GaussElimStandard(ByVal DF(,) As Double, ByVal F() As Double, ByVal N As Integer)
+        SetMatrixScale(DF, N)
         For k As Integer = 1 To N - 1
             If IsSingular(DF(k, k)) Then SetMatrixError() : Exit Sub
             For i As Integer = k + 1 To N
@@ -75,6 +88,7 @@ Public Module GaussElimMod
 
     ''' <summary>Gauss-Jordan elimination with partial pivoting.</summary>
     Public Sub GaussElimWithPivoting(ByVal DF(,) As Double, ByVal F() As Double, ByVal N As Integer)
+        SetMatrixScale(DF, N)
         For k As Integer = 1 To N
             PivotRow(DF, F, N, k)
             Dim pivot As Double = DF(k, k)
@@ -96,6 +110,7 @@ Public Module GaussElimMod
 
     ''' <summary>LU decomposition with partial pivoting (L below, U on and above the diagonal), then forward and back substitution.</summary>
     Public Sub LUD(ByVal DF(,) As Double, ByVal F() As Double, ByVal N As Integer)
+        SetMatrixScale(DF, N)
         Dim order(N) As Integer
         For i As Integer = 1 To N
             order(i) = i

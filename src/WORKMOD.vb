@@ -8,6 +8,9 @@ Public Module WORKMOD
         PipeObj(0) = New CPipe
         ReDim JctObj(0)
         JctObj(0) = New CJctCommon
+        MaxPipeIndex = 0
+        MaxJctIndex = 0
+        WkspGroups.ClearAllGroups()
     End Sub
 
     ''' <summary>

@@ -1,0 +1,191 @@
+Imports System.Threading
+Imports System.Windows.Forms
+
+''' <summary>
+''' The program's state as its start sets it up (settings, units, the main window with its
+''' primary windows, a new model), for tests that open, save and solve models. Actions run on an
+''' STA thread; a timer answers the dialogs the program shows while they run.
+''' </summary>
+Friend Module TestProgram
+
+    ''' <summary>The dialogs answered during the last Run: captions of message boxes, "PressureNotDefined:" with the listed junctions, "Iterate".</summary>
+    Friend Answered As New List(Of String)
+
+    Friend Sub SetUp(ByVal Demo As Integer)
+        COMPDATA.LoadModuleStartDefaults() : COMPDATA.Initialize() : UNITS.SetUpUnitArray()
+        OUTPUT.SetUpOutputParamObjects()
+        StringObj = New clsString
+        AllJctTypeObj = New CJctCommon
+        AllJctTypeObj.SetObjWithAllJctTypes()
+        GeneralPipeDataObj = New CPipe
+        LanguageObj = New CLanguage
+        FORMMDI = New MDI_Form
+        FORMMenus = FORMMDI
+        FORMMDI.Initiialize()
+        FORMMDI.ShowMainForms()
+        Optimization.PipeConstraints = New CConstraintManager
+        Optimization.PumpConstraints = New CConstraintManager
+        Optimization.CVConstraints = New CConstraintManager
+        Optimization.JctConstraints = New CConstraintManager
+        TransOutFile = New CTransientOutput
+        WORKMOD.InitializeProjectObjects()
+        WORKMOD.SetupNewProject()
+        DemoType = Demo
+        MaxAllowedPipes = If(Demo = 1, 5, 99999)
+    End Sub
+
+    ''' <summary>Runs Action on an STA thread with the dialog answering timer going; returns the text of any exception.</summary>
+    Friend Function Run(ByVal Action As Action) As String
+        Dim ErrorText As String = ""
+        Answered.Clear()
+        Dim t As New Thread(
+            Sub()
+                Dim Answer As New Windows.Forms.Timer With {.Interval = 100}
+                AddHandler Answer.Tick, AddressOf AnswerDialogs
+                Answer.Start()
+                Try
+                    Action()
+                Catch ex As Exception
+                    ErrorText = ex.ToString
+                End Try
+                Answer.Stop()
+                For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) Not x.InvokeRequired).ToList
+                    f.Close()
+                Next
+            End Sub)
+        t.SetApartmentState(ApartmentState.STA)
+        t.Start()
+        t.Join()
+        Return ErrorText
+    End Function
+
+    Private Sub AnswerDialogs(sender As Object, e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
+            If f.InvokeRequired OrElse Not f.Visible Then Continue For
+            If TypeOf f Is IterateForm Then
+                With CType(f, IterateForm)
+                    If .BTN_ViewOutput.Enabled Then
+                        Answered.Add("Iterate")
+                        .BTN_ViewOutput.PerformClick()
+                    ElseIf .BTN_Cancel.Text = "&Close" Then
+                        Answered.Add("Iterate")
+                        .BTN_Cancel.PerformClick()
+                    End If
+                End With
+            ElseIf TypeOf f Is PressureNotDefinedForm Then
+                With CType(f, PressureNotDefinedForm).GRD_PressuresNotDefined
+                    Dim Jcts As New List(Of String)
+                    For r As Integer = 1 To .Rows - 1
+                        Jcts.Add(.get_TextMatrix(r, 0).Trim & " " & .get_TextMatrix(r, 2).Trim)
+                    Next
+                    Answered.Add("PressureNotDefined:" & String.Join(",", Jcts))
+                End With
+                f.Close()
+            ElseIf f.GetType.Name = "MessageBoxForm" Then
+                Answered.Add(f.Text)
+                f.Close()
+            End If
+        Next
+    End Sub
+
+    Friend Function Example(ByVal Name As String) As String
+        Return IO.Path.Combine(READMOD.ExamplesFolder(), Name & ".mdl")
+    End Function
+
+    ''' <summary>Writes a model file of one pipe between two tanks (pressures in psia, 70 deg. F).</summary>
+    Friend Function TwoTankFile(ByVal P1 As Double, ByVal P2 As Double, ByVal LengthFeet As Double, ByVal IDFeet As Double, ByVal RoughnessFeet As Double) As String
+        Dim T As Char = ControlChars.Tab
+        Dim Path As String = IO.Path.GetTempFileName()
+        Dim Inv As IFormatProvider = Globalization.CultureInfo.InvariantCulture
+        IO.File.WriteAllLines(Path, {
+            WRITEMOD.ModelFileHeader(), " ", "[JUNCTIONS]", "NumberOfJunctions = 2",
+            "Junction 1 = Number=1" & T & "JctType=2" & T & "Data.SurfacePressure=" & P1.ToString(Inv) & T & "Data.SurfacePressureUnits=psia" & T & "Data.Temperature=70" & T & "Data.TemperatureUnits=deg. F",
+            "Junction 2 = Number=2" & T & "JctType=2" & T & "Data.SurfacePressure=" & P2.ToString(Inv) & T & "Data.SurfacePressureUnits=psia" & T & "Data.Temperature=70" & T & "Data.TemperatureUnits=deg. F",
+            " ", "[PIPES]", "NumberOfPipes = 1",
+            "Pipe 1 = Number=1" & T & "Upstream=1" & T & "Downstream=2" & T & "LengthTotalFeet=" & LengthFeet.ToString(Inv) & T & "IDFeet=" & IDFeet.ToString(Inv) & T & "RoughnessFeet=" & RoughnessFeet.ToString(Inv)})
+        Return Path
+    End Function
+
+End Module
+
+''' <summary>Model files: open, save, the demo's limits on them.</summary>
+Public Class ModelFileTests
+
+    <Fact>
+    Public Sub SaveThenOpenKeepsPipesJunctionsAndGroups()
+        Dim Saved As String = IO.Path.Combine(IO.Path.GetTempPath(), "roundtrip.mdl")
+        Dim Before As String = "", After As String = "", ReadError As String = ""
+        IO.File.Delete(Saved)
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(2)
+                Assert.True(READMOD.ReadModelFile(TestProgram.Example("Three Tanks with Losses"), ReadError), ReadError)
+                PipeObj(3).Name = "Renamed"
+                JctObj(2).XLocation = 321
+                WkspGroups.AddGroup("Ends") : WkspGroups.Group(2).AddJct(1) : WkspGroups.Group(2).AddJct(4)
+                Before = WRITEMOD.WriteModelFile(Saved) & IO.File.ReadAllText(Saved)
+                WORKMOD.SetupNewProject()
+                Assert.True(READMOD.ReadModelFile(Saved, ReadError), ReadError)
+                After = WRITEMOD.WriteModelFile(Saved) & IO.File.ReadAllText(Saved)
+                Assert.Equal(3, MaxPipeIndex)
+                Assert.Equal("Renamed", PipeObj(3).Name)
+                Assert.Equal(2, PipeObj(3).UpstreamJctLabel)
+                Assert.Equal(4, PipeObj(3).DownstreamJctLabel)
+                Assert.Equal(0.25, PipeObj(3).IDFeet(diaChangeEnum.diaInput))
+                Assert.Equal("800:2:0.9:0", PipeObj(2).PipeLossString)
+                Assert.Equal(3, JctObj(2).NumberOfPipes)
+                Assert.Equal(321.0!, JctObj(2).XLocation)
+                Assert.Equal(18.0, JctObj(3).JTank.SurfacePressure)
+                Assert.Equal(10.0, JctObj(3).JctElevation(1))
+                Assert.Equal(2, WkspGroups.NumGroups)
+                Assert.Equal("Ends", WkspGroups.Group(2).GroupName)
+                Assert.Equal(2, WkspGroups.Group(2).NumJcts)
+                Assert.Equal("roundtrip.mdl", ProjectName)
+            End Sub))
+        Assert.Equal(Before, After)
+    End Sub
+
+    <Fact>
+    Public Sub MalformedFileIsReportedAndTheModelStays()
+        Dim Bad As String = IO.Path.GetTempFileName()
+        Dim Lines As List(Of String) = IO.File.ReadAllLines(TestProgram.TwoTankFile(20, 15, 100, 0.25, 0)).ToList
+        Lines(Lines.Count - 1) = Lines(Lines.Count - 1).Replace("Downstream=2", "Downstream=7")
+        IO.File.WriteAllLines(Bad, Lines)
+        Dim Opened As Boolean = True
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(2)
+                Assert.True(READMOD.OpenModelFile(TestProgram.Example("Two Tanks and a Branch")))
+                Opened = READMOD.OpenModelFile(Bad)
+            End Sub))
+        Assert.False(Opened)
+        Assert.Equal({AFTAppName}, TestProgram.Answered.ToArray)
+        Assert.Equal("Two Tanks and a Branch.mdl", ProjectName)
+        Assert.Equal(2, MaxPipeIndex)
+        Dim Message As String = ""
+        Assert.False(READMOD.ReadModelFile(Bad, Message))
+        Assert.Contains("junction 7", Message)
+    End Sub
+
+    <Fact>
+    Public Sub DemoOptionOneNeitherOpensNorSaves()
+        Dim Target As String = IO.Path.Combine(IO.Path.GetTempPath(), "demo1.mdl")
+        Dim Opened As Boolean = True, Saved As Boolean = True, Cancelled As Boolean
+        IO.File.Delete(Target)
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(1)
+                Opened = READMOD.OpenModelFile(TestProgram.Example("Two Tanks and a Branch"))
+                ProjectName = IO.Path.GetFileName(Target) : ProjectDir = IO.Path.GetDirectoryName(Target)
+                WRITEMOD.SaveProjectDialog(Saved)
+                WRITEMOD.SaveProjectAsDialog(Cancelled)
+            End Sub))
+        Assert.False(Opened)
+        Assert.False(Saved)
+        Assert.True(Cancelled)
+        Assert.Equal(3, TestProgram.Answered.Count)
+        Assert.Equal(0, MaxPipeIndex)
+        Assert.False(IO.File.Exists(Target))
+    End Sub
+
+End Class

@@ -1,0 +1,133 @@
+''' <summary>
+''' The steady solve (issue 5's tests), on models built the way the program builds them: read
+''' from model files and run through the program's run command.
+''' </summary>
+Public Class SteadySolveTests
+
+    <Fact>
+    Public Sub ExampleOpenedFromTheDemoAndSolvedBalancesItsBranch()
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(3)
+                Assert.True(READMOD.OpenModelFile(TestProgram.Example("Two Tanks and a Branch")))
+                SolveMod.StartSolver()
+            End Sub))
+        Assert.Equal({"Iterate"}, TestProgram.Answered.ToArray)
+        Assert.Equal(SolverErrorEnum.NO_ERRORS, SolverError)
+        ' From the 20 psia tank (J1) through the branch (J2) to the 15 psia tank (J3)
+        Assert.True(PipeObj(1).OutputFlowPipe > 0.5)
+        Assert.Equal(PipeObj(1).OutputFlowPipe, PipeObj(2).OutputFlowPipe, 6)
+        Assert.InRange(JctObj(2).OutputPressureStag, 15.0, 20.0)
+        ' Converged: the pipes end at their tanks' pressures
+        Assert.Equal(20.0, PipeObj(1).OutputPressureStag(1), 3)
+        Assert.Equal(15.0, PipeObj(2).OutputPressureStag(2), 2)
+    End Sub
+
+    <Fact>
+    Public Sub OnePipeAtLowSpeedMatchesDarcyWeisbach()
+        ' 500 ft of 2 in pipe (roughness 0.00015 ft), 14.75 to 14.70 psia, air at 70 deg. F
+        Dim L As Double = 500, D As Double = 2 / 12, Eps As Double = 0.00015
+        Dim File As String = TestProgram.TwoTankFile(14.75, 14.7, L, D, Eps)
+        Dim Message As String = ""
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(1)
+                Assert.True(READMOD.ReadModelFile(File, Message), Message)
+                SolveMod.StartSolver()
+            End Sub))
+        Assert.Equal(SolverErrorEnum.NO_ERRORS, SolverError)
+        ' Hand calculation: dP = f (L/D) rho V^2 / 2 with Colebrook's f, rho = P / (R T) at the
+        ' mean pressure, mu = 1.2285E-5 lbm/ft-sec (air, 70 deg. F)
+        Dim Rho As Double = 14.725 * 144 / (53.35 * 529.67), Mu As Double = 0.000012285
+        Dim A As Double = Math.PI / 4 * D ^ 2, dP As Double = 0.05 * 144 * 32.174
+        Dim f As Double = 0.02, V As Double
+        For i As Integer = 1 To 50
+            V = Math.Sqrt(2 * dP / (f * L / D * Rho))
+            f = (-2 * Math.Log10(Eps / D / 3.7 + 2.51 / (Rho * V * D / Mu * Math.Sqrt(f)))) ^ -2
+        Next
+        Dim HandFlow As Double = Rho * V * A
+        Assert.InRange(PipeObj(1).OutputMachNumber(1), 0, 0.02)
+        Assert.InRange(PipeObj(1).OutputFlowPipe / HandFlow, 0.98, 1.02)
+    End Sub
+
+    <Fact>
+    Public Sub JunctionsWithoutAReferencePressureAreReported()
+        Dim T As Char = ControlChars.Tab
+        Dim File As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllLines(File, {WRITEMOD.ModelFileHeader(), "[JUNCTIONS]", "NumberOfJunctions = 3",
+            "Junction 1 = Number=1" & T & "JctType=3" & T & "Data.Flow=1" & T & "Data.FlowUnits=lbm/sec",
+            "Junction 2 = Number=2" & T & "JctType=1",
+            "Junction 3 = Number=3" & T & "JctType=2" & T & "Data.IsReferencePressure=False" & T & "Data.SurfacePressure=15" & T & "Data.SurfacePressureUnits=psia" & T & "Data.Temperature=70" & T & "Data.TemperatureUnits=deg. F",
+            "[PIPES]", "NumberOfPipes = 2",
+            "Pipe 1 = Number=1" & T & "Upstream=1" & T & "Downstream=2" & T & "LengthTotalFeet=100" & T & "IDFeet=0.25",
+            "Pipe 2 = Number=2" & T & "Upstream=2" & T & "Downstream=3" & T & "LengthTotalFeet=100" & T & "IDFeet=0.25"})
+        Dim Message As String = ""
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(1)
+                Assert.True(READMOD.ReadModelFile(File, Message), Message)
+                SolveMod.StartSolver()
+            End Sub))
+        Assert.Contains(TestProgram.Answered, Function(a) a.StartsWith("PressureNotDefined:"))
+        Assert.Equal("PressureNotDefined:1 All Sides,3 All Sides", TestProgram.Answered.First(Function(a) a.StartsWith("PressureNotDefined:")))
+    End Sub
+
+    <Fact>
+    Public Sub UnitConversionsGoBothWays()
+        UNITS.SetUpUnitArray()
+        Assert.Equal(1.01325, UNITS.ConvertPressure(14.6959488, "psia", "bar"), 5)
+        Assert.Equal(14.6959488, UNITS.ConvertPressure(1.01325, "bar", "psia"), 5)
+        Assert.Equal(0.0, UNITS.ConvertPressure(14.6959488, "psia", "psig"), 4)
+        Assert.Equal(529.67, UNITS.ConvertTemperature(70, "deg. F", "deg. R"), 6)
+        Assert.Equal(70.0, UNITS.ConvertTemperature(529.67, "deg. R", "deg. F"), 6)
+        Assert.Equal(293.15, UNITS.ConvertTemperature(68, "deg. F", "K"), 4)
+    End Sub
+
+    <Fact>
+    Public Sub GaussEliminationSolvesAndReportsASingularMatrix()
+        ' 2x + y - z = 8; -3x - y + 2z = -11; -2x + y + 2z = -3 has x = 2, y = 3, z = -1
+        Dim DF(3, 3) As Double, F(3) As Double
+        Dim Rows As Double()() = {New Double() {2, 1, -1, 8}, New Double() {-3, -1, 2, -11}, New Double() {-2, 1, 2, -3}}
+        For Each Solve As Action(Of Double(,), Double()) In New Action(Of Double(,), Double())() {
+                Sub(m, v) GaussElimMod.GaussElimStandard(m, v, 3), Sub(m, v) GaussElimMod.GaussElimWithPivoting(m, v, 3), Sub(m, v) GaussElimMod.LUD(m, v, 3)}
+            For r As Integer = 1 To 3
+                For c As Integer = 1 To 3
+                    DF(r, c) = Rows(r - 1)(c - 1)
+                Next
+                F(r) = Rows(r - 1)(3)
+            Next
+            SolverError = SolverErrorEnum.NO_ERRORS
+            Solve(DF, F)
+            Assert.Equal(SolverErrorEnum.NO_ERRORS, SolverError)
+            Assert.Equal({2.0, 3.0, -1.0}, {Math.Round(F(1), 9), Math.Round(F(2), 9), Math.Round(F(3), 9)})
+        Next
+        ' The third row is the sum of the first two
+        Dim S(3, 3) As Double, G(3) As Double
+        S(1, 1) = 1 : S(1, 2) = 2 : S(1, 3) = 3 : S(2, 1) = 4 : S(2, 2) = 5 : S(2, 3) = 6 : S(3, 1) = 5 : S(3, 2) = 7 : S(3, 3) = 9
+        G(1) = 1 : G(2) = 2 : G(3) = 3
+        SolverError = SolverErrorEnum.NO_ERRORS
+        GaussElimMod.GaussElimWithPivoting(S, G, 3)
+        Assert.Equal(SolverErrorEnum.MATRIX_ERROR, SolverError)
+    End Sub
+
+    <Fact>
+    Public Sub FrictionFactorIsLaminarBelowTransitionAndColebrookAbove()
+        Dim File As String = TestProgram.TwoTankFile(20, 15, 100, 0.25, 0.00025)
+        Dim Message As String = "", Laminar As Single, Turbulent As Single
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(1)
+                Assert.True(READMOD.ReadModelFile(File, Message), Message)
+                Laminar = SolveMod.f_factor(1, 0.01, 1000.0)
+                Turbulent = SolveMod.f_factor(1, 1, 100000.0, False, -1, False)
+            End Sub))
+        Assert.Equal(0.064, Laminar, 6)
+        ' Colebrook at eps/D = 0.001, Re = 1E5
+        Dim f As Double = 0.02
+        For i As Integer = 1 To 50
+            f = (-2 * Math.Log10(0.001 / 3.7 + 2.51 / (100000.0 * Math.Sqrt(f)))) ^ -2
+        Next
+        Assert.Equal(f, Turbulent, 3)
+    End Sub
+
+End Class
