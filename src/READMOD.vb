@@ -232,7 +232,16 @@ Public Module READMOD
         ProjectName = IO.Path.GetFileName(FileName)
         ModelSavedFlag = True
         GRAPHICS.GraphicsChange = True
+        OpenedModelText = WRITEMOD.ModelFileText()
         Return True
+    End Function
+
+    ' The model file text of the model as it was opened (WRITEMOD.ModelFileText)
+    Private OpenedModelText As String = ""
+
+    ''' <summary>Whether the model is still as it was opened (nothing in it changed since).</summary>
+    Public Function ModelUnchangedSinceOpened() As Boolean
+        Return OpenedModelText <> "" AndAlso WRITEMOD.ModelFileText() = OpenedModelText
     End Function
 
     ''' <summary>

@@ -81,7 +81,7 @@ Public Module VERSION
         If Trim(ProjectDir) <> "" Then
             InExamples = String.Equals(IO.Path.GetFullPath(ProjectDir).TrimEnd("\"c, "/"c), IO.Path.GetFullPath(Examples).TrimEnd("\"c, "/"c), StringComparison.OrdinalIgnoreCase)
         End If
-        If InExamples And ModelSavedFlag And ProjectName <> "Untitled" Then Return 1
+        If InExamples And READMOD.ModelUnchangedSinceOpened() And ProjectName <> "Untitled" Then Return 1
         MsgBox("Demo Option 3 runs the example models only, and only as they are shipped (not modified).", MsgBoxStyle.Information, AFTAppName)
         Return 0
     End Function

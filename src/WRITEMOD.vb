@@ -145,6 +145,14 @@ Public Module WRITEMOD
         Return ""
     End Function
 
+    ''' <summary>The text WriteModelFile writes for the model in the workspace.</summary>
+    Public Function ModelFileText() As String
+        Dim FileName As String = IO.Path.GetTempFileName()
+        Dim Text As String = WriteModelFile(FileName) & IO.File.ReadAllText(FileName)
+        IO.File.Delete(FileName)
+        Return Text
+    End Function
+
     ''' <summary>
     ''' Saves the model to ProjectDir\ProjectName (Quiet: errors are not shown). Demo options 1
     ''' and 3 save nothing.

@@ -188,4 +188,23 @@ Public Class ModelFileTests
         Assert.False(IO.File.Exists(Target))
     End Sub
 
+    <Fact>
+    Public Sub DemoOptionThreeOpensAndRunsOnlyUnchangedExamples()
+        Dim Elsewhere As String = TestProgram.TwoTankFile(20, 15, 100, 0.25, 0)
+        Dim OpenedElsewhere As Boolean = True, Cancelled As Boolean
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(3)
+                OpenedElsewhere = READMOD.OpenModelFile(Elsewhere)
+                Assert.True(READMOD.OpenModelFile(TestProgram.Example("Two Tanks and a Branch")))
+                PipeObj(1).LengthTotalFeet = 150
+                SolveMod.StartSolver()
+                WRITEMOD.SaveProjectAsDialog(Cancelled)
+            End Sub))
+        Assert.False(OpenedElsewhere)
+        Assert.True(Cancelled)
+        ' Three refusals (open outside Examples, run of a changed example, save) and no run
+        Assert.Equal({AFTAppName, AFTAppName, AFTAppName}, TestProgram.Answered.ToArray)
+    End Sub
+
 End Class

@@ -11,8 +11,10 @@ Public Class SteadySolveTests
                 TestProgram.SetUp(3)
                 Assert.True(READMOD.OpenModelFile(TestProgram.Example("Two Tanks and a Branch")))
                 SolveMod.StartSolver()
+                SolveMod.StartSolver()
             End Sub))
-        Assert.Equal({"Iterate"}, TestProgram.Answered.ToArray)
+        ' Solved twice: a run leaves the example as shipped, so option 3 runs it again
+        Assert.Equal({"Iterate", "Iterate"}, TestProgram.Answered.ToArray)
         Assert.Equal(SolverErrorEnum.NO_ERRORS, SolverError)
         ' From the 20 psia tank (J1) through the branch (J2) to the 15 psia tank (J3)
         Assert.True(PipeObj(1).OutputFlowPipe > 0.5)
