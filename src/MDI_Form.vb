@@ -7,6 +7,9 @@ Partial Public Class MDI_Form
 
     Friend MainMenu As New MenuStrip
     Friend tb_File As New ToolStripMenuItem("&File")
+    Friend WithEvents tb_File_Open As New ToolStripMenuItem("&Open...", Nothing, Nothing, Keys.Control Or Keys.O)
+    Friend WithEvents tb_File_Save As New ToolStripMenuItem("&Save", Nothing, Nothing, Keys.Control Or Keys.S)
+    Friend WithEvents tb_File_SaveAs As New ToolStripMenuItem("Save &As...")
     Friend tb_File_SmartPlant As New ToolStripMenuItem("Import Smart&Plant...")
     Friend WithEvents tb_File_Exit As New ToolStripMenuItem("E&xit")
     Friend tb_Edit As New ToolStripMenuItem("&Edit")
@@ -56,7 +59,7 @@ Partial Public Class MDI_Form
     Friend Sub Initiialize()
         Size = New Size(1100, 760)
         StartPosition = FormStartPosition.CenterScreen
-        tb_File.DropDownItems.AddRange(New ToolStripItem() {tb_File_SmartPlant, New ToolStripSeparator, tb_File_Exit})
+        tb_File.DropDownItems.AddRange(New ToolStripItem() {tb_File_Open, tb_File_Save, tb_File_SaveAs, New ToolStripSeparator, tb_File_SmartPlant, New ToolStripSeparator, tb_File_Exit})
         tb_View.DropDownItems.Add(tb_View_SelectGraphData)
         tb_Edit.DropDownItems.AddRange(New ToolStripItem() {tb_Edit_PipeFittings, tb_Edit_Renumber})
         tb_View.DropDownItems.Add(tb_View_Zoom)
@@ -208,6 +211,18 @@ Partial Public Class MDI_Form
     Protected Overrides Sub OnFormClosed(e As FormClosedEventArgs)
         MyBase.OnFormClosed(e)
         If My.Application.ApplicationContext IsNot Nothing Then My.Application.ApplicationContext.ExitThread()
+    End Sub
+
+    Private Sub tb_File_Open_Click(sender As Object, e As EventArgs) Handles tb_File_Open.Click
+        MNU_FileOpen()
+    End Sub
+
+    Private Sub tb_File_Save_Click(sender As Object, e As EventArgs) Handles tb_File_Save.Click
+        MNU_FileSave()
+    End Sub
+
+    Private Sub tb_File_SaveAs_Click(sender As Object, e As EventArgs) Handles tb_File_SaveAs.Click
+        MNU_FileSaveAs()
     End Sub
 
     Private Sub tb_File_Exit_Click(sender As Object, e As EventArgs) Handles tb_File_Exit.Click
