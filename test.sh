@@ -8,7 +8,7 @@ set +e
 MONO_IOMAP=all xvfb-run -a mono "$runner" tests/CodeBase.Tests/bin/Debug/net48/CodeBase.Tests.dll -noshadow 2>&1 | tee /tmp/codebase-tests.log
 rc=${PIPESTATUS[0]}
 set -e
-line=$(grep -o 'Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*, Skipped: [0-9]*' /tmp/codebase-tests.log | tail -1)
+line=$(grep -ao 'Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*, Skipped: [0-9]*' /tmp/codebase-tests.log | tail -1)
 read -r total errors failed skipped <<<"$(echo "$line" | grep -o '[0-9]\+' | tr '\n' ' ')"
 echo "$((total - errors - failed - skipped)) passed, $((failed + errors)) failed, ${skipped} skipped"
 exit $rc

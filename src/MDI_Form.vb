@@ -2,20 +2,28 @@
 ''' The main window: the menu bar and the dock layer that holds the five primary windows as tabs
 ''' and the Scenario Manager panel.
 ''' </summary>
-Public Class MDI_Form
+Partial Public Class MDI_Form
     Inherits Form
 
     Friend MainMenu As New MenuStrip
     Friend tb_File As New ToolStripMenuItem("&File")
+    Friend WithEvents tb_File_Open As New ToolStripMenuItem("&Open...", Nothing, Nothing, Keys.Control Or Keys.O)
+    Friend WithEvents tb_File_Save As New ToolStripMenuItem("&Save", Nothing, Nothing, Keys.Control Or Keys.S)
+    Friend WithEvents tb_File_SaveAs As New ToolStripMenuItem("Save &As...")
     Friend tb_File_SmartPlant As New ToolStripMenuItem("Import Smart&Plant...")
     Friend WithEvents tb_File_Exit As New ToolStripMenuItem("E&xit")
     Friend tb_Edit As New ToolStripMenuItem("&Edit")
+    Friend WithEvents tb_Edit_Renumber As New ToolStripMenuItem("&Renumber")
+    Friend WithEvents tb_Edit_PipeFittings As New ToolStripMenuItem("Pipe &Fittings && Losses...")
     Friend tb_View As New ToolStripMenuItem("&View")
+    Friend WithEvents tb_View_Zoom As New ToolStripMenuItem("&Zoom...")
     Friend tb_View_SelectGraphData As New ToolStripMenuItem("Select &Graph Data...") With {.Enabled = False}
     Friend tb_Analysis As New ToolStripMenuItem("&Analysis")
+    Friend WithEvents tb_Analysis_RunModel As New ToolStripMenuItem("&Run Model", Nothing, Nothing, Keys.Control Or Keys.R)
     Friend tb_Analysis_OptimizationControl As New ToolStripMenuItem("&Optimization Control...")
     Friend tb_Analysis_CostSettings As New ToolStripMenuItem("&Cost Settings...")
     Friend tb_Tools As New ToolStripMenuItem("&Tools")
+    Friend WithEvents tb_Tools_BayerLiquors As New ToolStripMenuItem("&Bayer Liquors...")
     Friend TB_DEVELOPER_SOLVERERRORTRAPPING As New ToolStripMenuItem("Solver Error Trapping")
     Friend tb_Help As New ToolStripMenuItem("&Help")
     Friend WithEvents tb_Help_Overview As New ToolStripMenuItem("&Overview...")
@@ -51,10 +59,12 @@ Public Class MDI_Form
     Friend Sub Initiialize()
         Size = New Size(1100, 760)
         StartPosition = FormStartPosition.CenterScreen
-        tb_File.DropDownItems.AddRange(New ToolStripItem() {tb_File_SmartPlant, New ToolStripSeparator, tb_File_Exit})
+        tb_File.DropDownItems.AddRange(New ToolStripItem() {tb_File_Open, tb_File_Save, tb_File_SaveAs, New ToolStripSeparator, tb_File_SmartPlant, New ToolStripSeparator, tb_File_Exit})
         tb_View.DropDownItems.Add(tb_View_SelectGraphData)
-        tb_Analysis.DropDownItems.AddRange(New ToolStripItem() {tb_Analysis_OptimizationControl, tb_Analysis_CostSettings})
-        tb_Tools.DropDownItems.Add(TB_DEVELOPER_SOLVERERRORTRAPPING)
+        tb_Edit.DropDownItems.AddRange(New ToolStripItem() {tb_Edit_PipeFittings, tb_Edit_Renumber})
+        tb_View.DropDownItems.Add(tb_View_Zoom)
+        tb_Analysis.DropDownItems.AddRange(New ToolStripItem() {tb_Analysis_RunModel, New ToolStripSeparator, tb_Analysis_OptimizationControl, tb_Analysis_CostSettings})
+        tb_Tools.DropDownItems.AddRange(New ToolStripItem() {tb_Tools_BayerLiquors, TB_DEVELOPER_SOLVERERRORTRAPPING})
         TB_DEVELOPER_SOLVERERRORTRAPPING.Visible = Not EXE_Mode
         tb_Help.DropDownItems.AddRange(New ToolStripItem() {tb_Help_Overview, tb_Help_ChangeDemoOption, tb_Help_HowtoOrder, tb_Help_WebLatest_Release, New ToolStripSeparator, tb_Help_About})
         MainMenu.Items.AddRange(New ToolStripItem() {tb_File, tb_Edit, tb_View, tb_Analysis, tb_Tools, tb_Help})
@@ -153,6 +163,35 @@ Public Class MDI_Form
         LaunchApp(HelpFilePath, 1, False, Nothing)
     End Sub
 
+    Private Sub tb_Analysis_RunModel_Click(sender As Object, e As EventArgs) Handles tb_Analysis_RunModel.Click
+        SolveMod.StartSolver()
+    End Sub
+
+    Private Sub tb_Edit_Renumber_Click(sender As Object, e As EventArgs) Handles tb_Edit_Renumber.Click
+        SetForRenumber(True)
+    End Sub
+
+    ''' <summary>
+    ''' Fittings and losses of the pipe selected in the workspace.
+    ''' </summary>
+    Private Sub tb_Edit_PipeFittings_Click(sender As Object, e As EventArgs) Handles tb_Edit_PipeFittings.Click
+        Dim pipe As Integer = 0
+        If SelectPipeArray IsNot Nothing Then pipe = SelectPipeArray.FirstOrDefault(Function(i) i > 0)
+        If pipe = 0 Then
+            MsgBox("Select a pipe in the Workspace first.", MsgBoxStyle.Information, AFTAppName)
+        Else
+            EditPipeFittingsAndLosses(pipe)
+        End If
+    End Sub
+
+    Private Sub tb_View_Zoom_Click(sender As Object, e As EventArgs) Handles tb_View_Zoom.Click
+        ShowZoomDialog(If(PrimaryWindowActive = PrimaryWindowEnum.VISUAL_REPORT_WINDOW, 5, 1))
+    End Sub
+
+    Private Sub tb_Tools_BayerLiquors_Click(sender As Object, e As EventArgs) Handles tb_Tools_BayerLiquors.Click
+        BayerLiquorCommands.ShowBayerLiquorCommand()
+    End Sub
+
     Private Sub tb_Help_Overview_Click(sender As Object, e As EventArgs) Handles tb_Help_Overview.Click
         MNU_HelpOverview()
     End Sub
@@ -172,6 +211,18 @@ Public Class MDI_Form
     Protected Overrides Sub OnFormClosed(e As FormClosedEventArgs)
         MyBase.OnFormClosed(e)
         If My.Application.ApplicationContext IsNot Nothing Then My.Application.ApplicationContext.ExitThread()
+    End Sub
+
+    Private Sub tb_File_Open_Click(sender As Object, e As EventArgs) Handles tb_File_Open.Click
+        MNU_FileOpen()
+    End Sub
+
+    Private Sub tb_File_Save_Click(sender As Object, e As EventArgs) Handles tb_File_Save.Click
+        MNU_FileSave()
+    End Sub
+
+    Private Sub tb_File_SaveAs_Click(sender As Object, e As EventArgs) Handles tb_File_SaveAs.Click
+        MNU_FileSaveAs()
     End Sub
 
     Private Sub tb_File_Exit_Click(sender As Object, e As EventArgs) Handles tb_File_Exit.Click
