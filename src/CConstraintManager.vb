@@ -57,25 +57,19 @@ Public Class CConstraintManager
     End Sub
 
     ''' <summary>
-    ''' Reads, from the line after the [DESIGN REQUIREMENTS] heading, the "Number Design
-    ''' Requirement =N" line and the N set lines WriteConstraintSet wrote, and adds each set whose
-    ''' name is not blank and not in use already. ErrorFlag is 1 when the count line is missing,
-    ''' else 0.
+    ''' Adds the sets of the loaded [DESIGN REQUIREMENTS] section (READMOD.LoadHeadingData, as
+    ''' CGroupManager.ReadAllGroups reads [GROUPS]): "Number Design Requirement =N" and the N lines
+    ''' WriteConstraintSet wrote; a blank name or one in use already is skipped. ErrorFlag is 1 when
+    ''' the count is missing, else 0.
     ''' </summary>
     Public Sub ReadConstraintSetsFromFile(ByVal FileNum As Integer, ByRef ErrorFlag As Integer)
-        Dim Line As String, Count As Integer, SetName As String
+        Dim Found As Integer, Value As String = "", Desc As String = ""
 
-        ErrorFlag = 1
-        If EOF(FileNum) Then Exit Sub
-        Line = LineInput(FileNum)
-        If Not Line.Trim.StartsWith("Number Design Requirement", StringComparison.OrdinalIgnoreCase) Or InStr(Line, "=") = 0 Then Exit Sub
-        Count = CInteger(Mid(Line, InStr(Line, "=") + 1), False)
-        ErrorFlag = 0
-        For i As Integer = 1 To Count
-            If EOF(FileNum) Then Exit For
-            Line = LineInput(FileNum)
-            SetName = Trim(Mid(Line, InStr(Line, "=") + 1))
-            If SetName <> "" And Not mvarSets.Exists(Function(s) s.SetName = SetName) Then CreateConstraintSet(SetName)
+        GetInputLine("Number Design Requirement", Found, Value, Desc)
+        ErrorFlag = If(Found > 0, 0, 1)
+        For i As Integer = 1 To If(Found > 0, CInteger(Value, False), 0)
+            GetInputLine("Design Requirement " & CStr(i), Found, Value, Desc)
+            If Value <> "" And Not mvarSets.Exists(Function(s) s.SetName = Value) Then CreateConstraintSet(Value)
         Next
     End Sub
 

@@ -288,26 +288,39 @@ Public Class SizingDesignRequirementsUC
 
     ''' <summary>
     ''' Reads the [DESIGN REQUIREMENTS] section from the open file FileNum, searching on from its
-    ''' current line, and adds its sets; False when the heading is not found. ReplaceSets (the model
-    ''' file) first deletes the sets there are.
+    ''' current line, and adds its sets; False when the heading is not found. ReplaceSets first
+    ''' deletes the sets there are.
     ''' </summary>
     Friend Shared Function ReadDesignRequirements(ByVal FileNum As Integer, Optional ByVal ReplaceSets As Boolean = False) As Boolean
         Dim Answer As Integer
 
-        If ReplaceSets Then
-            Do While PipeConstraints.NumConstraintSets > 0
-                PipeConstraints.DeleteConstraintSet(1)
-            Loop
-        End If
-
-        Call READMOD.NEWFindHeading(FileNum, "[DESIGN REQUIREMENTS]", Answer)
-        ' A nonzero Answer means the heading was not found.
-        If (Answer) Then Return False
+        If ReplaceSets Then ClearDesignRequirements()
+        Call READMOD.LoadHeadingData(FileNum, "[DESIGN REQUIREMENTS]", Answer, False, True)
+        ' No lines means the heading was not found.
+        If (Answer = 0) Then Return False
 
         ' Read in all of the constraint sets
         PipeConstraints.ReadConstraintSetsFromFile(FileNum, Answer)
         Return True
     End Function
+
+    ''' <summary>
+    ''' For the model file's reader: the model's sets become those of File's [DESIGN REQUIREMENTS]
+    ''' section (none when it has none).
+    ''' </summary>
+    Friend Shared Sub ReadDesignRequirements(ByVal File As AFTFile)
+        Dim Found As Integer
+
+        ClearDesignRequirements()
+        READMOD.LoadHeadingDataFromFile(File, "[DESIGN REQUIREMENTS]", Found)
+        If Found > 0 Then PipeConstraints.ReadConstraintSetsFromFile(File.Number, Found)
+    End Sub
+
+    Private Shared Sub ClearDesignRequirements()
+        Do While PipeConstraints.NumConstraintSets > 0
+            PipeConstraints.DeleteConstraintSet(1)
+        Loop
+    End Sub
 
     Private Sub LoadConstraintTypes()
         ' Loads the types of constraints which could be available.

@@ -223,12 +223,17 @@ Public Class SizingTests
         SizingDesignRequirementsUC.WriteDesignRequirements(fileNum, 1, Optimization.PipeConstraints.NumConstraintSets)
         READMOD.NewFileClose(fileNum)
         Optimization.PipeConstraints.CreateConstraintSet("From another model")
+        Dim msg As String = ""
+        SizingDesignRequirementsUC.ReadDesignRequirements(New AFTFile(fileNum, path, msg))
+        Assert.Equal({"B", "C"}, Enumerable.Range(1, Optimization.PipeConstraints.NumConstraintSets).Select(Function(i) Optimization.PipeConstraints.ConstraintSet(i).SetName).ToArray())
+
+        ' Loaded into the model again (Load...): names in use are skipped. Read on from there, the
+        ' section is behind: not found.
         READMOD.NewFileOpen(fileNum, path, OpenMode.Input)
-        Assert.True(SizingDesignRequirementsUC.ReadDesignRequirements(fileNum, True))
-        ' Read on from there, the section is behind: not found, nothing changed.
+        Assert.True(SizingDesignRequirementsUC.ReadDesignRequirements(fileNum))
         Assert.False(SizingDesignRequirementsUC.ReadDesignRequirements(fileNum))
         READMOD.NewFileClose(fileNum)
-        Assert.Equal({"B", "C"}, Enumerable.Range(1, Optimization.PipeConstraints.NumConstraintSets).Select(Function(i) Optimization.PipeConstraints.ConstraintSet(i).SetName).ToArray())
+        Assert.Equal(2, Optimization.PipeConstraints.NumConstraintSets)
     End Sub
 
     <Fact>
