@@ -20,6 +20,7 @@ Partial Public Class MDI_Form
     Friend tb_View_SelectGraphData As New ToolStripMenuItem("Select &Graph Data...") With {.Enabled = False}
     Friend tb_Analysis As New ToolStripMenuItem("&Analysis")
     Friend WithEvents tb_Analysis_RunModel As New ToolStripMenuItem("&Run Model", Nothing, Nothing, Keys.Control Or Keys.R)
+    Friend WithEvents tb_Analysis_SizingSetup As New ToolStripMenuItem("Automated &Sizing Setup...")
     Friend tb_Analysis_OptimizationControl As New ToolStripMenuItem("&Optimization Control...")
     Friend tb_Analysis_CostSettings As New ToolStripMenuItem("&Cost Settings...")
     Friend tb_Tools As New ToolStripMenuItem("&Tools")
@@ -63,7 +64,7 @@ Partial Public Class MDI_Form
         tb_View.DropDownItems.Add(tb_View_SelectGraphData)
         tb_Edit.DropDownItems.AddRange(New ToolStripItem() {tb_Edit_PipeFittings, tb_Edit_Renumber})
         tb_View.DropDownItems.Add(tb_View_Zoom)
-        tb_Analysis.DropDownItems.AddRange(New ToolStripItem() {tb_Analysis_RunModel, New ToolStripSeparator, tb_Analysis_OptimizationControl, tb_Analysis_CostSettings})
+        tb_Analysis.DropDownItems.AddRange(New ToolStripItem() {tb_Analysis_RunModel, New ToolStripSeparator, tb_Analysis_SizingSetup, tb_Analysis_OptimizationControl, tb_Analysis_CostSettings})
         tb_Tools.DropDownItems.AddRange(New ToolStripItem() {tb_Tools_BayerLiquors, TB_DEVELOPER_SOLVERERRORTRAPPING})
         TB_DEVELOPER_SOLVERERRORTRAPPING.Visible = Not EXE_Mode
         tb_Help.DropDownItems.AddRange(New ToolStripItem() {tb_Help_Overview, tb_Help_ChangeDemoOption, tb_Help_HowtoOrder, tb_Help_WebLatest_Release, New ToolStripSeparator, tb_Help_About})
@@ -190,6 +191,10 @@ Partial Public Class MDI_Form
 
     Private Sub tb_Tools_BayerLiquors_Click(sender As Object, e As EventArgs) Handles tb_Tools_BayerLiquors.Click
         BayerLiquorCommands.ShowBayerLiquorCommand()
+    End Sub
+
+    Private Sub tb_Analysis_SizingSetup_Click(sender As Object, e As EventArgs) Handles tb_Analysis_SizingSetup.Click
+        SizingSetup.ShowSizingSetup()
     End Sub
 
     Private Sub tb_Help_Overview_Click(sender As Object, e As EventArgs) Handles tb_Help_Overview.Click

@@ -227,6 +227,7 @@ Public Module READMOD
         Next
         LoadHeadingDataFromFile(File, "[GROUPS]", Found)
         WkspGroups.ReadAllGroups(File.Number, Desc)
+        SizingDesignRequirementsUC.ReadDesignRequirements(File)
         File.Close()
         ProjectDir = IO.Path.GetDirectoryName(IO.Path.GetFullPath(FileName))
         ProjectName = IO.Path.GetFileName(FileName)

@@ -137,6 +137,8 @@ Public Module WRITEMOD
             Next
 
             WkspGroups.SaveAllGroups(FileNum)
+            PrintLine(FileNum, " ")
+            SizingDesignRequirementsUC.WriteDesignRequirements(FileNum, 1, PipeConstraints.NumConstraintSets)
             FileClose(FileNum)
         Catch ex As Exception
             FileClose(FileNum)
