@@ -622,4 +622,8 @@ Public Class CJctCommon
         Return 0.0#
     End Function
 
+    ''' <summary>The junction's position in the workspace (pixels at 100 % zoom).</summary>
+    Public XLocation As Single
+    Public YLocation As Single
+
 End Class

@@ -220,4 +220,10 @@ Public Module CommonControls
         Frm.ClientSize = New Size(Frm.ClientSize.Width, LastControl.Bottom + Margin)
     End Sub
 
+    ''' <summary>
+    ''' Readies the program's list controls on a form; they need no set-up beyond their own.
+    ''' </summary>
+    Public Sub InitListControls(ByVal Frm As Control)
+    End Sub
+
 End Module

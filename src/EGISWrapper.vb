@@ -20,6 +20,7 @@ Friend Class EGISWrapper
     Private _filePath As String
     Private _EGISFile As New EGIS.ShapeFileLib.ShapeFile
     Private _EGISFileEnumerator As EGIS.ShapeFileLib.ShapeFileEnumerator
+    Private _loadError As String = ""
 
     Private _shapeDataList As New List(Of ShapeData)
     Private _scaledShapeDataList As New List(Of ShapeData)
@@ -102,8 +103,7 @@ Friend Class EGISWrapper
     End Sub
 
     ''' <summary>
-    ''' The Boolean from LoadFile is dropped here. If loading fails, the enumerator stays Nothing
-    ''' and ProcessShapeFile must not be called.
+    ''' If loading fails, the enumerator stays Nothing and ProcessShapeFile reports the load error.
     ''' </summary>
     Public Sub New(ByVal FilePath As String)
         Me.FilePath = FilePath
@@ -120,6 +120,7 @@ Friend Class EGISWrapper
             _EGISFileEnumerator = _EGISFile.GetShapeFileEnumerator()
 
         Catch ex As Exception
+            _loadError = ex.Message
             Return False
         End Try
 
@@ -165,6 +166,10 @@ Friend Class EGISWrapper
     ''' </summary>
     Public Function ProcessShapeFile(ByRef FailMessage As String) As Boolean
 
+        If _EGISFileEnumerator Is Nothing Then
+            FailMessage = _loadError
+            Return False
+        End If
         '' load shape file info
         Select Case _EGISFile.ShapeType
             Case EGIS.ShapeFileLib.ShapeType.PolyLine
@@ -180,7 +185,6 @@ Friend Class EGISWrapper
                 PrivJunctionObjectType = JunctionTypeEnum.BRANCH
 
             ' Every other type, polygons included, is rejected before any record is read.
-            ' FailMessage is only written on this path.
             Case Else
                 _processZ = False
                 FailMessage = LanguageObj.GetLangString(LangGroupEnum.langgroupGENERAL, _

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' The Workspace window, where the model's pipes and junctions are drawn.
 ''' </summary>
-Public Class WorkspaceForm
+Partial Public Class WorkspaceForm
     Inherits Form
 
     ''' <summary>The drawing of the model; Selection holds the objects selected on it.</summary>
