@@ -7,11 +7,13 @@ Partial Public Class WorkspaceForm
     ''' <summary>The imported network's distance from the workspace's top and left edges.</summary>
     Private Const GISMargin As Single = 50
 
-    ''' <summary>File menu "Import GIS Shapefiles...": the dialog that chooses, scales, maps and imports the files.</summary>
+    ''' <summary>
+    ''' File menu "Import GIS Shapefiles...": the window that chooses, scales, maps and imports the
+    ''' files. It is not modal, as it hides itself while the import places the objects.
+    ''' </summary>
     Friend Sub ShowGISImport()
-        Using Dialog As New GISMainForm
-            Dialog.ShowDialog(FORMMDI)
-        End Using
+        Dim ImportWindow As New GISMainForm
+        ImportWindow.Show(FORMMDI)
     End Sub
 
     ''' <summary>
