@@ -224,8 +224,9 @@ Public Class GISImportTests
         Assert.Equal(3, Messages.Count)
         Assert.Equal("File Error: " & Other & " Only one pipe file can be loaded.", Messages(0))
         Assert.Equal("File already selected: " & Lines, Messages(1))
-        Assert.StartsWith("File Error: " & Broken & " ", Messages(2))
-        Assert.True(Messages(2).Length > ("File Error: " & Broken & " ").Length)
+        ' The reader's own reason, not a complaint about the shape type
+        Dim Reason As String = Assert.ThrowsAny(Of Exception)(Sub() Shapefile.OpenRead(Broken).Dispose()).Message
+        Assert.Equal("File Error: " & Broken & " " & Reason, Messages(2))
         Assert.Equal(0, MaxPipeIndex)
     End Sub
 
