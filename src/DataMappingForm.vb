@@ -26,7 +26,8 @@ Public Class DataMappingForm
 
     Private MainForm As GISMainForm
     Private Wrapper As EGISWrapper
-    Private Rows As TableLayoutPanel
+    Private Rows As Panel
+    Private NumRows As Integer
 
     Public Sub New()
         Text = "Select Data Mapping"
@@ -36,7 +37,7 @@ Public Class DataMappingForm
         ShowInTaskbar = False
         StartPosition = FormStartPosition.CenterParent
         ClientSize = New Size(560, 250)
-        Rows = New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 4, .AutoScroll = True, .Padding = New Padding(6)}
+        Rows = New Panel With {.Dock = DockStyle.Fill, .AutoScroll = True}
         Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 36, .FlowDirection = FlowDirection.RightToLeft}
         buttons.Controls.AddRange(New Control() {BTN_Cancel, BTN_OK})
         Controls.Add(Rows)
@@ -70,7 +71,8 @@ Public Class DataMappingForm
                 CMB_FrictionMethod.Items.Add(m)
             Next
             CMB_FrictionMethod.SelectedItem = If(Wrapper.GetFrictionMethodSelection >= 0, CType(Wrapper.GetFrictionMethodSelection, frictionModels), frictionModels.AbsoluteRoughness)
-            Rows.Controls.Add(CMB_FrictionMethod, 3, Rows.RowCount - 1)
+            CMB_FrictionMethod.Location = New Point(380, 30 * NumRows - 22)
+            Rows.Controls.Add(CMB_FrictionMethod)
         Else
             If ShareColumns And ElevationColumnText <> "" Then
                 CMB_Elevation = AddRow("Elevation", Fields, Fields.IndexOf(ElevationColumnText), UNITS.CUnitFamilies.Length, ElevationUnits, CMB_ElevationUnits)
@@ -90,23 +92,23 @@ Public Class DataMappingForm
     ''' (not -1), its units.
     ''' </summary>
     Private Function AddRow(ByVal Caption As String, ByVal Fields As List(Of String), ByVal Selected As Integer, ByVal Family As Integer, ByVal PresetUnits As String, ByRef UnitsBox As ComboBox) As ComboBox
-        Dim Row As Integer = Rows.RowCount
-        Rows.RowCount = Row + 1
-        Rows.Controls.Add(New Label With {.Text = Caption, .AutoSize = True, .Anchor = AnchorStyles.Left}, 0, Row)
-        Dim Column As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 150}
+        Dim Top As Integer = 8 + 30 * NumRows
+        NumRows += 1
+        Rows.Controls.Add(New Label With {.Text = Caption, .AutoSize = True, .Location = New Point(10, Top + 4)})
+        Dim Column As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 150, .Location = New Point(110, Top)}
         Column.Items.Add(NoColumn)
         For Each f As String In Fields
             Column.Items.Add(Trim(f))
         Next
         Column.SelectedIndex = If(Selected >= 0 And Selected < Fields.Count, Selected + 1, 0)
-        Rows.Controls.Add(Column, 1, Row)
+        Rows.Controls.Add(Column)
         If Family >= 0 Then
-            UnitsBox = New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 100}
+            UnitsBox = New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 100, .Location = New Point(270, Top)}
             For Each u As UNITS.CUnit In UNITS.UnitFamily(Family).Units
                 UnitsBox.Items.Add(u.Name)
             Next
             UnitsBox.SelectedIndex = Math.Max(0, UnitsBox.Items.IndexOf(PresetUnits))
-            Rows.Controls.Add(UnitsBox, 2, Row)
+            Rows.Controls.Add(UnitsBox)
         End If
         Return Column
     End Function
