@@ -112,7 +112,7 @@ Partial Public Class GISMainForm
         ' The pipe key is reset on every click. It is set again only if a pipe file is loaded
         ' during this click.
         PrivKeyOfPipesFile = -1
-        CellButtonArrayList.Clear()
+        RemoveCellButtons()
 
         'Clear the user grid to add new files
         GISFileGrid.Rows = 1
@@ -350,6 +350,14 @@ Partial Public Class GISMainForm
         CellButtonArrayList.Add(New HostedControl(GISFileGrid, CellButton, CellRow, CellCol))
     End Sub
 
+    ''' <summary>The buttons of the old rows go with them; each row listed again gets its own.</summary>
+    Private Sub RemoveCellButtons()
+        For Each Hosted As HostedControl In CellButtonArrayList
+            Hosted._ctl.Dispose()
+        Next
+        CellButtonArrayList.Clear()
+    End Sub
+
     Private Function GetDefaultLabelSelection(ByVal Row As Integer) As String
         'Array List used to store and display dbf file fields as a default choice in the selected label combobox
         Dim ShapeList As List(Of ShapeData) = EGISWrapperDictionary(Row).GetShapes
@@ -535,6 +543,7 @@ Partial Public Class GISMainForm
         With Me.GISFileGrid
             Dim CurrentRow As Integer = .Row
             If CurrentRow > 0 Then
+                RemoveCellButtons()
                 FileCounter = 0
                 .Rows = 1
                 Dim KeyVariable As Integer
@@ -585,6 +594,7 @@ Partial Public Class GISMainForm
 
                         'CG_GIS_GI_0077  12/04/2014 - added code to load the removed files into the grid as if new files were added
                         .AddItem(ShortFileName & vbTab & objecttype & vbTab & CStr(EGISWrapperDictionary(FileCounter).UserGridPoints) & "/" & CStr(EGISWrapperDictionary(FileCounter).UserScalePoints) & " " & EGISWrapperDictionary(FileCounter).SelectedUnits)
+                        AddButtonToRow(FileCounter, 3)
                     End If
                 Next
                 TempEGISWrapperDocument.Clear()

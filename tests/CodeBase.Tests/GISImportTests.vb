@@ -208,7 +208,7 @@ Public Class GISImportTests
     End Sub
 
     <Fact>
-    Public Sub DuplicateSecondLineAndUnreadableFilesAreListedWithTheirReasons()
+    Public Sub DuplicateSecondLineAndUnreadableFilesAreListedWithTheirReasonsAndRemovedFilesLeaveNoButtons()
         Dim Lines As String = WriteLines("pipes"), Other As String = WriteLines("more")
         Dim Broken As String = IO.Path.Combine(Folder, "broken.shp")
         IO.File.WriteAllBytes(Broken, {1, 2, 3, 4, 5})
@@ -218,9 +218,20 @@ Public Class GISImportTests
             Steps.AddRange(AddFile(2, Path))
             Steps.Add(AddressOf AnswerInfo)
         Next
-        Steps.Add(Click(2, Function(f) f.CancelButton))
+        ' Removing the pipe file leaves the point file with the one mapping button of its row
+        Steps.AddRange(AddFile(2, WritePoints()))
+        Steps.Add(Click(3, Function(f) f.RemoveFile, Function(f)
+                                                          f.GISFileGrid.Row = 1
+                                                          Return True
+                                                      End Function))
+        Dim Buttons As String = ""
+        Steps.Add(Click(2, Function(f) f.CancelButton, Function(f)
+                                                            Buttons = String.Join(" ", f.GISFileGrid.Controls.OfType(Of Button).Select(Function(b) b.Tag))
+                                                            Return True
+                                                        End Function))
         RunImport(Steps.ToArray)
 
+        Assert.Equal("1", Buttons)
         Assert.Equal(3, Messages.Count)
         Assert.Equal("File Error: " & Other & " Only one pipe file can be loaded.", Messages(0))
         Assert.Equal("File already selected: " & Lines, Messages(1))
