@@ -264,4 +264,10 @@ Public Module CommonControls
         Next
     End Sub
 
+    ''' <summary>
+    ''' Readies the program's list controls on a form; they need no set-up beyond their own.
+    ''' </summary>
+    Public Sub InitListControls(ByVal Frm As Control)
+    End Sub
+
 End Module

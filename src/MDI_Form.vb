@@ -10,6 +10,7 @@ Partial Public Class MDI_Form
     Friend WithEvents tb_File_Open As New ToolStripMenuItem("&Open...", Nothing, Nothing, Keys.Control Or Keys.O)
     Friend WithEvents tb_File_Save As New ToolStripMenuItem("&Save", Nothing, Nothing, Keys.Control Or Keys.S)
     Friend WithEvents tb_File_SaveAs As New ToolStripMenuItem("Save &As...")
+    Friend WithEvents tb_File_ImportGIS As New ToolStripMenuItem("Import &GIS Shapefiles...")
     Friend tb_File_SmartPlant As New ToolStripMenuItem("Import Smart&Plant...")
     Friend WithEvents tb_File_Exit As New ToolStripMenuItem("E&xit")
     Friend tb_Edit As New ToolStripMenuItem("&Edit")
@@ -60,7 +61,7 @@ Partial Public Class MDI_Form
     Friend Sub Initiialize()
         Size = New Size(1100, 760)
         StartPosition = FormStartPosition.CenterScreen
-        tb_File.DropDownItems.AddRange(New ToolStripItem() {tb_File_Open, tb_File_Save, tb_File_SaveAs, New ToolStripSeparator, tb_File_SmartPlant, New ToolStripSeparator, tb_File_Exit})
+        tb_File.DropDownItems.AddRange(New ToolStripItem() {tb_File_Open, tb_File_Save, tb_File_SaveAs, New ToolStripSeparator, tb_File_ImportGIS, tb_File_SmartPlant, New ToolStripSeparator, tb_File_Exit})
         tb_View.DropDownItems.Add(tb_View_SelectGraphData)
         tb_Edit.DropDownItems.AddRange(New ToolStripItem() {tb_Edit_PipeFittings, tb_Edit_Renumber})
         tb_View.DropDownItems.Add(tb_View_Zoom)
@@ -228,6 +229,10 @@ Partial Public Class MDI_Form
 
     Private Sub tb_File_SaveAs_Click(sender As Object, e As EventArgs) Handles tb_File_SaveAs.Click
         MNU_FileSaveAs()
+    End Sub
+
+    Private Sub tb_File_ImportGIS_Click(sender As Object, e As EventArgs) Handles tb_File_ImportGIS.Click
+        FORMWorkspace.ShowGISImport()
     End Sub
 
     Private Sub tb_File_Exit_Click(sender As Object, e As EventArgs) Handles tb_File_Exit.Click
