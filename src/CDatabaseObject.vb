@@ -26,18 +26,32 @@ Public Class CDatabaseObject
     ''' <summary>For each scale table (COMPDATA.scaletableEnum) 1 when it takes the next higher cost.</summary>
     Public ScaleTable(2) As Integer
 
-    ''' <summary>Reads the description from the list line InfoLine (text before the first comma) and keeps FileName.</summary>
+    ''' <summary>
+    ''' Takes the database's information from InfoLine, "number,description,category,source
+    ''' type,sections" (the description may hold commas), and keeps its file DBFileName.
+    ''' </summary>
     Public Sub ParseDBInfo(ByVal InfoLine As String, ByVal DBFileName As String)
-        Dim comma As Integer = InfoLine.IndexOf(","c)
-        Description = If(comma >= 0, InfoLine.Substring(0, comma), InfoLine).Trim
+        Dim f() As String = InfoLine.Split(","c)
+        If f.Length >= 5 Then
+            Description = String.Join(",", f, 1, f.Length - 4).Trim
+            DBCategory = CInt(Val(f(f.Length - 3)))
+            SourceType = CInt(Val(f(f.Length - 2)))
+        Else
+            Description = InfoLine.Trim
+        End If
         FileName = DBFileName
     End Sub
 
-    ''' <summary>True when the database's file exists; ShowMessage reports a missing one.</summary>
+    ''' <summary>
+    ''' True when the database's file exists and holds at least one database section (a [HEADING]
+    ''' line); ShowMessage reports a missing file.
+    ''' </summary>
     Public Function IsValidDBFile(ByVal ShowMessage As Boolean) As Boolean
-        Dim ok As Boolean = FileName <> "" AndAlso IO.File.Exists(FileName)
-        If Not ok And ShowMessage Then MsgBox("The database file " & FileName & " was not found.", MsgBoxStyle.Exclamation)
-        Return ok
+        If FileName = "" OrElse Not IO.File.Exists(FileName) Then
+            If ShowMessage Then MsgBox("The database file " & FileName & " was not found.", MsgBoxStyle.Exclamation)
+            Return False
+        End If
+        Return IO.File.ReadLines(FileName).Any(Function(l) l.Trim.StartsWith("[") And l.Trim.EndsWith("]"))
     End Function
 
     Public Function IsDBFieldConnected(ByVal Source As dbsourcetypeEnum) As Boolean

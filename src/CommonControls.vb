@@ -148,13 +148,13 @@ Public Module CommonControls
     End Sub
 
     ''' <summary>
-    ''' The position (from 0, in tab order) of the checked option button in a container; Default
-    ''' when none is checked.
+    ''' The number of the checked option button in a container: its Tag (the index it had in its
+    ''' control array), else its position (from 0, in tab order); Default when none is checked.
     ''' </summary>
     Public Function GetOption(ByVal Container As Control, ByVal DefaultValue As Integer) As Integer
         Dim options As List(Of RadioButton) = Container.Controls.OfType(Of RadioButton).OrderBy(Function(o) o.TabIndex).ToList
         For i As Integer = 0 To options.Count - 1
-            If options(i).Checked Then Return i
+            If options(i).Checked Then Return If(IsNumeric(options(i).Tag), CInt(options(i).Tag), i)
         Next
         Return DefaultValue
     End Function

@@ -705,4 +705,10 @@ Public Module GlobalMod
         CVFailedSonicWhenFullyOpen = 7
     End Enum
 
+    ''' <summary>Where a curve graph takes its operating point units: the user's choice or the junction's own.</summary>
+    Public Enum DBMParameterSourceEnum
+        dbmUser = 0
+        dbmJctDBM = 1
+    End Enum
+
 End Module

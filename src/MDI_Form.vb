@@ -2,7 +2,7 @@
 ''' The main window: the menu bar and the dock layer that holds the five primary windows as tabs
 ''' and the Scenario Manager panel.
 ''' </summary>
-Public Class MDI_Form
+Partial Public Class MDI_Form
     Inherits Form
 
     Friend MainMenu As New MenuStrip

@@ -644,7 +644,7 @@ ERRORLABEL:
                         GRD_Pumps.TextMatrix(LocalIndex, 2) = RPMString
                         GRD_Pumps.TextMatrix(LocalIndex, 3) = impellerString
 
-                        tempsingle = GetPumpRisePSID(ValidDBPumps(localColumn)) * Convert_From_Feet(ParameterData.PreferredUnits(UnitFamily.Length))
+                        tempsingle = ConvertPressure(GetPumpRisePSID(ValidDBPumps(localColumn)), "psid", ParameterData.PreferredUnits(11), -1)
                         GRD_Pumps.TextMatrix(LocalIndex, 4) = FormattedNumber(tempsingle, tempsingle, tempsingle, OutputData.Digits)
                         BEPFlow = GetPumpBEP_CFS(ValidDBPumps(localColumn))
                         ' GetPumpBEP_CFS returns 0 when there is no efficiency data or the fit

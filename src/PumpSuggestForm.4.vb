@@ -124,10 +124,10 @@ Partial Friend Class PumpSuggestForm
         Dim PumpString As String
 
         'We have to have at least two pump objects to fill the combo box
-        If CMB_BasisPump.RENVEVIAList.Count = 0 Then  'No pumps on schematic
+        If CMB_BasisPump.AFTList.Count = 0 Then  'No pumps on schematic
             Exit Sub
 
-        ElseIf CMB_BasisPump.RENVEVIAList.Count = 1 Then   'Only one pump, so it is by default the basis pump.
+        ElseIf CMB_BasisPump.AFTList.Count = 1 Then   'Only one pump, so it is by default the basis pump.
             CMB_BasisPump.SelectedIndex = 0       'Select it.
             Exit Sub
 
@@ -140,7 +140,7 @@ Partial Friend Class PumpSuggestForm
                 PumpString = .TextMatrix(.Row, 0)
                 PumpTag = CommonNumbers.CInteger(PumpString, False)
                 HEnum = JctIndexFromTag(PumpTag)    'Index in the Hash arrays
-                ListIndex = CMB_BasisPump.RENVEVIAListGetIndex(HEnum)
+                ListIndex = CMB_BasisPump.AFTListGetIndex(HEnum)
                 'If a pump is currently selected in one of the pump grids (ListIndex > 0), then
                 'Show it on the form.  Otherwise, set the form to the first pump in the list.
                 If ListIndex > 0 Then

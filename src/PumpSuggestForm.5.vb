@@ -240,7 +240,7 @@ Partial Friend Class PumpSuggestForm
 			.BindStart()
 			' Only one Internet database is listed, and its index is stored as the item value.
 			For i = 1 To 1
-				.RENVEVIAListAdd(InternetDatabaseTextFromIndex(i), i)
+				.AFTListAdd(InternetDatabaseTextFromIndex(i), i)
 			Next i
 			.BindEnd()
 			.SelectedIndex = 0
@@ -288,7 +288,7 @@ Partial Friend Class PumpSuggestForm
 		' only when valid pumps are shown.
 		If RecentDatabase = 5 And NumValidDBPumps > 0 Then
 			Msg = "All displayed Internet pumps will be erased if you change databases. Continue to change databases?"
-			Response = MsgBox(Msg, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, RENVEVIAAppName)
+			Response = MsgBox(Msg, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, AFTAppName)
 			' Rechecking Internet re-enters its handler, which exits because RecentDatabase is
 			' still 5. The selection therefore reverts with nothing cleared.
 			If Response = MsgBoxResult.Cancel Then
@@ -333,7 +333,7 @@ Partial Friend Class PumpSuggestForm
 		
 		If RecentDatabase = 5 And NumValidDBPumps > 0 Then
 			Msg = "All displayed Internet pumps will be erased if you change databases. Continue to change databases?"
-			Response = MsgBox(Msg, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, RENVEVIAAppName)
+			Response = MsgBox(Msg, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, AFTAppName)
 			If Response = MsgBoxResult.Cancel Then
 				OPT_SourceDBType_Internet.Checked = True
 				Exit Sub
@@ -372,7 +372,7 @@ Partial Friend Class PumpSuggestForm
 		
 		If RecentDatabase = 5 And NumValidDBPumps > 0 Then
 			Msg = "All displayed Internet pumps will be erased if you change databases. Continue to change databases?"
-			Response = MsgBox(Msg, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, RENVEVIAAppName)
+			Response = MsgBox(Msg, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, AFTAppName)
 			If Response = MsgBoxResult.Cancel Then
 				OPT_SourceDBType_Internet.Checked = True
 				Exit Sub
@@ -411,7 +411,7 @@ Partial Friend Class PumpSuggestForm
 		
 		If RecentDatabase = 5 And NumValidDBPumps > 0 Then
 			Msg = "All displayed Internet pumps will be erased if you change databases. Continue to change databases?"
-			Response = MsgBox(Msg, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, RENVEVIAAppName)
+			Response = MsgBox(Msg, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, AFTAppName)
 			If Response = MsgBoxResult.Cancel Then
 				OPT_SourceDBType_Internet.Checked = True
 				Exit Sub
@@ -451,7 +451,7 @@ Partial Friend Class PumpSuggestForm
 		
 		If RecentDatabase = 5 And NumValidDBPumps > 0 Then
 			Msg = "All displayed Internet pumps will be erased if you change databases. Continue to change databases?"
-			Response = MsgBox(Msg, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, RENVEVIAAppName)
+			Response = MsgBox(Msg, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, AFTAppName)
 			If Response = MsgBoxResult.Cancel Then
 				OPT_SourceDBType_Internet.Checked = True
 				Exit Sub
@@ -494,7 +494,7 @@ Partial Friend Class PumpSuggestForm
 		
 		If RecentDatabase = 5 And NumValidDBPumps > 0 Then
 			Msg = "All displayed Internet pumps will be erased if you change databases. Continue to change databases?"
-			Response = MsgBox(Msg, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, RENVEVIAAppName)
+			Response = MsgBox(Msg, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, AFTAppName)
 			If Response = MsgBoxResult.Cancel Then
 				OPT_SourceDBType_Internet.Checked = True
 				Exit Sub

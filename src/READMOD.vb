@@ -113,4 +113,12 @@ Public Module READMOD
         Loop
     End Sub
 
+    ''' <summary>
+    ''' Reads the open file up to the line Heading, as NEWFindHeading: NotFound is 0 when it is there
+    ''' (the next read follows it), 1 when not. The two flags are not used.
+    ''' </summary>
+    Public Sub FindHeading(ByVal FileNumber As Integer, ByVal Heading As String, ByRef NotFound As Integer, ByVal Flag1 As Boolean, ByVal Flag2 As Boolean)
+        NEWFindHeading(FileNumber, Heading, NotFound)
+    End Sub
+
 End Module
