@@ -92,17 +92,21 @@ Public Module CompressorSuggest
     End Property
 
     ''' <summary>
-    ''' Connects every engineering database the program knows to the model (COMPDATA.DatabaseObj),
-    ''' as the program's own connections.
+    ''' Connects every engineering database the program knows (whose file exists) to the model
+    ''' (COMPDATA.DatabaseObj), as the program's own connections.
     ''' </summary>
     Public Sub ConnectAvailableEngDBs()
         Dim Num As Integer, Files() As String = Nothing, Names() As String = Nothing
         Dim Types() As CDatabaseObject.dbsourcetypeEnum = Nothing
         LoadAvailableEngDBs(CDatabaseObject.dbsourcetypeEnum.dbsourcetypeInternal, Num, Files, Names, Types)
-        ReDim Preserve COMPDATA.DatabaseObj(Num)
+        ReDim Preserve COMPDATA.DatabaseObj(0)
         For i As Integer = 1 To Num
-            COMPDATA.DatabaseObj(i) = New CDatabaseObject
-            COMPDATA.DatabaseObj(i).ParseDBInfo(i & "," & Names(i) & "," & CInt(CDatabaseObject.dbcategoryEnum.dbcategoryEngineering) & "," & CInt(CDatabaseObject.dbsourcetypeEnum.dbsourcetypeInternal) & ",None", Files(i))
+            If FileExists(Files(i)) Then
+                Dim DB As New CDatabaseObject
+                DB.ParseDBInfo(i & "," & Names(i) & "," & CInt(CDatabaseObject.dbcategoryEnum.dbcategoryEngineering) & "," & CInt(CDatabaseObject.dbsourcetypeEnum.dbsourcetypeInternal) & ",None", Files(i))
+                ReDim Preserve COMPDATA.DatabaseObj(UBound(COMPDATA.DatabaseObj) + 1)
+                COMPDATA.DatabaseObj(UBound(COMPDATA.DatabaseObj)) = DB
+            End If
         Next
     End Sub
 

@@ -1,0 +1,148 @@
+Imports System.Threading
+Imports System.Windows.Forms
+
+''' <summary>
+''' Suggested compressors/fans: the window opened through its command for a solved compressor and
+''' driven as a user drives it, searching the shipped database (CompressorsFans.dat).
+''' </summary>
+Public Class PumpSuggestTests
+
+    ' The basis: 1000 ft3/min of air (0.075 lbm/ft3) raised 4 inches of water.
+    Private Const Density As Double = 0.075
+    Private Shared ReadOnly RisePsid As Double = 4 * 249.08891 / 6894.757293168
+
+    ''' <summary>
+    ''' A solved model: J1 - P1 - compressor J2 ("Fan") - P2 - J3, with the results the solver
+    ''' leaves in the pipes.
+    ''' </summary>
+    Private Shared Sub SolvedCompressorModel()
+        COMPDATA.LoadModuleStartDefaults()
+        COMPDATA.Initialize()
+        UNITS.SetUpUnitArray()
+        GlobalMod.LanguageObj = New CLanguage
+        GlobalMod.AllJctTypeObj = New CJctCommon
+        IOFILES.SetupGlobalPaths()
+        DefInternalDBFile = PathObj(4).FileNameAndPath
+        UserData_FileName = PathObj(1).FileNameAndPath
+        NetworkAvailDBFileName = PathObj(2).FileNameAndPath
+        UserAvailDBFileName = PathObj(3).FileNameAndPath
+        COMPDATA.DatabaseObj = {New CDatabaseObject}
+        WORKMOD.InitializeProjectObjects()
+        ReDim Preserve JctObj(3)
+        ReDim Preserve PipeObj(2)
+        MaxJctIndex = 3
+        MaxPipeIndex = 2
+        For j As Integer = 1 To 3
+            JctObj(j) = New CJctCommon With {.Number = j, .JctType = If(j = 2, 17, 2)}
+        Next
+        JctObj(2).Name = "Fan"
+        JctObj(2).NumberOfPipes = 2
+        JctObj(2).PipeIndexSigned(1) = 1
+        JctObj(2).PipeIndexSigned(2) = -2
+        PipeObj(1) = New CPipe With {.Number = 1, .UpstreamJctIndex = 1, .DownstreamJctIndex = 2, .OutputFlowPipe = 1000 / 60 * Density}
+        PipeObj(1).OutputPressureStag(2) = 14.7
+        PipeObj(1).OutputRhoStatic(2) = Density
+        PipeObj(2) = New CPipe With {.Number = 2, .UpstreamJctIndex = 2, .DownstreamJctIndex = 3, .OutputFlowPipe = 1000 / 60 * Density}
+        PipeObj(2).OutputPressureStag(1) = 14.7 + RisePsid
+        COMPDATA.OutputData.IsThereOutput = True
+        With COMPDATA.ParameterData
+            .PreferredUnits(4) = "ft3/min"
+            .PreferredUnits(5) = "lbm/min"
+            .PreferredUnits(11) = "inches H2O"
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' Runs the suggestion command; Drive works in the window while it is shown (and closes it).
+    ''' Dialogs it opens meanwhile go to Answer. Errors are handed back.
+    ''' </summary>
+    Private Shared Sub Suggest(ByVal Drive As Action(Of PumpSuggestForm), Optional ByVal Answer As Action(Of Form) = Nothing)
+        Dim Failure As Exception = Nothing
+        Dim t As New Thread(
+            Sub()
+                Dim Driven As Boolean
+                Dim Timer As New Windows.Forms.Timer With {.Interval = 100}
+                AddHandler Timer.Tick,
+                    Sub()
+                        For Each f As Form In Application.OpenForms
+                            If Not f.Visible Then Continue For
+                            Dim Form As PumpSuggestForm = TryCast(f, PumpSuggestForm)
+                            ' Loading lets messages through (DoEvents); the grid gets its header once it is done.
+                            If Form IsNot Nothing AndAlso Not Driven AndAlso Form.GRD_Pumps.get_TextMatrix(0, 1) <> "" Then
+                                Driven = True
+                                Try
+                                    Drive(Form)
+                                Catch ex As Exception
+                                    Failure = ex
+                                End Try
+                                Form.Close()
+                                Exit For
+                            ElseIf Form Is Nothing And Answer IsNot Nothing And f.Modal Then
+                                Answer(f)
+                                Exit For
+                            End If
+                        Next
+                    End Sub
+                Timer.Start()
+                Try
+                    FORMMDI = New MDI_Form
+                    ShowSuggestCompressors()
+                Catch ex As Exception
+                    Failure = ex
+                End Try
+                Timer.Stop()
+            End Sub)
+        t.SetApartmentState(ApartmentState.STA)
+        t.Start()
+        t.Join()
+        If Failure IsNot Nothing Then Throw New Exception("In the suggestion window", Failure)
+    End Sub
+
+    Private Shared Function Names(ByVal Form As PumpSuggestForm) As String()
+        Return Enumerable.Range(1, Form.GRD_Pumps.Rows - 1).Select(Function(r) CStr(Form.GRD_Pumps.TextMatrix(r, 1))).ToArray
+    End Function
+
+    Private Shared Function Cell(ByVal Form As PumpSuggestForm, ByVal Name As String, ByVal Col As Integer) As Double
+        Dim r As Integer = Array.IndexOf(Names(Form), Name) + 1
+        Return Val(Form.GRD_Pumps.TextMatrix(r, Col))
+    End Function
+
+    <Fact>
+    Public Sub SearchFindsTheDatabaseCompressorsThatMeetTheOperatingPointInTheChosenOrder()
+        SolvedCompressorModel()
+        Dim ByRise, ByBEP, Alphabetical, WithoutBEP As String() : ByRise = Nothing : ByBEP = Nothing : Alphabetical = Nothing : WithoutBEP = Nothing
+        Dim RiseCF12, RiseRB75, PercentBEPCF12 As Double
+        Suggest(
+            Sub(Form)
+                Assert.Equal("J2 Fan", Form.CMB_BasisPump.Text)
+                ' Found when the window opens, by operating point proximity: rise 100 to 125 %
+                ' of the basis, basis flow 70 to 110 % of the best efficiency flow.
+                ByRise = Names(Form)
+                RiseCF12 = Cell(Form, "Centrifugal Fan CF-12", 4)
+                RiseRB75 = Cell(Form, "Ring Blower RB-75", 4)
+                PercentBEPCF12 = Cell(Form, "Centrifugal Fan CF-12", 7)
+                Form.OPT_Sort_BEPProximity.Checked = True
+                ByBEP = Names(Form)
+                Form.OPT_Sort_Alphabetically.Checked = True
+                Alphabetical = Names(Form)
+                ' (A click sets CheckState; under Mono setting Checked does not raise CheckStateChanged.)
+                Form.CHK_BEP.CheckState = CheckState.Unchecked
+                Form.BTN_Search.PerformClick()
+                WithoutBEP = Names(Form)
+            End Sub)
+        ' Rise / basis rise, folded to at most 1: CF-14 4.8/4 -> 0.833, RB-75 (mass flow curve)
+        ' 0.1606 psid / 0.1445 -> 0.900, RB-4 (data points) 4.4/4 -> 0.909, CF-12 4.2/4 -> 0.952.
+        Assert.Equal({"Centrifugal Fan CF-14", "Ring Blower RB-75", "Radial Blower RB-4", "Centrifugal Fan CF-12"}, ByRise)
+        ' Basis flow / best efficiency flow: RB-4 1000/1300, RB-75 75/80 lbm/min, CF-12 1000/1050, CF-14 1000/1000.
+        Assert.Equal({"Radial Blower RB-4", "Ring Blower RB-75", "Centrifugal Fan CF-12", "Centrifugal Fan CF-14"}, ByBEP)
+        Assert.Equal({"Centrifugal Fan CF-12", "Centrifugal Fan CF-14", "Radial Blower RB-4", "Ring Blower RB-75"}, Alphabetical)
+        ' Without the BEP band RB-6 (best efficiency at 600 ft3/min) joins; CF-15 (6 in.) and
+        ' AX-20 (2 in.) and CF-12 at 1150 RPM (0.68 in.) stay out on their rise.
+        Assert.Equal({"Centrifugal Fan CF-12", "Centrifugal Fan CF-14", "Radial Blower RB-4", "Radial Blower RB-6", "Ring Blower RB-75"}, WithoutBEP)
+        ' The rise column is in the preferred pressure difference units.
+        Assert.Equal(4.2, RiseCF12, 2)
+        Assert.Equal(0.160625 * 6894.757293168 / 249.08891, RiseRB75, 2)
+        Assert.Equal(100 * 1000 / 1050, PercentBEPCF12, 0)
+    End Sub
+
+End Class
