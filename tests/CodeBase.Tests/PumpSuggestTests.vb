@@ -53,23 +53,24 @@ Public Class PumpSuggestTests
     End Sub
 
     ''' <summary>
-    ''' Runs the suggestion command; Drive works in the window while it is shown (and closes it).
-    ''' Dialogs it opens meanwhile go to Answer. Errors are handed back.
+    ''' Runs the suggestion command; Drive works in the window once it is loaded (then it is closed).
+    ''' Other modal windows it opens meanwhile go to Answer. Errors are handed back.
     ''' </summary>
     Private Shared Sub Suggest(ByVal Drive As Action(Of PumpSuggestForm), Optional ByVal Answer As Action(Of Form) = Nothing)
         Dim Failure As Exception = Nothing
         Dim t As New Thread(
             Sub()
                 Dim Driven As Boolean
-                Dim Timer As New Windows.Forms.Timer With {.Interval = 100}
-                AddHandler Timer.Tick,
+                Dim DriveTimer As New Windows.Forms.Timer With {.Interval = 100}
+                Dim AnswerTimer As New Windows.Forms.Timer With {.Interval = 100}
+                AddHandler DriveTimer.Tick,
                     Sub()
                         For Each f As Form In Application.OpenForms
-                            If Not f.Visible Then Continue For
                             Dim Form As PumpSuggestForm = TryCast(f, PumpSuggestForm)
                             ' Loading lets messages through (DoEvents); the grid gets its header once it is done.
-                            If Form IsNot Nothing AndAlso Not Driven AndAlso Form.GRD_Pumps.get_TextMatrix(0, 1) <> "" Then
+                            If Form IsNot Nothing AndAlso Form.Visible AndAlso Not Driven AndAlso Form.GRD_Pumps.get_TextMatrix(0, 1) <> "" Then
                                 Driven = True
+                                DriveTimer.Stop()
                                 Try
                                     Drive(Form)
                                 Catch ex As Exception
@@ -77,25 +78,37 @@ Public Class PumpSuggestTests
                                 End Try
                                 Form.Close()
                                 Exit For
-                            ElseIf Form Is Nothing And Answer IsNot Nothing And f.Modal Then
-                                Answer(f)
-                                Exit For
                             End If
                         Next
                     End Sub
-                Timer.Start()
+                AddHandler AnswerTimer.Tick,
+                    Sub()
+                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
+                            If f.Visible AndAlso f.Modal AndAlso TypeOf f IsNot PumpSuggestForm AndAlso Answer IsNot Nothing Then Answer(f)
+                        Next
+                    End Sub
+                DriveTimer.Start()
+                AnswerTimer.Start()
                 Try
                     FORMMDI = New MDI_Form
                     ShowSuggestCompressors()
                 Catch ex As Exception
                     Failure = ex
                 End Try
-                Timer.Stop()
+                DriveTimer.Stop()
+                AnswerTimer.Stop()
             End Sub)
         t.SetApartmentState(ApartmentState.STA)
         t.Start()
         t.Join()
         If Failure IsNot Nothing Then Throw New Exception("In the suggestion window", Failure)
+    End Sub
+
+    ''' <summary>Types FileName into a file dialog and presses its Save/Open button.</summary>
+    Private Shared Sub ChooseFile(ByVal Dialog As Form, ByVal FileName As String)
+        Dim Caption As Label = Dialog.Controls.OfType(Of Label).First(Function(l) l.Text = "File name:")
+        Dialog.Controls.OfType(Of ComboBox).OrderBy(Function(c) Math.Abs(c.Top - Caption.Top)).First.Text = FileName
+        Dialog.Controls.OfType(Of Button).First(Function(x) x.Text = "Save" Or x.Text = "Open").PerformClick()
     End Sub
 
     Private Shared Function Names(ByVal Form As PumpSuggestForm) As String()
@@ -143,6 +156,34 @@ Public Class PumpSuggestTests
         Assert.Equal(4.2, RiseCF12, 2)
         Assert.Equal(0.160625 * 6894.757293168 / 249.08891, RiseRB75, 2)
         Assert.Equal(100 * 1000 / 1050, PercentBEPCF12, 0)
+    End Sub
+
+    <Fact>
+    Public Sub CopyAndSaveWriteTheListWithTheBasisAndTheCriteria()
+        SolvedCompressorModel()
+        Dim FileName As String = IO.Path.Combine(IO.Path.GetTempPath(), "suggested-compressors.txt")
+        IO.File.Delete(FileName)
+        Dim Copied As String = Nothing
+        Suggest(
+            Sub(Form)
+                Form.OPT_Sort_Alphabetically.Checked = True
+                Form.BTN_Copy.PerformClick()
+                Copied = Clipboard.GetText()
+                Form.BTN_File.PerformClick()
+            End Sub,
+            Sub(Dialog) ChooseFile(Dialog, FileName))
+        Dim Saved() As String = IO.File.ReadAllLines(FileName)
+        Dim Lines() As String = Copied.Split({vbCrLf}, StringSplitOptions.None)
+        ' The same list, tab-separated on the clipboard and comma-separated in the file.
+        Assert.Equal(Lines.Select(Function(l) l.Replace(vbTab, ",")).ToArray, Saved.Take(Lines.Length).ToArray)
+        Assert.Equal("Suggested Compressors/Fans", Lines(0))
+        Assert.Contains("J2 Fan Operating Data:", Lines)
+        Assert.Contains(vbTab & "Compressor/Fan Name" & vbTab & "RPM" & vbTab & "Impeller Diameter" & vbTab & "Pressure (inches H2O)", Copied)
+        Dim Rows = Lines.SkipWhile(Function(l) Not l.Contains("Compressor/Fan Name")).Skip(1).Select(Function(l) l.Split(CChar(vbTab))).ToArray
+        Assert.Equal({"Centrifugal Fan CF-12", "Centrifugal Fan CF-14", "Radial Blower RB-4", "Ring Blower RB-75"}, Rows.Select(Function(r) r(1)).ToArray)
+        ' Each row ends with its database and file.
+        Assert.Equal("COMPRESSORS AND FANS (SAMPLE DATABASE)", Rows(0)(8))
+        Assert.EndsWith("CompressorsFans.dat", Rows(0)(9))
     End Sub
 
 End Class
