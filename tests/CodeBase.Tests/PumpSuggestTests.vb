@@ -186,4 +186,46 @@ Public Class PumpSuggestTests
         Assert.EndsWith("CompressorsFans.dat", Rows(0)(9))
     End Sub
 
+    <Fact>
+    Public Sub AnOtherDatabaseFileIsSearchedAndOneWithoutSectionsIsRefused()
+        SolvedCompressorModel()
+        Dim Folder As String = IO.Path.GetTempPath()
+        Dim Invalid As String = IO.Path.Combine(Folder, "not-a-database.dat")
+        IO.File.WriteAllText(Invalid, "A text file" & vbCrLf & "with no sections" & vbCrLf)
+        Dim Valid As String = IO.Path.Combine(Folder, "fans-and-blowers.dat")
+        Dim Lines() As String = IO.File.ReadAllLines(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(PumpSuggestForm).Assembly.Location), "CompressorsFans.dat"))
+        Lines(0) = "Fans, blowers"
+        IO.File.WriteAllLines(Valid, Lines)
+        Dim Chosen As String = Invalid, Messages As Integer
+        Dim TitleAfterInvalid As String = Nothing, RowsAfterInvalid As Integer, Title As String = Nothing, Database As String = Nothing
+        Dim Found() As String = Nothing
+        Suggest(
+            Sub(Form)
+                Form.OPT_SourceDBType_Other.Checked = True
+                Form.BTN_SelectSourceDB.PerformClick()
+                TitleAfterInvalid = Form.LBL_SourceDBTitle.Text
+                RowsAfterInvalid = Form.GRD_Pumps.Rows
+                Chosen = Valid
+                Form.BTN_SelectSourceDB.PerformClick()
+                Title = Form.LBL_SourceDBTitle.Text
+                Form.BTN_Search.PerformClick()
+                Found = Names(Form)
+                Database = Form.LBL_Database.Text
+            End Sub,
+            Sub(Dialog)
+                If Dialog.Controls.OfType(Of Label).Any(Function(l) l.Text = "File name:") Then
+                    ChooseFile(Dialog, Chosen)
+                Else
+                    Messages += 1
+                    Dialog.Controls.OfType(Of Button).First(Function(b) b.Text = "OK").PerformClick()
+                End If
+            End Sub)
+        Assert.Equal(1, Messages)
+        Assert.Equal("", TitleAfterInvalid)
+        Assert.Equal(1, RowsAfterInvalid)
+        Assert.Equal("Fans, blowers", Title)
+        Assert.Equal({"Centrifugal Fan CF-14", "Ring Blower RB-75", "Radial Blower RB-4", "Centrifugal Fan CF-12"}, Found)
+        Assert.Equal("Database: Fans, blowers", Database)
+    End Sub
+
 End Class
