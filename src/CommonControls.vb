@@ -148,8 +148,8 @@ Public Module CommonControls
     End Sub
 
     ''' <summary>
-    ''' The number of the checked option button in a container: its Tag (the index it had in its
-    ''' control array), else its position (from 0, in tab order); Default when none is checked.
+    ''' The number of the checked option button in a container: its Tag when that is a number,
+    ''' else its position (from 0, in tab order); Default when none is checked.
     ''' </summary>
     Public Function GetOption(ByVal Container As Control, ByVal DefaultValue As Integer) As Integer
         Dim options As List(Of RadioButton) = Container.Controls.OfType(Of RadioButton).OrderBy(Function(o) o.TabIndex).ToList
