@@ -267,14 +267,14 @@ Public Module GlobalMod
     Public Enum MaxMinEnum
         MaxFlag = 0
         MinFlag = 1
-        RangeMaxPipe = 2
-        RangeMaxAvg = 3
-        RangeMaxEndpoint1 = 4
-        RangeMaxEndpoint2 = 5
-        RangeMinPipe = 6
-        RangeMinAvg = 7
-        RangeMinEndPoint1 = 8
-        RangeMinEndPoint2 = 9
+        RangeMinEndPoint1 = 1
+        RangeMinEndPoint2 = 2
+        RangeMaxEndpoint1 = 3
+        RangeMaxEndpoint2 = 4
+        RangeMinAvg = 5
+        RangeMaxAvg = 6
+        RangeMinPipe = 7
+        RangeMaxPipe = 8
     End Enum
 
     ''' <summary>

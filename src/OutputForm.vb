@@ -170,6 +170,17 @@ Public Class OutputForm
         End If
     End Sub
 
+    ''' <summary>
+    ''' Shows the tables a run has filled: the display routines hide the rows of tabs while they
+    ''' fill them.
+    ''' </summary>
+    Friend Sub ArrangeOutput()
+        TAB_GeneralOutput.Visible = True
+        TAB_PipeOutput.Visible = True
+        TAB_JunctionOutput.Visible = True
+        Refresh()
+    End Sub
+
     Private Sub AddListPage(ByVal Tabs As C1.Win.C1Command.C1DockingTab, ByVal PageName As String, ByVal List As ListBox)
         Dim page As New C1.Win.C1Command.C1DockingTabPage With {.Name = PageName, .Text = PageName, .Tag = PageName}
         page.Controls.Add(List)

@@ -206,10 +206,10 @@ Partial Module SOLVMOD2
         Temperature = 2
         velocity = 3
         MinPressure = 4
-        pipeinputMaxPress = 5
-        pipeinputMinPress = 6
-        pipeoutputMaxPress = 7
-        pipeoutputMinPress = 8
+        pipeinputMaxPress = MaxMinEnum.RangeMaxEndpoint1
+        pipeinputMinPress = MaxMinEnum.RangeMinEndPoint1
+        pipeoutputMaxPress = MaxMinEnum.RangeMaxEndpoint2
+        pipeoutputMinPress = MaxMinEnum.RangeMinEndPoint2
     End Enum
 
     ' Junction loss data of the pipe-end loss factors (KJct).

@@ -569,6 +569,8 @@ Namespace C1.Win.C1FlexGrid
 
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
             If Not _redraw Then Exit Sub
+            ' A paint that comes while the scroll bars change during a layout waits for the layout.
+            If _inLayout Then Invalidate() : Exit Sub
             _painting = True
             Try
                 EnsureLayout()
