@@ -33,15 +33,12 @@ Public Module GRAPHICS
     End Sub
 
     ''' <summary>
-    ''' Clears the results a run left: the Output window's general lists, the Visual Report
-    ''' (ClearVisual) and the model's "there is output" state.
+    ''' Clears the results a run left: the Output window's lists and tables (ClearOutput), the
+    ''' Visual Report (ClearVisual) and the model's "there is output" state.
     ''' </summary>
     Public Sub ClearOutputWindows(ByVal ResetSolver As Boolean, ByVal ClearOutput As Boolean, ByVal ClearGraph As Boolean, ByVal ClearVisual As Boolean, ByVal Quiet As Boolean)
         COMPDATA.OutputData.IsThereOutput = False
-        If FORMOutput IsNot Nothing Then
-            FORMOutput.LST_GeneralOutput.Items.Clear()
-            FORMOutput.LST_GeneralWarnings.Items.Clear()
-        End If
+        If ClearOutput And FORMOutput IsNot Nothing Then FORMOutput.ClearFormOutputCtrls(0)
         If ClearVisual Then ClearVR()
         GraphicsChange = True
     End Sub

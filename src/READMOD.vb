@@ -216,6 +216,7 @@ Public Module READMOD
         SystemData = System
         SolutionData = Solution
         ParameterData = Parameters
+        OUTPUT.SetDefaultOutputParameters()
         Jcts.Insert(0, New CJctCommon)
         Pipes.Insert(0, New CPipe)
         JctObj = Jcts.ToArray
@@ -230,6 +231,7 @@ Public Module READMOD
         File.Close()
         ProjectDir = IO.Path.GetDirectoryName(IO.Path.GetFullPath(FileName))
         ProjectName = IO.Path.GetFileName(FileName)
+        ProjectPathName = IO.Path.GetFullPath(FileName)
         ModelSavedFlag = True
         GRAPHICS.GraphicsChange = True
         OpenedModelText = WRITEMOD.ModelFileText()

@@ -21,6 +21,7 @@ Public Module WORKMOD
         COMPDATA.SetNewModelDefaults()
         ProjectName = "Untitled"
         ProjectDir = CurDir()
+        ProjectPathName = ""
         ModelSavedFlag = True
         FORMMDI.Text = AFTAppName & " - " & ProjectName
     End Sub

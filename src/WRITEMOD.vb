@@ -217,6 +217,7 @@ Public Module WRITEMOD
             End If
             ProjectDir = IO.Path.GetDirectoryName(IO.Path.GetFullPath(.FileName))
             ProjectName = IO.Path.GetFileName(.FileName)
+            ProjectPathName = IO.Path.GetFullPath(.FileName)
         End With
         ModelSavedFlag = True
         FORMMDI.Text = AFTAppName & " - Demo Option " & DemoType & " - " & ProjectName

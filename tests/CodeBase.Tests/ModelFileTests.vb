@@ -73,14 +73,17 @@ Friend Module TestProgram
                     End If
                 End With
             ElseIf TypeOf f Is PressureNotDefinedForm Then
-                With CType(f, PressureNotDefinedForm).GRD_PressuresNotDefined
+                With CType(f, PressureNotDefinedForm)
                     Dim Jcts As New List(Of String)
-                    For r As Integer = 1 To .Rows - 1
-                        Jcts.Add(.get_TextMatrix(r, 0).Trim & " " & .get_TextMatrix(r, 2).Trim)
+                    For r As Integer = 1 To .GRD_PressuresNotDefined.Rows - 1
+                        Jcts.Add(.GRD_PressuresNotDefined.get_TextMatrix(r, 0).Trim & " " & .GRD_PressuresNotDefined.get_TextMatrix(r, 2).Trim)
                     Next
                     Answered.Add("PressureNotDefined:" & String.Join(",", Jcts))
+                    ' Copy, as a user would before closing with OK
+                    .BTN_Copy.PerformClick()
+                    Answered.Add("Copied:" & Clipboard.GetText())
+                    .BTN_OK.PerformClick()
                 End With
-                f.Close()
             ElseIf f.GetType.Name = "MessageBoxForm" Then
                 Answered.Add(f.Text)
                 f.Close()

@@ -1,0 +1,141 @@
+Imports System.Windows.Forms
+
+''' <summary>
+''' Running a model the way Analysis > Run Model does (StartSolver, the iteration window answered
+''' with View Output) and reading the results in the Output window's tables.
+''' </summary>
+Public Class RunModelTests
+
+    ''' <summary>The text of the cell in Row under the column whose header starts with Header.</summary>
+    Private Shared Function Cell(ByVal Grid As AFTGrid, ByVal Row As Integer, ByVal Header As String) As String
+        For c As Integer = 0 To Grid.Cols - 1
+            If Grid.get_TextMatrix(0, c).StartsWith(Header) Then Return Grid.get_TextMatrix(Row, c).Trim
+        Next
+        Return "(no column " & Header & ")"
+    End Function
+
+    Private Shared Function Header(ByVal Grid As AFTGrid, ByVal Name As String) As String
+        For c As Integer = 0 To Grid.Cols - 1
+            If Grid.get_TextMatrix(0, c).StartsWith(Name) Then Return Grid.get_TextMatrix(0, c).Replace(vbCrLf, " ")
+        Next
+        Return "(no column " & Name & ")"
+    End Function
+
+    <Fact>
+    Public Sub ExampleRunFromTheMenuShowsPipeAndJunctionResults()
+        Dim Shown As Boolean, Pipes As AFTGrid = Nothing, Jcts As AFTGrid = Nothing, General As New List(Of String)
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(3)
+                FORMMDI.Show()
+                Assert.True(READMOD.OpenModelFile(TestProgram.Example("Two Tanks and a Branch")))
+                SolveMod.StartSolver()
+                ' The Output window is in front with its three sections on screen
+                With FORMOutput
+                    Shown = FORMMDI.PrimaryWindowActive = PrimaryWindowEnum.OUTPUT_WINDOW And .TAB_GeneralOutput.Visible And .TAB_PipeOutput.Visible And .TAB_JunctionOutput.Visible
+                    Pipes = CType(.TAB_PipeOutput.SelectedTab.Controls(0), AFTGrid)
+                    Jcts = CType(.TAB_JunctionOutput.SelectedTab.Controls(0), AFTGrid)
+                    General.AddRange(.LST_GeneralOutput.Items.Cast(Of Object).Select(Function(i) CStr(i)))
+                End With
+            End Sub))
+        Assert.Equal({"Iterate"}, TestProgram.Answered.ToArray)
+        Assert.True(Shown)
+        Assert.Contains("Input File: " & TestProgram.Example("Two Tanks and a Branch"), General)
+        Assert.Contains("Total Number Of Flow Iterations= 8", General)
+        ' Pipes: 1.701 lbm/sec from the 20 psia supply tank through the branch into the 15 psia tank
+        Assert.Equal(3, Pipes.Rows)
+        Assert.Equal("Mass Flow Rate (lbm/sec)", Header(Pipes, "Mass Flow Rate"))
+        Assert.Equal({"1", "1.701", "20.00", "17.69"}, {Cell(Pipes, 1, "Pipe"), Cell(Pipes, 1, "Mass Flow Rate"), Cell(Pipes, 1, "P Stag. Inlet"), Cell(Pipes, 1, "P Stag. Outlet")})
+        Assert.Equal({"2", "1.701", "17.69", "15.00"}, {Cell(Pipes, 2, "Pipe"), Cell(Pipes, 2, "Mass Flow Rate"), Cell(Pipes, 2, "P Stag. Inlet"), Cell(Pipes, 2, "P Stag. Outlet")})
+        ' Static pressure is below stagnation by the dynamic pressure
+        Assert.InRange(CDbl(Cell(Pipes, 1, "P Static Inlet")), 19.0, 19.99)
+        ' Junctions: the tanks at their pressures, the branch between them, one flow through all
+        Assert.Equal(4, Jcts.Rows)
+        Assert.Equal("P Stag. Inlet (psia)", Header(Jcts, "P Stag. Inlet"))
+        Assert.Equal({"20.00", "17.69", "15.00"}, {Cell(Jcts, 1, "P Stag. Inlet"), Cell(Jcts, 2, "P Stag. Inlet"), Cell(Jcts, 3, "P Stag. Inlet")})
+        Assert.Equal("1.701", Cell(Jcts, 2, "Mass Flow Rate"))
+    End Sub
+
+    <Fact>
+    Public Sub ResultsAreInTheModelsUnits()
+        Dim File As String = TestProgram.TwoTankFile(20, 15, 100, 0.25, 0.00015)
+        Dim Lines As List(Of String) = IO.File.ReadAllLines(File).ToList
+        Lines.InsertRange(1, {"[UNITS]", "PreferredUnits5 = kg/sec", "PreferredUnits6 = bar"})
+        IO.File.WriteAllLines(File, Lines)
+        Dim Message As String = "", Pipes As String() = Nothing, Jcts As String() = Nothing, Flow As Double
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(1)
+                Assert.True(READMOD.ReadModelFile(File, Message), Message)
+                SolveMod.StartSolver()
+                Flow = PipeObj(1).OutputFlowPipe
+                With FORMOutput
+                    Pipes = {Header(.GRD_PipeOutput, "Mass Flow Rate"), Cell(.GRD_PipeOutput, 1, "Mass Flow Rate"), Header(.GRD_PipeOutput, "P Stag. Inlet"), Cell(.GRD_PipeOutput, 1, "P Stag. Inlet")}
+                    Jcts = {Header(.GRDLST_JunctionOutput(0), "P Stag. Inlet"), Cell(.GRDLST_JunctionOutput(0), 2, "P Stag. Inlet")}
+                End With
+            End Sub))
+        ' 20 psia = 1.379 bar, 15 psia = 1.034 bar; the flow in kg/sec
+        Assert.Equal({"Mass Flow Rate (kg/sec)", "P Stag. Inlet (bar)", "1.379"}, {Pipes(0), Pipes(2), Pipes(3)})
+        Assert.Equal(Flow * 0.45359237, CDbl(Pipes(1)), 3)
+        Assert.Equal({"P Stag. Inlet (bar)", "1.034"}, Jcts)
+    End Sub
+
+    <Fact>
+    Public Sub RunStoppedAtItsIterationLimitIsShownWithAWarning()
+        Dim File As String = TestProgram.TwoTankFile(20, 15, 100, 0.25, 0.00015)
+        Dim Lines As List(Of String) = IO.File.ReadAllLines(File).ToList
+        Lines.InsertRange(1, {"[SOLUTION]", "MaxIterations = 2"})
+        IO.File.WriteAllLines(File, Lines)
+        Dim Message As String = "", Warnings As New List(Of String), WarningsInFront As Boolean, PipeRows As Integer
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(1)
+                Assert.True(READMOD.ReadModelFile(File, Message), Message)
+                SolveMod.StartSolver()
+                With FORMOutput
+                    Warnings.AddRange(.LST_GeneralWarnings.Items.Cast(Of Object).Select(Function(i) CStr(i)))
+                    WarningsInFront = .TAB_GeneralOutput.SelectedTab.Name = "Warnings"
+                    PipeRows = .GRD_PipeOutput.Rows
+                End With
+            End Sub))
+        ' The message box, then the iteration window whose results can still be viewed
+        Assert.Equal({AFTAppName, "Iterate"}, TestProgram.Answered.ToArray)
+        Assert.Equal(SolverErrorEnum.FLOWRATE_CONVERGENCE_ERROR, SolverError)
+        Assert.True(WarningsInFront)
+        Assert.Contains(Warnings, Function(w) w.Contains("These results do not represent a converged solution"))
+        Assert.Equal(2, PipeRows)
+    End Sub
+
+    <Fact>
+    Public Sub IsolatedFlowGroupIsListedAndTheOldResultsAreCleared()
+        ' Two tanks joined by pipe 1, and apart from them pipe 2 between branches 3 and 4
+        Dim T As Char = ControlChars.Tab
+        Dim File As String = TestProgram.TwoTankFile(20, 15, 100, 0.25, 0.00015)
+        Dim Lines As List(Of String) = IO.File.ReadAllLines(File).ToList
+        Lines(Lines.IndexOf("NumberOfJunctions = 2")) = "NumberOfJunctions = 4"
+        Dim PipesAt As Integer = Lines.IndexOf("[PIPES]")
+        Lines.InsertRange(PipesAt - 1, {"Junction 3 = Number=3" & T & "Name=Loose End" & T & "JctType=1", "Junction 4 = Number=4" & T & "JctType=1"})
+        Lines(Lines.IndexOf("NumberOfPipes = 1")) = "NumberOfPipes = 2"
+        Lines.Add("Pipe 2 = Number=2" & T & "Upstream=3" & T & "Downstream=4" & T & "LengthTotalFeet=100" & T & "IDFeet=0.25")
+        Dim Isolated As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllLines(Isolated, Lines)
+        Dim Message As String = "", PagesBefore As Integer, PagesAfter As Integer
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(1)
+                Assert.True(READMOD.ReadModelFile(File, Message), Message)
+                SolveMod.StartSolver()
+                PagesBefore = FORMOutput.TAB_PipeOutput.TabPages.Count
+                Assert.True(READMOD.ReadModelFile(Isolated, Message), Message)
+                SolveMod.StartSolver()
+                PagesAfter = FORMOutput.TAB_PipeOutput.TabPages.Count + FORMOutput.TAB_JunctionOutput.TabPages.Count
+            End Sub))
+        Assert.Equal(2, PagesBefore)
+        ' The form lists the group's junctions, Copy puts the list on the clipboard, OK closes it
+        Assert.Equal({"Iterate", "PressureNotDefined:3 All Sides,4 All Sides"}, TestProgram.Answered.Take(2).ToArray)
+        Assert.Contains("3" & vbTab & " Loose End" & vbTab & " All Sides", TestProgram.Answered(2))
+        ' The first model's tables are gone
+        Assert.Equal(0, PagesAfter)
+    End Sub
+
+End Class
