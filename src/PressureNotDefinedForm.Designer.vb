@@ -44,10 +44,10 @@ Partial Class PressureNotDefinedForm
         Me.BTN_Copy.BackColor = System.Drawing.SystemColors.Control
         Me.BTN_Copy.Cursor = System.Windows.Forms.Cursors.Default
         Me.BTN_Copy.ForeColor = System.Drawing.SystemColors.ControlText
-        Me.BTN_Copy.Location = New System.Drawing.Point(254, 203)
+        Me.BTN_Copy.Location = New System.Drawing.Point(254, 207)
         Me.BTN_Copy.Name = "BTN_Copy"
         Me.BTN_Copy.RightToLeft = System.Windows.Forms.RightToLeft.No
-        Me.BTN_Copy.Size = New System.Drawing.Size(77, 21)
+        Me.BTN_Copy.Size = New System.Drawing.Size(77, 25)
         Me.BTN_Copy.TabIndex = 3
         Me.BTN_Copy.Text = "&Copy"
         Me.BTN_Copy.UseVisualStyleBackColor = False
@@ -57,10 +57,10 @@ Partial Class PressureNotDefinedForm
         Me.BTN_Help.BackColor = System.Drawing.SystemColors.Control
         Me.BTN_Help.Cursor = System.Windows.Forms.Cursors.Default
         Me.BTN_Help.ForeColor = System.Drawing.SystemColors.ControlText
-        Me.BTN_Help.Location = New System.Drawing.Point(254, 260)
+        Me.BTN_Help.Location = New System.Drawing.Point(254, 269)
         Me.BTN_Help.Name = "BTN_Help"
         Me.BTN_Help.RightToLeft = System.Windows.Forms.RightToLeft.No
-        Me.BTN_Help.Size = New System.Drawing.Size(77, 21)
+        Me.BTN_Help.Size = New System.Drawing.Size(77, 25)
         Me.BTN_Help.TabIndex = 5
         Me.BTN_Help.Text = "&Help"
         Me.BTN_Help.UseVisualStyleBackColor = False
@@ -70,10 +70,10 @@ Partial Class PressureNotDefinedForm
         Me.BTN_Print.BackColor = System.Drawing.SystemColors.Control
         Me.BTN_Print.Cursor = System.Windows.Forms.Cursors.Default
         Me.BTN_Print.ForeColor = System.Drawing.SystemColors.ControlText
-        Me.BTN_Print.Location = New System.Drawing.Point(254, 231)
+        Me.BTN_Print.Location = New System.Drawing.Point(254, 238)
         Me.BTN_Print.Name = "BTN_Print"
         Me.BTN_Print.RightToLeft = System.Windows.Forms.RightToLeft.No
-        Me.BTN_Print.Size = New System.Drawing.Size(77, 21)
+        Me.BTN_Print.Size = New System.Drawing.Size(77, 25)
         Me.BTN_Print.TabIndex = 4
         Me.BTN_Print.Text = "&Print"
         Me.BTN_Print.UseVisualStyleBackColor = False
@@ -84,10 +84,10 @@ Partial Class PressureNotDefinedForm
         Me.BTN_OK.Cursor = System.Windows.Forms.Cursors.Default
         Me.BTN_OK.DialogResult = System.Windows.Forms.DialogResult.Cancel
         Me.BTN_OK.ForeColor = System.Drawing.SystemColors.ControlText
-        Me.BTN_OK.Location = New System.Drawing.Point(254, 172)
+        Me.BTN_OK.Location = New System.Drawing.Point(254, 176)
         Me.BTN_OK.Name = "BTN_OK"
         Me.BTN_OK.RightToLeft = System.Windows.Forms.RightToLeft.No
-        Me.BTN_OK.Size = New System.Drawing.Size(77, 21)
+        Me.BTN_OK.Size = New System.Drawing.Size(77, 25)
         Me.BTN_OK.TabIndex = 2
         Me.BTN_OK.Text = "&OK"
         Me.BTN_OK.UseVisualStyleBackColor = False
@@ -97,7 +97,7 @@ Partial Class PressureNotDefinedForm
         Me.GRD_PressuresNotDefined.ColumnInfo = resources.GetString("GRD_PressuresNotDefined.ColumnInfo")
         Me.GRD_PressuresNotDefined.ExplorerBar = CType(5, C1.Win.C1FlexGrid.Classic.ExplorerBarSettings)
         Me.GRD_PressuresNotDefined.GridColorFixed = System.Drawing.SystemColors.ControlDark
-        Me.GRD_PressuresNotDefined.Location = New System.Drawing.Point(9, 132)
+        Me.GRD_PressuresNotDefined.Location = New System.Drawing.Point(9, 142)
         Me.GRD_PressuresNotDefined.Name = "GRD_PressuresNotDefined"
         Me.GRD_PressuresNotDefined.NodeClosedPicture = Nothing
         Me.GRD_PressuresNotDefined.NodeOpenPicture = Nothing
@@ -115,7 +115,7 @@ Partial Class PressureNotDefinedForm
         Me.LBL_Message.Location = New System.Drawing.Point(9, 12)
         Me.LBL_Message.Name = "LBL_Message"
         Me.LBL_Message.RightToLeft = System.Windows.Forms.RightToLeft.No
-        Me.LBL_Message.Size = New System.Drawing.Size(319, 101)
+        Me.LBL_Message.Size = New System.Drawing.Size(319, 121)
         Me.LBL_Message.TabIndex = 0
         Me.LBL_Message.Text = resources.GetString("LBL_Message.Text")
         '
@@ -125,7 +125,7 @@ Partial Class PressureNotDefinedForm
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.BackColor = System.Drawing.SystemColors.Control
         Me.CancelButton = Me.BTN_OK
-        Me.ClientSize = New System.Drawing.Size(339, 292)
+        Me.ClientSize = New System.Drawing.Size(339, 302)
         Me.Controls.Add(Me.BTN_Copy)
         Me.Controls.Add(Me.BTN_Help)
         Me.Controls.Add(Me.BTN_Print)
