@@ -673,9 +673,9 @@ Public Module GlobalMod
         downstreamPipe = 2
     End Enum
 
-    ' Compressor kinds
+    ' Compressor kinds beside the curve (JPump.PumpType 0) and the set flows and rises (1 to 5)
     Public Enum PumpTypes
-        COMPRESSOR = 0
+        COMPRESSOR = 9
         FAN = 10
         PERCENT_INCREASE = 11
     End Enum

@@ -377,8 +377,9 @@ Public Module JUNCTION
         ControlTypeFlowrate = 2
     End Enum
 
+    ' JPump.PressureType: 0 head (feet of fluid), 1 pressure difference
     Public Enum PumpPressureTypes
-        HEAD = 1
+        HEAD = 0
     End Enum
 
     Public Enum PumpCurveTypeEnum

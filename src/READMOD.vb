@@ -174,11 +174,11 @@ Public Module READMOD
                 Dim Jct As New CJctCommon
                 SetObjectData(Jct, Data, "Junction " & Data("Number"))
                 Jct.JctElevation(0) = RecordNumber(Data, "Elevation")
-                Dim TypeData As New Dictionary(Of String, String)
-                For Each Key In Data.Keys
-                    If Key.StartsWith("Data.") Then TypeData(Key.Substring(5)) = Data(Key)
-                Next
-                SetObjectData(Jct.SpecificJunctionType, TypeData, "Junction " & Jct.Number)
+                SetObjectData(Jct.SpecificJunctionType, Prefixed(Data, "Data."), "Junction " & Jct.Number)
+                Do While Data.ContainsKey("Config" & Jct.JPump.NumConfigs + 1 & ".RPM")
+                    Jct.JPump.AddPumpConfig()
+                    SetObjectData(Jct.JPump.PumpConfig(Jct.JPump.NumConfigs), Prefixed(Data, "Config" & Jct.JPump.NumConfigs & "."), "Junction " & Jct.Number)
+                Loop
                 If Jcts.Exists(Function(j) j.Number = Jct.Number) Then Throw New FormatException("Junction " & Jct.Number & " is given twice.")
                 Jcts.Add(Jct)
             Next
@@ -224,6 +224,10 @@ Public Module READMOD
         MaxPipeIndex = UBound(PipeObj)
         For i As Integer = 1 To MaxPipeIndex
             PipeObj(i).SetEndElevationsToJcts()
+        Next
+        ReDim NumberOfComponentTypes(29)
+        For i As Integer = 1 To MaxJctIndex
+            NumberOfComponentTypes(JctObj(i).JctType) += 1
         Next
         LoadHeadingDataFromFile(File, "[GROUPS]", Found)
         WkspGroups.ReadAllGroups(File.Number, Desc)
@@ -277,6 +281,15 @@ Public Module READMOD
             Throw New FormatException(Key & " of " & If(Data.ContainsKey("Number"), "object " & Data("Number"), "a record") & " is not a number: " & Data(Key))
         End If
         Return Value
+    End Function
+
+    ''' <summary>The fields of a record whose keys start with Prefix, keyed by the rest.</summary>
+    Private Function Prefixed(ByVal Data As Dictionary(Of String, String), ByVal Prefix As String) As Dictionary(Of String, String)
+        Dim Part As New Dictionary(Of String, String)
+        For Each Key As String In Data.Keys
+            If Key.StartsWith(Prefix) Then Part(Key.Substring(Prefix.Length)) = Data(Key)
+        Next
+        Return Part
     End Function
 
     ''' <summary>The "Key = value" lines of the loaded section.</summary>

@@ -3,7 +3,7 @@
 ''' its title line, then [SYSTEM] (the fluid and the system settings that differ from a new
 ''' model's), [SOLUTION] (solution settings that differ), [UNITS] (preferred units that differ),
 ''' [JUNCTIONS] and [PIPES] ("Junction n =" and "Pipe n =" records of tab-separated Key=Value
-''' fields) and [GROUPS] (CGroupManager.SaveAllGroups). Lengths are in feet and temperatures of
+''' fields; a compressor's configurations as "Config1.RPM=...", every field of each) and [GROUPS] (CGroupManager.SaveAllGroups). Lengths are in feet and temperatures of
 ''' the pipes in deg. R, as the model objects hold them; junction data keep their own units.
 ''' </summary>
 Public Module WRITEMOD
@@ -19,7 +19,7 @@ Public Module WRITEMOD
     Private ReadOnly PipeFields() As String = {"Number", "Name", "LengthTotalFeet", "Geometry", "RoughnessType", "NonCylinderDimension1", "NonCylinderDimension1Units", "PipeLossString", "HeatTransferModel", "AmbientTemperatureDegR", "IsothermalTemperatureDegR", "SpecialCondition", "InitialFlow", "InitialFlowUnits", "InitialFlowType"}
     Private ReadOnly JctFields() As String = {"Number", "Name", "JctType", "XLocation", "YLocation", "SpecialCondition", "DesignFactorInput", "InitialPressure", "InitialPressureUnits", "InitialPressureType", "InitialTemperature", "InitialTemperatureUnits"}
     ' Fields of settings and junction type data that are results or solver state, not input
-    Private ReadOnly StateNames() As String = {"Solver", "Output", "Last", "Steady", "Parent", "IsChoked", "ReV", "RSpray", "ValveState", "Transient"}
+    Private ReadOnly StateNames() As String = {"Solver", "Output", "Last", "Steady", "Parent", "IsChoked", "ReV", "RSpray", "ValveState", "Transient", "Ideal", "PowerBtups", "CompressorBaseDensity"}
 
     ''' <summary>
     ''' The fields of Target the model file holds: the listed ones for pipes and junctions, for
@@ -115,6 +115,9 @@ Public Module WRITEMOD
                 Fields.Add("Elevation=" & FileNumber(Jct.JctElevation(1)))
                 Dim FreshJct As New CJctCommon With {.JctType = Jct.JctType}
                 Fields.AddRange(ObjectPairs(Jct.SpecificJunctionType, FreshJct.SpecificJunctionType, "Data."))
+                For c As Integer = 1 To Jct.JPump.NumConfigs
+                    Fields.AddRange(ObjectPairs(Jct.JPump.PumpConfig(c), Nothing, "Config" & c & "."))
+                Next
                 PrintLine(FileNum, "Junction " & i & " = " & String.Join(ControlChars.Tab, Fields))
             Next
 
