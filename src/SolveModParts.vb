@@ -857,11 +857,13 @@ Partial Module SolveMod
         alternateLossMethodEquivLength_Metric = 2
     End Enum
 
+    ' CPipe.HeatTransferModel: 0 adiabatic and 1 isothermal are neither; 2 and 5 are the convective
+    ' models (film coefficient, 5 with a given heat flux); 3 and 4 apply heat
     Public Enum PipeHeatTransferEnum
-        HeatTemperature = 0
-        HeatLoss = 1
+        HeatTemperature = 3
+        HeatLoss = 4
         HeatRateModeled = 2
-        HeatLossBurial = 3
+        HeatLossBurial = 5
     End Enum
 
     Public Enum PipeSpecialConditionSolverEnum
