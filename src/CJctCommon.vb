@@ -457,7 +457,7 @@ Public Class CJctCommon
             p = PipeIndex(i)
             If p > 0 Then
                 a = PipeObj(p).Area(Kind)
-                If PipeIndexSigned(i) < 0 Then aUp = a Else aDown = a
+                If PipeIndexSigned(i) > 0 Then aUp = a Else aDown = a
                 If aMin < 0.0# Or a < aMin Then aMin = a
                 If a > aMax Then aMax = a
             End If

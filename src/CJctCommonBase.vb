@@ -8,8 +8,8 @@ Public Class CJctCommonBase
     Protected mvarOutputConc(0) As Double
 
     ''' <summary>
-    ''' The index of the Index-th connected pipe, positive when the pipe leaves this junction
-    ''' (outlet) and negative when it enters it.
+    ''' The index of the Index-th connected pipe, positive when the pipe enters this junction (the
+    ''' junction is at its outlet end) and negative when it leaves it.
     ''' </summary>
     Public Property PipeIndexSigned(ByVal Index As Integer) As Integer
         Get

@@ -120,7 +120,7 @@ Public Class CJctTypeData
         If Parent Is Nothing Then Return 0.0#
         Dim p As Integer = Parent.PipeIndex(Side)
         If p < 1 Then Return 0.0#
-        Return PipeObj(p).OutputRhoStatic(If(Parent.PipeIndexSigned(Side) > 0, 1, 2))
+        Return PipeObj(p).OutputRhoStatic(If(Parent.PipeIndexSigned(Side) > 0, 2, 1))
     End Function
 
 End Class

@@ -535,7 +535,7 @@ Public Module JUNCTION
     Public Function GetNthPipeIndex(ByVal JctIndex As Integer, ByVal N As Integer, ByRef IsEnd As Boolean) As Integer
         With JctObj(JctIndex)
             If N < 1 Or N > .NumberOfPipes Then Return 0
-            IsEnd = .PipeIndexSigned(N) < 0
+            IsEnd = .PipeIndexSigned(N) > 0
             Return .PipeIndex(N)
         End With
     End Function

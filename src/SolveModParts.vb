@@ -57,7 +57,7 @@ Partial Module SolveMod
 
     ''' <summary>
     ''' Sets each pipe's UpstreamJctIndex and DownstreamJctIndex from the pipes its junctions list
-    ''' (JctObj.PipeIndexSigned: + the pipe leaves the junction, - it enters it). Index 0 does
+    ''' (JctObj.PipeIndexSigned: + the pipe enters the junction, - it leaves it). Index 0 does
     ''' every pipe; junctions keep their lists as they are.
     ''' </summary>
     Public Sub SetSolverObjConnectionIndexes(ByVal ObjType As COMPDATA.objtypesEnum, ByVal Index As Integer)
@@ -72,7 +72,7 @@ Partial Module SolveMod
                 Signed = JctObj(J).PipeIndexSigned(N)
                 PipeIndex = Math.Abs(Signed)
                 If PipeIndex > 0 And PipeIndex <= MaxPipeIndex And (Index = 0 Or Index = PipeIndex) Then
-                    If Signed > 0 Then
+                    If Signed < 0 Then
                         PipeObj(PipeIndex).UpstreamJctIndex = J
                     Else
                         PipeObj(PipeIndex).DownstreamJctIndex = J

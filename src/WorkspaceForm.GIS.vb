@@ -138,14 +138,14 @@ Partial Public Class WorkspaceForm
                 NextNumber += 1
                 .UpstreamJctIndex = FirstJct + NewJcts.IndexOf(PipeEnds(i)(0))
                 .DownstreamJctIndex = FirstJct + NewJcts.IndexOf(PipeEnds(i)(1))
-                ' At a junction a pipe leaving it is listed with its index, one arriving negated
+                ' At a junction a pipe arriving is listed with its index, one leaving it negated
                 With JctObj(.UpstreamJctIndex)
                     .NumberOfPipes += 1
-                    .PipeIndexSigned(.NumberOfPipes) = MaxPipeIndex
+                    .PipeIndexSigned(.NumberOfPipes) = -MaxPipeIndex
                 End With
                 With JctObj(.DownstreamJctIndex)
                     .NumberOfPipes += 1
-                    .PipeIndexSigned(.NumberOfPipes) = -MaxPipeIndex
+                    .PipeIndexSigned(.NumberOfPipes) = MaxPipeIndex
                 End With
                 .SetEndElevationsToJcts()
             End With

@@ -89,7 +89,7 @@ Partial Public Class WorkspaceForm
             For n As Integer = 1 To JctObj(j).NumberOfPipes
                 p = JctObj(j).PipeIndex(n)
                 If p < 1 Or p > MaxPipeIndex Then Continue For
-                If JctObj(j).PipeIndexSigned(n) > 0 Then Up(p) = j Else Down(p) = j
+                If JctObj(j).PipeIndexSigned(n) < 0 Then Up(p) = j Else Down(p) = j
             Next
         Next
     End Sub

@@ -37,7 +37,7 @@ Partial Public Class WrkspaceRenumberUC
     Private Function EndJunction(ByVal p As Integer, ByVal Up As Boolean) As Integer
         For j As Integer = 1 To MaxJctIndex
             For n As Integer = 1 To JctObj(j).NumberOfPipes
-                If JctObj(j).PipeIndex(n) = p And (JctObj(j).PipeIndexSigned(n) > 0) = Up Then Return j
+                If JctObj(j).PipeIndex(n) = p And (JctObj(j).PipeIndexSigned(n) < 0) = Up Then Return j
             Next
         Next
         Return If(Up, PipeObj(p).UpstreamJctIndex, PipeObj(p).DownstreamJctIndex)

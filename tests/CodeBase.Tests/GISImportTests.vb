@@ -199,7 +199,7 @@ Public Class GISImportTests
         ' Pipe 1 runs from junction 1 into junction 2, where pipes 2 and 3 start
         Assert.Equal({1, 2, 2}, PipeObj.Skip(1).Select(Function(p) p.UpstreamJctIndex).ToArray)
         Assert.Equal({2, 3, 4}, PipeObj.Skip(1).Select(Function(p) p.DownstreamJctIndex).ToArray)
-        Assert.Equal({-1, 2, 3}, {1, 2, 3}.Select(Function(n) JctObj(2).PipeIndexSigned(n)).ToArray)
+        Assert.Equal({1, -2, -3}, {1, 2, 3}.Select(Function(n) JctObj(2).PipeIndexSigned(n)).ToArray)
         Assert.True(PipeObj(2).IsPipeDefined)
         ' Junction 1 at (0,0) is the network's left edge; y grows downwards in the workspace
         Assert.Equal(JctObj(1).YLocation, JctObj(2).YLocation)

@@ -47,9 +47,9 @@ Public Class WorkspaceToolsTests
         For p As Integer = 1 To 2
             PipeObj(p) = New CPipe With {.Number = p}
             JctObj(p).NumberOfPipes += 1
-            JctObj(p).PipeIndexSigned(JctObj(p).NumberOfPipes) = p
+            JctObj(p).PipeIndexSigned(JctObj(p).NumberOfPipes) = -p
             JctObj(p + 1).NumberOfPipes += 1
-            JctObj(p + 1).PipeIndexSigned(JctObj(p + 1).NumberOfPipes) = -p
+            JctObj(p + 1).PipeIndexSigned(JctObj(p + 1).NumberOfPipes) = p
         Next
         MaxPipeIndex = 2
         MaxJctIndex = 3
@@ -97,8 +97,8 @@ Public Class WorkspaceToolsTests
                 Click(150, 50)
                 Assert.Equal(1, NumberSelectedJunctions)
                 Assert.Equal(2, SelectJctArray(1))
-                Assert.Equal({0, 2}, Graph.GetSelectedJctPipeTags(True))
-                Assert.Equal({0, 1}, Graph.GetSelectedJctPipeTags(False))
+                Assert.Equal({0, 1}, Graph.GetSelectedJctPipeTags(True))
+                Assert.Equal({0, 2}, Graph.GetSelectedJctPipeTags(False))
                 ' A click on P2's line (between J2 and J3) selects the pipe in J2's place.
                 Click(200, 50)
                 Assert.Equal(0, NumberSelectedJunctions)
