@@ -228,4 +228,45 @@ Public Class PumpSuggestTests
         Assert.Equal("Database: Fans, blowers", Database)
     End Sub
 
+    <Fact>
+    Public Sub TheCompressorExampleOpenedAndSolvedGetsSuggestions()
+        ' As a user does it under demo option 3: open the example, run it, suggest compressors/fans
+        Dim Basis As String = Nothing, Found() As String = Nothing
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(3)
+                ' The database files as start-up names them
+                IOFILES.SetupGlobalPaths()
+                DefInternalDBFile = PathObj(4).FileNameAndPath
+                UserData_FileName = PathObj(1).FileNameAndPath
+                NetworkAvailDBFileName = PathObj(2).FileNameAndPath
+                UserAvailDBFileName = PathObj(3).FileNameAndPath
+                COMPDATA.DatabaseObj = {New CDatabaseObject}
+                Assert.True(READMOD.OpenModelFile(TestProgram.Example("Fan Between Two Tanks")))
+                SolveMod.StartSolver()
+                Dim Look As New Windows.Forms.Timer With {.Interval = 100}
+                AddHandler Look.Tick,
+                    Sub()
+                        Dim Form As PumpSuggestForm = Application.OpenForms.OfType(Of PumpSuggestForm).FirstOrDefault
+                        If Form Is Nothing OrElse Not Form.Visible OrElse Form.GRD_Pumps.get_TextMatrix(0, 1) = "" Then Exit Sub
+                        Look.Stop()
+                        Basis = Form.CMB_BasisPump.Text
+                        Found = Names(Form)
+                        Form.Close()
+                    End Sub
+                Look.Start()
+                ShowSuggestCompressors()
+                ' The compressor's data (type data, configuration and curves) survive a save and open
+                Dim Saved As String = IO.Path.GetTempFileName(), Text As String = WRITEMOD.ModelFileText()
+                Assert.Equal("", WRITEMOD.WriteModelFile(Saved))
+                Assert.True(READMOD.ReadModelFile(Saved, ""))
+                Assert.Equal(Text, WRITEMOD.ModelFileText())
+                Assert.Contains("Config1.CurveFitConstant=6.2;0;-2E-06;0;0", Text)
+            End Sub))
+        Assert.Equal(SolverErrorEnum.NO_ERRORS, SolverError)
+        ' The fan delivers about 1060 ft3/min against 4 inches of water
+        Assert.Equal("J2 Fan", Basis)
+        Assert.Equal({"Centrifugal Fan CF-14", "Ring Blower RB-75", "Radial Blower RB-4", "Centrifugal Fan CF-12"}, Found)
+    End Sub
+
 End Class
