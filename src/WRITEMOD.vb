@@ -3,8 +3,9 @@
 ''' its title line, then [SYSTEM] (the fluid and the system settings that differ from a new
 ''' model's), [SOLUTION] (solution settings that differ), [UNITS] (preferred units that differ),
 ''' [JUNCTIONS] and [PIPES] ("Junction n =" and "Pipe n =" records of tab-separated Key=Value
-''' fields; a compressor's configurations as "Config1.RPM=...", every field of each) and [GROUPS] (CGroupManager.SaveAllGroups). Lengths are in feet and temperatures of
-''' the pipes in deg. R, as the model objects hold them; junction data keep their own units.
+''' fields; a compressor's configurations as "Config1.RPM=...", every field of each) and
+''' [GROUPS] (CGroupManager.SaveAllGroups). Lengths are in feet and temperatures of the pipes in
+''' deg. R, as the model objects hold them; junction data keep their own units.
 ''' </summary>
 Public Module WRITEMOD
 
