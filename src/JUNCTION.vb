@@ -377,8 +377,9 @@ Public Module JUNCTION
         ControlTypeFlowrate = 2
     End Enum
 
+    ' JPump.PressureType: 0 head (feet of fluid), 1 pressure difference
     Public Enum PumpPressureTypes
-        HEAD = 1
+        HEAD = 0
     End Enum
 
     Public Enum PumpCurveTypeEnum
@@ -534,7 +535,7 @@ Public Module JUNCTION
     Public Function GetNthPipeIndex(ByVal JctIndex As Integer, ByVal N As Integer, ByRef IsEnd As Boolean) As Integer
         With JctObj(JctIndex)
             If N < 1 Or N > .NumberOfPipes Then Return 0
-            IsEnd = .PipeIndexSigned(N) < 0
+            IsEnd = .PipeIndexSigned(N) > 0
             Return .PipeIndex(N)
         End With
     End Function
