@@ -20,6 +20,9 @@ Public Class GraphTabberForm
         gf.Dock = DockStyle.Fill
         page.Controls.Add(gf)
         TabGraphs.TabPages.Add(page)
+        ' The page's window is made now, so the graph's window is made inside it: under Mono a hidden
+        ' graph made later had no parent window and showed at the screen's corner.
+        Dim PageHandle As IntPtr = page.Handle
         gf.Show()
     End Sub
 
