@@ -370,11 +370,7 @@ Public Class CPipe
             End Select
         End Get
         Set(ByVal value As Double)
-            mvarEpsFeet(DiaChange) = value
-            If DiaChange = diaChangeEnum.diaInput Then
-                mvarEpsFeet(diaChangeEnum.diaSolver) = value
-                mvarEpsFeet(diaChangeEnum.diaSolverReduced) = value
-            End If
+            SetForKind(mvarEpsFeet, DiaChange, value)
         End Set
     End Property
 
@@ -384,11 +380,7 @@ Public Class CPipe
             Return mvarRoughnessSelect(DiaChange)
         End Get
         Set(ByVal value As Double)
-            mvarRoughnessSelect(DiaChange) = value
-            If DiaChange = diaChangeEnum.diaInput Then
-                mvarRoughnessSelect(diaChangeEnum.diaSolver) = value
-                mvarRoughnessSelect(diaChangeEnum.diaSolverReduced) = value
-            End If
+            SetForKind(mvarRoughnessSelect, DiaChange, value)
         End Set
     End Property
 
@@ -397,11 +389,7 @@ Public Class CPipe
             Return mvarRoughnessUnitsSelect(DiaChange) & ""
         End Get
         Set(ByVal value As String)
-            mvarRoughnessUnitsSelect(DiaChange) = value
-            If DiaChange = diaChangeEnum.diaInput Then
-                mvarRoughnessUnitsSelect(diaChangeEnum.diaSolver) = value
-                mvarRoughnessUnitsSelect(diaChangeEnum.diaSolverReduced) = value
-            End If
+            SetForKind(mvarRoughnessUnitsSelect, DiaChange, value)
         End Set
     End Property
 
@@ -411,11 +399,7 @@ Public Class CPipe
             Return mvarDesignFactor(DiaChange)
         End Get
         Set(ByVal value As Double)
-            mvarDesignFactor(DiaChange) = value
-            If DiaChange = diaChangeEnum.diaInput Then
-                mvarDesignFactor(diaChangeEnum.diaSolver) = value
-                mvarDesignFactor(diaChangeEnum.diaSolverReduced) = value
-            End If
+            SetForKind(mvarDesignFactor, DiaChange, value)
         End Set
     End Property
 
@@ -682,5 +666,16 @@ Public Class CPipe
         Target.PipeDP_Hydro = Source.PipeDP_Hydro
     End Sub
 #End Region
+
+    ''' <summary>
+    ''' Stores a value for one diameter kind; a value entered (diaInput) is also the solver's.
+    ''' </summary>
+    Private Shared Sub SetForKind(Of T)(ByVal Values() As T, ByVal DiaChange As diaChangeEnum, ByVal value As T)
+        Values(DiaChange) = value
+        If DiaChange = diaChangeEnum.diaInput Then
+            Values(diaChangeEnum.diaSolver) = value
+            Values(diaChangeEnum.diaSolverReduced) = value
+        End If
+    End Sub
 
 End Class
