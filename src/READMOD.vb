@@ -341,7 +341,7 @@ Public Module READMOD
             MsgBox("Demo Option 1 does not open model files. Demo Option 3 opens the example models.", MsgBoxStyle.Information, AFTAppName)
             Return False
         End If
-        If DemoType = 3 AndAlso Not String.Equals(IO.Path.GetDirectoryName(IO.Path.GetFullPath(FileName)).TrimEnd("\"c, "/"c), ExamplesFolder().TrimEnd("\"c, "/"c), StringComparison.OrdinalIgnoreCase) Then
+        If DemoType = 3 AndAlso Not InExamplesFolder(FileName) Then
             MsgBox("Demo Option 3 opens only the example models in " & ExamplesFolder() & ".", MsgBoxStyle.Information, AFTAppName)
             Return False
         End If
@@ -362,6 +362,11 @@ Public Module READMOD
     ''' <summary>The folder of the example models beside the program.</summary>
     Public Function ExamplesFolder() As String
         Return IO.Path.Combine(My.Application.Info.DirectoryPath, "Examples")
+    End Function
+
+    ''' <summary>Whether the file FileName lies in the example models' folder.</summary>
+    Public Function InExamplesFolder(ByVal FileName As String) As Boolean
+        Return String.Equals(IO.Path.GetDirectoryName(IO.Path.GetFullPath(FileName)).TrimEnd("\"c, "/"c), ExamplesFolder().TrimEnd("\"c, "/"c), StringComparison.OrdinalIgnoreCase)
     End Function
 
     ''' <summary>File, Open...: asks for a model file and opens it.</summary>

@@ -51,9 +51,9 @@ Partial Module SOLVMOD2
     Public Const ONE_FOOT_PER_SECOND_TO_MHGPD As Double = 1.0#
 
     ' SystemData.DatabaseSource kinds.
-    Public Const AFT_DATABASE_SOURCE As Integer = 1
-    Public Const DATABASE_ACCESS As Integer = 3
-    Public Const FPROP_DATABASE_SOURCE As Integer = 5
+    Public Const AFT_DATABASE_SOURCE As Integer = 2
+    Public Const DATABASE_ACCESS As Integer = 1
+    Public Const FPROP_DATABASE_SOURCE As Integer = 4
 
     ''' <summary>The errors from FATAL_SOLVER_ERROR (-50) down stop the solver.</summary>
     Public Const CODE_BASE_ERROR As Integer = -50

@@ -48,12 +48,15 @@ Public Module VERSION
     End Sub
 
     ''' <summary>
-    ''' Asks for the demo option and applies its limits: option 1 at most 5 pipes, option 2 air
-    ''' properties with preset values, option 3 the example models only (the chosen one is opened).
+    ''' Asks for the demo option and applies its limits to a new untitled model: option 1 at most
+    ''' 5 pipes, option 2 air properties with preset values, option 3 the example models only (the
+    ''' chosen one is opened).
     ''' </summary>
     Public Sub SetupDemo()
         Dim chooser As New DemoStartupForm
         chooser.ShowDialog(FORMMDI)
+        WORKMOD.SetupNewProject()
+        If FORMWorkspace IsNot Nothing Then FORMWorkspace.Invalidate()
         If chooser.OPT_Option2.Checked Then
             DemoType = 2
         ElseIf chooser.OPT_Option3.Checked Then
@@ -72,15 +75,12 @@ Public Module VERSION
 
     ''' <summary>
     ''' Demo option 3 runs only the example models (those in the Examples folder beside the
-    ''' program), unmodified. Returns 1 when the model may run, otherwise says why and returns 0.
+    ''' program, where no model is saved), unmodified. Returns 1 when the model may run, otherwise
+    ''' says why and returns 0.
     ''' </summary>
     Public Function CheckDemoOK() As Integer
         If DemoType <> 3 Then Return 1
-        Dim Examples As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "Examples")
-        Dim InExamples As Boolean
-        If Trim(ProjectDir) <> "" Then
-            InExamples = String.Equals(IO.Path.GetFullPath(ProjectDir).TrimEnd("\"c, "/"c), IO.Path.GetFullPath(Examples).TrimEnd("\"c, "/"c), StringComparison.OrdinalIgnoreCase)
-        End If
+        Dim InExamples As Boolean = Trim(ProjectDir) <> "" AndAlso READMOD.InExamplesFolder(IO.Path.Combine(ProjectDir, ProjectName))
         If InExamples And READMOD.ModelUnchangedSinceOpened() And ProjectName <> "Untitled" Then Return 1
         MsgBox("Demo Option 3 runs the example models only, and only as they are shipped (not modified).", MsgBoxStyle.Information, AFTAppName)
         Return 0

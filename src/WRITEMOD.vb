@@ -81,9 +81,10 @@ Public Module WRITEMOD
 
     ''' <summary>
     ''' Writes the model in the workspace to FileName. Returns "" when it was written, else the
-    ''' error's text.
+    ''' error's text; the example models' folder takes no models.
     ''' </summary>
     Public Function WriteModelFile(ByVal FileName As String) As String
+        If READMOD.InExamplesFolder(FileName) Then Return "Models are not saved in the example models' folder " & READMOD.ExamplesFolder() & "."
         Dim FileNum As Integer = FreeFile()
         Dim i As Integer
         Try

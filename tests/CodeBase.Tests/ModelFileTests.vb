@@ -10,6 +10,8 @@ Friend Module TestProgram
 
     ''' <summary>The dialogs answered during the last Run: captions of message boxes, "PressureNotDefined:" with the listed junctions, "Iterate".</summary>
     Friend Answered As New List(Of String)
+    ''' <summary>The option the demo chooser is answered with.</summary>
+    Friend Chosen As Integer = 1
 
     Friend Sub SetUp(ByVal Demo As Integer)
         COMPDATA.LoadModuleStartDefaults() : COMPDATA.Initialize() : UNITS.SetUpUnitArray()
@@ -83,6 +85,12 @@ Friend Module TestProgram
                     .BTN_Copy.PerformClick()
                     Answered.Add("Copied:" & Clipboard.GetText())
                     .BTN_OK.PerformClick()
+                End With
+            ElseIf TypeOf f Is DemoStartupForm Then
+                With CType(f, DemoStartupForm)
+                    Answered.Add("Demo")
+                    If Chosen = 2 Then .OPT_Option2.Checked = True Else If Chosen = 3 Then .OPT_Option3.Checked = True Else .OPT_Option1.Checked = True
+                    .Close()
                 End With
             ElseIf f.GetType.Name = "MessageBoxForm" Then
                 Answered.Add(f.Text)
@@ -208,6 +216,34 @@ Public Class ModelFileTests
         Assert.True(Cancelled)
         ' Three refusals (open outside Examples, run of a changed example, save) and no run
         Assert.Equal({AFTAppName, AFTAppName, AFTAppName}, TestProgram.Answered.ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub ChangeDemoOptionStartsANewModel()
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(2)
+                Assert.True(READMOD.OpenModelFile(TestProgram.Example("Three Tanks with Losses")))
+                TestProgram.Chosen = 1
+                FORMMDI.tb_Help_ChangeDemoOption.PerformClick()
+            End Sub))
+        Assert.Equal(1, DemoType)
+        Assert.Equal(0, MaxPipeIndex)
+        Assert.Equal("Untitled", ProjectName)
+    End Sub
+
+    <Fact>
+    Public Sub NoModelIsSavedInTheExamplesFolder()
+        Dim Before As String = IO.File.ReadAllText(TestProgram.Example("Two Tanks and a Branch"))
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(2)
+                Assert.True(READMOD.OpenModelFile(TestProgram.Example("Two Tanks and a Branch")))
+                PipeObj(1).LengthTotalFeet = 150
+                WRITEMOD.SaveProjectDialog(Nothing)
+            End Sub))
+        Assert.Equal({AFTAppName}, TestProgram.Answered.ToArray)
+        Assert.Equal(Before, IO.File.ReadAllText(TestProgram.Example("Two Tanks and a Branch")))
     End Sub
 
 End Class

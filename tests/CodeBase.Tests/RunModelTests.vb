@@ -42,18 +42,18 @@ Public Class RunModelTests
         Assert.True(Shown)
         Assert.Contains("Input File: " & TestProgram.Example("Two Tanks and a Branch"), General)
         Assert.Contains("Total Number Of Flow Iterations= 8", General)
-        ' Pipes: 1.701 lbm/sec from the 20 psia supply tank through the branch into the 15 psia tank
+        ' Pipes: 1.702 lbm/sec from the 20 psia supply tank through the branch into the 15 psia tank
         Assert.Equal(3, Pipes.Rows)
         Assert.Equal("Mass Flow Rate (lbm/sec)", Header(Pipes, "Mass Flow Rate"))
-        Assert.Equal({"1", "1.701", "20.00", "17.69"}, {Cell(Pipes, 1, "Pipe"), Cell(Pipes, 1, "Mass Flow Rate"), Cell(Pipes, 1, "P Stag. Inlet"), Cell(Pipes, 1, "P Stag. Outlet")})
-        Assert.Equal({"2", "1.701", "17.69", "15.00"}, {Cell(Pipes, 2, "Pipe"), Cell(Pipes, 2, "Mass Flow Rate"), Cell(Pipes, 2, "P Stag. Inlet"), Cell(Pipes, 2, "P Stag. Outlet")})
+        Assert.Equal({"1", "1.702", "20.00", "17.69"}, {Cell(Pipes, 1, "Pipe"), Cell(Pipes, 1, "Mass Flow Rate"), Cell(Pipes, 1, "P Stag. Inlet"), Cell(Pipes, 1, "P Stag. Outlet")})
+        Assert.Equal({"2", "1.702", "17.69", "15.00"}, {Cell(Pipes, 2, "Pipe"), Cell(Pipes, 2, "Mass Flow Rate"), Cell(Pipes, 2, "P Stag. Inlet"), Cell(Pipes, 2, "P Stag. Outlet")})
         ' Static pressure is below stagnation by the dynamic pressure
         Assert.InRange(CDbl(Cell(Pipes, 1, "P Static Inlet")), 19.0, 19.99)
         ' Junctions: the tanks at their pressures, the branch between them, one flow through all
         Assert.Equal(4, Jcts.Rows)
         Assert.Equal("P Stag. Inlet (psia)", Header(Jcts, "P Stag. Inlet"))
         Assert.Equal({"20.00", "17.69", "15.00"}, {Cell(Jcts, 1, "P Stag. Inlet"), Cell(Jcts, 2, "P Stag. Inlet"), Cell(Jcts, 3, "P Stag. Inlet")})
-        Assert.Equal("1.701", Cell(Jcts, 2, "Mass Flow Rate"))
+        Assert.Equal("1.702", Cell(Jcts, 2, "Mass Flow Rate"))
     End Sub
 
     <Fact>

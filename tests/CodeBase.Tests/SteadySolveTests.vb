@@ -132,4 +132,21 @@ Public Class SteadySolveTests
         Assert.Equal(f, Turbulent, 3)
     End Sub
 
+    <Fact>
+    Public Sub DemoOptionTwoSolvesWithZFixedAt07()
+        Dim File As String = TestProgram.TwoTankFile(35, 15, 100, 0.25, 0.00015)
+        Dim Message As String = ""
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(2)
+                Assert.True(READMOD.ReadModelFile(File, Message), Message)
+                SolveMod.StartSolver()
+            End Sub))
+        Assert.Equal(SolverErrorEnum.NO_ERRORS, SolverError)
+        ' Air (M = 28.97): rho = P / (Z R T) with Z = 0.7
+        With PipeObj(1)
+            Assert.Equal(.OutputPressureStatic(1) * 144 / (0.7 * 1545.349 / 28.97 * .OutputTemperatureStatic(1)), .OutputRhoStatic(1), 4)
+        End With
+    End Sub
+
 End Class
