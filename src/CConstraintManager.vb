@@ -59,8 +59,8 @@ Public Class CConstraintManager
     ''' <summary>
     ''' Adds the sets of the loaded [DESIGN REQUIREMENTS] section (READMOD.LoadHeadingData, as
     ''' CGroupManager.ReadAllGroups reads [GROUPS]): "Number Design Requirement =N" and the N lines
-    ''' WriteConstraintSet wrote; a blank name or one in use already is skipped. ErrorFlag is 1 when
-    ''' the count is missing, else 0.
+    ''' WriteConstraintSet wrote; a blank name is skipped. ErrorFlag is 1 when the count is missing,
+    ''' else 0.
     ''' </summary>
     Public Sub ReadConstraintSetsFromFile(ByVal FileNum As Integer, ByRef ErrorFlag As Integer)
         Dim Found As Integer, Value As String = "", Desc As String = ""
@@ -69,7 +69,7 @@ Public Class CConstraintManager
         ErrorFlag = If(Found > 0, 0, 1)
         For i As Integer = 1 To If(Found > 0, CInteger(Value, False), 0)
             GetInputLine("Design Requirement " & CStr(i), Found, Value, Desc)
-            If Value <> "" And Not mvarSets.Exists(Function(s) s.SetName = Value) Then CreateConstraintSet(Value)
+            If Value <> "" Then CreateConstraintSet(Value)
         Next
     End Sub
 

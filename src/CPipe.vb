@@ -405,8 +405,9 @@ Public Class CPipe
 
     ''' <summary>
     ''' The total K of the pipe's loss data string: fittings (ID:quantity, the loss item's K for the
-    ''' pipe's diameter; flow-dependent 3-K items and flanges add none), area changes (codes 1 to 4,
-    ''' K on the pipe's area basis) and the additional K (code 800), each times its quantity.
+    ''' pipe's diameter; flow-dependent 3-K items and flanges add none) and area changes (codes 1 to
+    ''' 4, K on the pipe's area basis), each times its quantity, and the additional K (code 800) once,
+    ''' as the fittings and losses window reads and writes it.
     ''' </summary>
     Public Function AddLossK(Optional ByVal DoTT As Boolean = False) As Double
         Dim Total As Double
@@ -426,7 +427,7 @@ Public Class CPipe
                 Angle = Val(Replace(Parts(2), ",", "."))
                 AR = Val(Replace(Parts(3), ",", "."))
                 If Code = 800 Then
-                    If Angle > 0 Then Total = Total + Angle * Quantity
+                    If Angle > 0 Then Total = Total + Angle
                 ElseIf Code >= 1 And Code <= 4 And AR > 0 Then
                     K = Calc_PipeAreaChange_K(Code, CInt(Angle), CSng(AR))
                     If Code >= 3 Then K = K / AR ^ 2

@@ -281,8 +281,8 @@ Public Module FLUID
 
 #End Region
 
-    ' The custom fluids the user enters (Bayer liquors): one program-wide list, which the model
-    ' file keeps. GetCustomFluidIndex counts from 1 in it.
+    ' The custom fluids the user enters (Bayer liquors): one program-wide list, kept while the
+    ' program runs (no file writes or reads it). GetCustomFluidIndex counts from 1 in it.
     Public CustomFluids As New List(Of CFluid)
 
 End Module

@@ -18,6 +18,7 @@ Partial Public Class MDI_Form
     Friend WithEvents tb_Edit_PipeFittings As New ToolStripMenuItem("Pipe &Fittings && Losses...")
     Friend tb_View As New ToolStripMenuItem("&View")
     Friend WithEvents tb_View_Zoom As New ToolStripMenuItem("&Zoom...")
+    ' Enabled after a run (SolveMod.50); nothing selects graph data, so it is not in the View menu.
     Friend tb_View_SelectGraphData As New ToolStripMenuItem("Select &Graph Data...") With {.Enabled = False}
     Friend tb_Analysis As New ToolStripMenuItem("&Analysis")
     Friend WithEvents tb_Analysis_RunModel As New ToolStripMenuItem("&Run Model", Nothing, Nothing, Keys.Control Or Keys.R)
@@ -63,7 +64,6 @@ Partial Public Class MDI_Form
         Size = New Size(1100, 760)
         StartPosition = FormStartPosition.CenterScreen
         tb_File.DropDownItems.AddRange(New ToolStripItem() {tb_File_Open, tb_File_Save, tb_File_SaveAs, New ToolStripSeparator, tb_File_ImportGIS, tb_File_SmartPlant, New ToolStripSeparator, tb_File_Exit})
-        tb_View.DropDownItems.Add(tb_View_SelectGraphData)
         tb_Edit.DropDownItems.AddRange(New ToolStripItem() {tb_Edit_PipeFittings, tb_Edit_Renumber})
         tb_View.DropDownItems.Add(tb_View_Zoom)
         tb_Analysis.DropDownItems.AddRange(New ToolStripItem() {tb_Analysis_RunModel, New ToolStripSeparator, tb_Analysis_SuggestCompressors, tb_Analysis_SizingSetup, tb_Analysis_OptimizationControl, tb_Analysis_CostSettings})

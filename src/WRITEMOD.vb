@@ -91,7 +91,11 @@ Public Module WRITEMOD
             PrintLine(FileNum, ModelFileHeader())
             PrintLine(FileNum, " ")
             PrintLine(FileNum, "[SYSTEM]")
-            PrintLine(FileNum, "Fluid = " & SystemData.ProjectFluid(1).FluidName)
+            ' A run under demo option 2 renames fluid 1 (SOLVMOD2.SetupDemoFluidProps) but keeps its
+            ' alias: the file then names the fluid of that alias in the fluid data.
+            Dim FluidName As String = SystemData.ProjectFluid(1).FluidName
+            If FLUID.LoadStandardFluid(FluidName) Is Nothing Then FluidName = GetStandardFluidNames().Find(Function(n) GetFluidAlias(n) = SystemData.ProjectFluid(1).FluidNameAlias)
+            PrintLine(FileNum, "Fluid = " & FluidName)
             For Each Pair As String In ObjectPairs(SystemData, New CSystemData)
                 PrintLine(FileNum, Pair.Replace("=", " = "))
             Next

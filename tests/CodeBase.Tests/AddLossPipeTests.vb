@@ -150,6 +150,15 @@ Public Class AddLossPipeTests
     End Sub
 
     <Fact>
+    Public Sub AdditionalKIsTakenOnceAsTheWindowReadsAndWritesIt()
+        Dim Pipe As CPipe = NewPipe("800:2:0.9:0")
+        Assert.Equal(0.9, Pipe.AddLossK(), 4)
+        EditPipe(Sub(Form) Form.BTN_OK.PerformClick())
+        Assert.Equal("800:1:0.9:-1", Pipe.PipeLossString)
+        Assert.Equal(0.9, Pipe.AddLossK(), 4)
+    End Sub
+
+    <Fact>
     Public Sub UnknownLossItemAddsNothingAndIsDropped()
         Dim Pipe As CPipe = NewPipe("999999:3 800:1:0.5:-1")
         Assert.Equal(0.5, Pipe.AddLossK(), 4)

@@ -135,7 +135,7 @@ Public Class ModelFileTests
                 Assert.Equal(2, PipeObj(3).UpstreamJctLabel)
                 Assert.Equal(4, PipeObj(3).DownstreamJctLabel)
                 Assert.Equal(0.25, PipeObj(3).IDFeet(diaChangeEnum.diaInput))
-                Assert.Equal("800:2:0.9:0", PipeObj(2).PipeLossString)
+                Assert.Equal("800:1:0.9:-1", PipeObj(2).PipeLossString)
                 Assert.Equal(3, JctObj(2).NumberOfPipes)
                 Assert.Equal(321.0!, JctObj(2).XLocation)
                 Assert.Equal(18.0, JctObj(3).JTank.SurfacePressure)
@@ -146,6 +146,26 @@ Public Class ModelFileTests
                 Assert.Equal("roundtrip.mdl", ProjectName)
             End Sub))
         Assert.Equal(Before, After)
+    End Sub
+
+    <Fact>
+    Public Sub ModelSavedAfterARunOpensAgainWithItsFluidAndPipes()
+        Dim Copy As String = IO.Path.Combine(IO.Path.GetTempPath(), "afterrun.mdl")
+        IO.File.Copy(TestProgram.Example("Three Tanks with Losses"), Copy, True)
+        Dim Before As String = "", Saved As Boolean
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(2)
+                Assert.True(READMOD.OpenModelFile(Copy))
+                Before = WRITEMOD.ModelFileText()
+                SolveMod.StartSolver()
+                WRITEMOD.SaveProjectDialog(Saved)
+                Assert.True(READMOD.OpenModelFile(Copy))
+            End Sub))
+        Assert.Equal({"Iterate"}, TestProgram.Answered.ToArray)
+        Assert.Equal("Air", SystemData.ProjectFluid(1).FluidName)
+        Dim After As String = WRITEMOD.ModelFileText()
+        Assert.Equal(Before.Substring(Before.IndexOf("[JUNCTIONS]")), After.Substring(After.IndexOf("[JUNCTIONS]")))
     End Sub
 
     <Fact>

@@ -197,7 +197,7 @@ Public Class SizingTests
     <Fact>
     Public Sub DeletedDesignRequirementLeavesTheOthersAndTheModelSectionReadsBack()
         NewModel(1)
-        For Each name As String In {"A", "B", "C"}
+        For Each name As String In {"A", "B", "C", "C"}
             Optimization.PipeConstraints.CreateConstraintSet(name)
         Next
         Dim listed As New List(Of String)
@@ -214,7 +214,7 @@ Public Class SizingTests
                     Next
                 End Using
             End Sub)
-        Assert.Equal({"B=B", "C=C"}, listed.ToArray())
+        Assert.Equal({"B=B", "C=C", "C=C"}, listed.ToArray())
 
         ' The program's file numbers belong to its own assembly: READMOD opens and closes them.
         Dim path As String = IO.Path.GetTempFileName()
@@ -225,15 +225,15 @@ Public Class SizingTests
         Optimization.PipeConstraints.CreateConstraintSet("From another model")
         Dim msg As String = ""
         SizingDesignRequirementsUC.ReadDesignRequirements(New AFTFile(fileNum, path, msg))
-        Assert.Equal({"B", "C"}, Enumerable.Range(1, Optimization.PipeConstraints.NumConstraintSets).Select(Function(i) Optimization.PipeConstraints.ConstraintSet(i).SetName).ToArray())
+        Assert.Equal({"B", "C", "C"}, Enumerable.Range(1, Optimization.PipeConstraints.NumConstraintSets).Select(Function(i) Optimization.PipeConstraints.ConstraintSet(i).SetName).ToArray())
 
-        ' Loaded into the model again (Load...): names in use are skipped. Read on from there, the
-        ' section is behind: not found.
+        ' Loaded into the model again (Load...): its sets are added, names in use too. Read on from
+        ' there, the section is behind: not found.
         READMOD.NewFileOpen(fileNum, path, OpenMode.Input)
         Assert.True(SizingDesignRequirementsUC.ReadDesignRequirements(fileNum))
         Assert.False(SizingDesignRequirementsUC.ReadDesignRequirements(fileNum))
         READMOD.NewFileClose(fileNum)
-        Assert.Equal(2, Optimization.PipeConstraints.NumConstraintSets)
+        Assert.Equal(6, Optimization.PipeConstraints.NumConstraintSets)
     End Sub
 
     <Fact>
