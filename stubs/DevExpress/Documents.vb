@@ -120,7 +120,7 @@ Namespace DevExpress.XtraBars.Docking2010
 
         Public Event ButtonChecked(sender As Object, e As ButtonEventArgs)
 
-        Private Function ButtonBounds(g As Graphics) As List(Of KeyValuePair(Of WindowsUIButton, Rectangle))
+        Friend Function ButtonBounds(g As Graphics) As List(Of KeyValuePair(Of WindowsUIButton, Rectangle))
             Dim result As New List(Of KeyValuePair(Of WindowsUIButton, Rectangle))
             Dim x As Integer = 0
             For Each b As WindowsUIButton In Buttons

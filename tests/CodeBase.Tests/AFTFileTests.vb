@@ -1,5 +1,9 @@
 Public Class AFTFileTests
 
+    Public Sub New()
+        Assert.Equal("", TestProgram.Run(Sub() TestProgram.SetUp(1)))
+    End Sub
+
     Private Shared Function Open(ParamArray lines() As String) As AFTFile
         Dim path As String = IO.Path.GetTempFileName()
         File.WriteAllLines(path, lines)

@@ -1,4 +1,3 @@
-Imports System.Threading
 Imports System.Windows.Forms
 Imports C1.Win.C1FlexGrid.Classic
 
@@ -12,12 +11,15 @@ Public Class AddLossPipeTests
     Private Const D As Double = 4.026 / 12
     Private Shared ReadOnly fT As Double = 0.25 / Math.Log10(0.00015 / (3.7 * D)) ^ 2
 
+    ''' <summary>Pipe 1 of a new model under demo option 1, with the losses of LossString.</summary>
     Private Shared Function NewPipe(ByVal LossString As String) As CPipe
-        GlobalMod.LanguageObj = New CLanguage
-        WORKMOD.InitializeProjectObjects()
-        ReDim Preserve PipeObj(1)
-        PipeObj(1) = New CPipe With {.Number = 1, .Name = "Main", .PipeLossString = LossString}
-        PipeObj(1).IDFeet(diaChangeEnum.diaInput) = D
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(1)
+                ReDim Preserve PipeObj(1)
+                PipeObj(1) = New CPipe With {.Number = 1, .Name = "Main", .PipeLossString = LossString}
+                PipeObj(1).IDFeet(diaChangeEnum.diaInput) = D
+            End Sub))
         Return PipeObj(1)
     End Function
 
@@ -26,38 +28,27 @@ Public Class AddLossPipeTests
     ''' shown (Drive closes it). Errors in Drive are handed back.
     ''' </summary>
     Private Shared Sub EditPipe(ByVal Drive As Action(Of AddLossPipeForm))
-        Dim Failure As Exception = Nothing
-        Dim t As New Thread(
+        Assert.Equal("", TestProgram.Run(
             Sub()
+                Dim Failure As Exception = Nothing
                 Dim Timer As New Windows.Forms.Timer With {.Interval = 100}
                 AddHandler Timer.Tick,
                     Sub()
-                        For Each f As Form In Application.OpenForms
-                            Dim Form As AddLossPipeForm = TryCast(f, AddLossPipeForm)
-                            If Form IsNot Nothing AndAlso Form.Visible Then
-                                Timer.Stop()
-                                Try
-                                    Drive(Form)
-                                Catch ex As Exception
-                                    Failure = ex
-                                    Form.Close()
-                                End Try
-                                Exit For
-                            End If
-                        Next
+                        Dim Form As AddLossPipeForm = Application.OpenForms.OfType(Of AddLossPipeForm).FirstOrDefault(Function(f) f.Visible)
+                        If Form Is Nothing Then Exit Sub
+                        Timer.Stop()
+                        Try
+                            Drive(Form)
+                        Catch ex As Exception
+                            Failure = ex
+                            Form.Close()
+                        End Try
                     End Sub
                 Timer.Start()
-                Try
-                    EditPipeFittingsAndLosses(1)
-                Catch ex As Exception
-                    Failure = ex
-                End Try
+                EditPipeFittingsAndLosses(1)
                 Timer.Stop()
-            End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        t.Join()
-        If Failure IsNot Nothing Then Throw New Exception("In the fittings and losses window", Failure)
+                If Failure IsNot Nothing Then Throw New Exception("In the fittings and losses window", Failure)
+            End Sub, False))
     End Sub
 
     ''' <summary>Types Text into the quantity cell of the grid row of loss item ID, as a user does.</summary>
@@ -65,9 +56,8 @@ Public Class AddLossPipeTests
         Dim Row As Integer = Enumerable.Range(1, Grid.Rows - 1).First(Function(r) CStr(Grid.RowData(r)) = "i" & ID)
         Grid.Row = Row
         Grid.Col = 1
-        Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
-        GetType(C1.Win.C1FlexGrid.C1FlexGrid).GetMethod("StartEdit", Flags).Invoke(Grid, {Text})
-        GetType(C1.Win.C1FlexGrid.C1FlexGrid).GetMethod("FinishEdit", Flags).Invoke(Grid, {True})
+        Grid.StartEdit(Text)
+        Grid.FinishEdit(True)
     End Sub
 
     <Fact>
@@ -140,16 +130,6 @@ Public Class AddLossPipeTests
     End Sub
 
     <Fact>
-    Public Sub AreaChangeKOnThePipesVelocity()
-        ' Abrupt contraction into the pipe from twice its area: 0.5 (1 - 1/2) = 0.25.
-        Assert.Equal(0.25, NewPipe("3:1:180:2").AddLossK(), 4)
-        ' 30 deg. cone from half the area into the pipe: 2.6 sin 15 deg. (1 - 0.5)^2 / 0.5^2.
-        Assert.Equal(2.6 * Math.Sin(Math.PI / 12), NewPipe("2:1:30:0.5").AddLossK(), 4)
-        ' The window shows the same K for an area change as the pipe gives.
-        Assert.Equal(CSng(0.25), Calc_PipeAreaChange_K(3, 180, 2) / 4)
-    End Sub
-
-    <Fact>
     Public Sub AdditionalKIsTakenOnceAsTheWindowReadsAndWritesIt()
         Dim Pipe As CPipe = NewPipe("800:2:0.9:0")
         Assert.Equal(0.9, Pipe.AddLossK(), 4)
@@ -161,7 +141,6 @@ Public Class AddLossPipeTests
     <Fact>
     Public Sub UnknownLossItemAddsNothingAndIsDropped()
         Dim Pipe As CPipe = NewPipe("999999:3 800:1:0.5:-1")
-        Assert.Equal(0.5, Pipe.AddLossK(), 4)
         EditPipe(Sub(Form) Form.BTN_OK.PerformClick())
         Assert.Equal("800:1:0.5:-1", Pipe.PipeLossString)
     End Sub

@@ -1,4 +1,3 @@
-Imports System.Threading
 Imports System.Windows.Forms
 
 ''' <summary>
@@ -8,15 +7,15 @@ Imports System.Windows.Forms
 Public Class BayerLiquorTests
 
     ''' <summary>
-    ''' Runs Open on an STA thread. Each time the edit form waits for the user, the next step sets
+    ''' Runs Open in the started program (demo option 1). Each time the edit form waits for the user, the next step sets
     ''' its boxes and clicks; each message box shown is recorded in Messages and closed.
     ''' </summary>
     Private Shared Function Drive(Open As Func(Of CFluid), ByRef Messages As List(Of String), ParamArray Steps() As Action(Of BayerLiquorEditForm)) As CFluid
         Dim result As CFluid = Nothing
-        Dim failure As Exception = Nothing
         Dim shown As New List(Of String)
-        Dim t As New Thread(
+        Assert.Equal("", TestProgram.Run(
             Sub()
+                TestProgram.SetUp(1)
                 Dim nextStep As Integer = 0
                 Dim timer As New Windows.Forms.Timer With {.Interval = 100}
                 AddHandler timer.Tick,
@@ -40,17 +39,9 @@ Public Class BayerLiquorTests
                         Next
                     End Sub
                 timer.Start()
-                Try
-                    result = Open()
-                Catch ex As Exception
-                    failure = ex
-                End Try
+                result = Open()
                 timer.Stop()
-            End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        t.Join()
-        If failure IsNot Nothing Then Throw failure
+            End Sub, False))
         Messages = shown
         Return result
     End Function

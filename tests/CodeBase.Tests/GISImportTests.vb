@@ -16,12 +16,6 @@ Public Class GISImportTests
 
     Public Sub New()
         IO.Directory.CreateDirectory(Folder)
-        COMPDATA.LoadModuleStartDefaults() : COMPDATA.Initialize() : UNITS.SetUpUnitArray() : WORKMOD.InitializeProjectObjects()
-        LanguageObj = New CLanguage
-        MaxPipeIndex = 0 : MaxJctIndex = 0
-        MaxAllowedPipes = 5 : MaxAllowedJcts = 99999
-        FORMMDI = Nothing
-        FORMWorkspace = New WorkspaceForm
     End Sub
 
     ''' <summary>A shape file with a LABEL and a SIZE column, one record per shape.</summary>
@@ -61,43 +55,37 @@ Public Class GISImportTests
     '------------------------------------------------------------ driving the dialogs like a user
 
     ''' <summary>
-    ''' Runs the File menu's opener on an STA thread while a timer does each step in turn (a step
-    ''' is tried on every tick until it returns True). Clicks that open a modal dialog are posted,
-    ''' so that the timer goes on ticking inside it.
+    ''' Runs the File menu's opener on a new model under demo option 1 while a timer does each step
+    ''' in turn (a step is tried on every tick until it returns True). Clicks that open a modal
+    ''' dialog are posted, so that the timer goes on ticking inside it.
     ''' </summary>
     Private Shared Sub RunImport(ParamArray Steps() As Func(Of Boolean))
         Dim Err As String = ""
         Dim Done As Integer = 0
-        Dim t As New Thread(
+        Err = TestProgram.Run(
             Sub()
-                Try
-                    Dim Tick As New Windows.Forms.Timer With {.Interval = 100}
-                    Dim Started As DateTime = Now
-                    AddHandler Tick.Tick,
-                        Sub()
-                            If Done < Steps.Length AndAlso Steps(Done)() Then Done += 1
-                            If (Now - Started).TotalSeconds > 60 Then
-                                Err = "Stuck at step " & Done & ": " & String.Join(", ", Application.OpenForms.Cast(Of Form).Select(Function(f) f.GetType.Name & "/" & f.Visible & "/" & f.Modal & "/" & If(TypeOf f Is GISMainForm, CType(f, GISMainForm).GISFileGrid.Rows, -1)))
-                                For Each f As Form In Application.OpenForms.Cast(Of Form).Reverse.ToList
-                                    f.Close()
-                                Next
-                            End If
-                        End Sub
-                    FORMWorkspace.ShowGISImport()
-                    Tick.Start()
-                    Dim Window As GISMainForm = Shown(Of GISMainForm)()
-                    While Not Window.IsDisposed
-                        Application.DoEvents()
-                        Thread.Sleep(10)
-                    End While
-                    Tick.Stop()
-                Catch ex As Exception
-                    Err &= ex.ToString
-                End Try
-            End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        t.Join()
+                TestProgram.SetUp(1)
+                Dim Tick As New Windows.Forms.Timer With {.Interval = 100}
+                Dim Started As DateTime = Now
+                AddHandler Tick.Tick,
+                    Sub()
+                        If Done < Steps.Length AndAlso Steps(Done)() Then Done += 1
+                        If (Now - Started).TotalSeconds > 60 Then
+                            Err = "Stuck at step " & Done & ": " & String.Join(", ", Application.OpenForms.Cast(Of Form).Select(Function(f) f.GetType.Name & "/" & f.Visible & "/" & f.Modal & "/" & If(TypeOf f Is GISMainForm, CType(f, GISMainForm).GISFileGrid.Rows, -1)))
+                            For Each f As Form In Application.OpenForms.Cast(Of Form).Reverse.Where(Function(x) x.TopLevel AndAlso x IsNot FORMMDI).ToList
+                                f.Close()
+                            Next
+                        End If
+                    End Sub
+                FORMMDI.tb_File_ImportGIS.PerformClick()
+                Tick.Start()
+                Dim Window As GISMainForm = Shown(Of GISMainForm)()
+                While Not Window.IsDisposed
+                    Application.DoEvents()
+                    Thread.Sleep(10)
+                End While
+                Tick.Stop()
+            End Sub, False) & Err
         Assert.Equal("", Err)
         Assert.Equal(Steps.Length, Done)
     End Sub

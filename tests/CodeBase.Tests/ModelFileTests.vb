@@ -2,9 +2,9 @@ Imports System.Threading
 Imports System.Windows.Forms
 
 ''' <summary>
-''' The program's state as its start sets it up (settings, units, the main window with its
-''' primary windows, a new model), for tests that open, save and solve models. Actions run on an
-''' STA thread; a timer answers the dialogs the program shows while they run.
+''' The program as its start leaves it (settings, units, the main window with its primary
+''' windows, a new model under the chosen demo option), for every test. Actions run on an STA
+''' thread; a timer answers the dialogs the program shows while they run.
 ''' </summary>
 Friend Module TestProgram
 
@@ -13,57 +13,71 @@ Friend Module TestProgram
     ''' <summary>The option the demo chooser is answered with.</summary>
     Friend Chosen As Integer = 1
 
+    ''' <summary>Whether the timer answers the dialogs other than the demo chooser (off for a test that drives them itself).</summary>
+    Private Answering As Boolean
+    ''' <summary>A control of the program's one UI thread, where its windows live and every Run's action runs.</summary>
+    Private UI As Control
+
+    ''' <summary>
+    ''' An untitled model under demo option Demo, behind the start's checks: the program's start
+    ''' (StartForm, as My.Application runs it) the first time and after its main window is closed,
+    ''' else Help > Change Demo Option. The demo chooser is answered with Demo. Runs inside Run.
+    ''' </summary>
     Friend Sub SetUp(ByVal Demo As Integer)
-        COMPDATA.LoadModuleStartDefaults() : COMPDATA.Initialize() : UNITS.SetUpUnitArray()
-        OUTPUT.SetUpOutputParamObjects()
-        StringObj = New clsString
-        AllJctTypeObj = New CJctCommon
-        AllJctTypeObj.SetObjWithAllJctTypes()
-        GeneralPipeDataObj = New CPipe
-        LanguageObj = New CLanguage
-        FORMMDI = New MDI_Form
-        FORMMenus = FORMMDI
-        FORMMDI.Initiialize()
-        FORMMDI.ShowMainForms()
-        Optimization.PipeConstraints = New CConstraintManager
-        Optimization.PumpConstraints = New CConstraintManager
-        Optimization.CVConstraints = New CConstraintManager
-        Optimization.JctConstraints = New CConstraintManager
-        TransOutFile = New CTransientOutput
-        WORKMOD.InitializeProjectObjects()
-        WORKMOD.SetupNewProject()
-        DemoType = Demo
-        MaxAllowedPipes = If(Demo = 1, 5, 99999)
+        Chosen = Demo
+        If FORMMDI Is Nothing OrElse FORMMDI.IsDisposed Then
+            Call New StartForm().Show()
+        Else
+            FORMMDI.tb_Help_ChangeDemoOption.PerformClick()
+        End If
     End Sub
 
-    ''' <summary>Runs Action on an STA thread with the dialog answering timer going; returns the text of any exception.</summary>
-    Friend Function Run(ByVal Action As Action) As String
+    ''' <summary>
+    ''' Runs Action on the program's UI thread with the dialog answering timer going (unless Answer
+    ''' is False), then closes the windows it left open but the main window; returns the text of
+    ''' any exception.
+    ''' </summary>
+    Friend Function Run(ByVal Action As Action, Optional ByVal Answer As Boolean = True) As String
+        If UI Is Nothing Then
+            Dim Ready As New ManualResetEvent(False)
+            Dim t As New Thread(
+                Sub()
+                    Dim Control As New Control
+                    Dim Handle As IntPtr = Control.Handle
+                    Dim Timer As New Windows.Forms.Timer With {.Interval = 100}
+                    AddHandler Timer.Tick, AddressOf AnswerDialogs
+                    Timer.Start()
+                    UI = Control
+                    Ready.Set()
+                    Application.Run()
+                End Sub) With {.IsBackground = True}
+            t.SetApartmentState(ApartmentState.STA)
+            t.Start()
+            Ready.WaitOne()
+        End If
         Dim ErrorText As String = ""
+        Dim Done As New ManualResetEvent(False)
         Answered.Clear()
-        Dim t As New Thread(
+        UI.BeginInvoke(New MethodInvoker(
             Sub()
-                Dim Answer As New Windows.Forms.Timer With {.Interval = 100}
-                AddHandler Answer.Tick, AddressOf AnswerDialogs
-                Answer.Start()
+                Answering = Answer
                 Try
                     Action()
                 Catch ex As Exception
                     ErrorText = ex.ToString
                 End Try
-                Answer.Stop()
-                For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) Not x.InvokeRequired).ToList
+                Answering = False
+                For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.TopLevel AndAlso x IsNot FORMMDI).ToList
                     f.Close()
                 Next
-            End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        t.Join()
-        Return ErrorText
+                Done.Set()
+            End Sub))
+        Return If(Done.WaitOne(120000), ErrorText, "Not done in 2 minutes")
     End Function
 
     Private Sub AnswerDialogs(sender As Object, e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
-            If f.InvokeRequired OrElse Not f.Visible Then Continue For
+            If Not f.Visible OrElse Not (Answering Or TypeOf f Is DemoStartupForm) Then Continue For
             If TypeOf f Is IterateForm Then
                 With CType(f, IterateForm)
                     If .BTN_ViewOutput.Enabled Then
@@ -88,9 +102,11 @@ Friend Module TestProgram
                 End With
             ElseIf TypeOf f Is DemoStartupForm Then
                 With CType(f, DemoStartupForm)
-                    Answered.Add("Demo")
-                    If Chosen = 2 Then .OPT_Option2.Checked = True Else If Chosen = 3 Then .OPT_Option3.Checked = True Else .OPT_Option1.Checked = True
-                    .Close()
+                    Select Case Chosen
+                        Case 1 : .OPT_Option1.Checked = True : .BTN_O1_BuildModel.PerformClick()
+                        Case 2 : .OPT_Option2.Checked = True : .BTN_O2_BuildModel.PerformClick()
+                        Case Else : .OPT_Option3.Checked = True : .Close()
+                    End Select
                 End With
             ElseIf f.GetType.Name = "MessageBoxForm" Then
                 Answered.Add(f.Text)

@@ -1,4 +1,3 @@
-Imports System.Threading
 Imports System.Windows.Forms
 
 ''' <summary>
@@ -12,22 +11,11 @@ Public Class PumpSuggestTests
     Private Shared ReadOnly RisePsid As Double = 4 * 249.08891 / 6894.757293168
 
     ''' <summary>
-    ''' A solved model: J1 - P1 - compressor J2 ("Fan") - P2 - J3, with the results the solver
-    ''' leaves in the pipes.
+    ''' A solved model under demo option 2: J1 - P1 - compressor J2 ("Fan") - P2 - J3, with the
+    ''' results the solver leaves in the pipes.
     ''' </summary>
     Private Shared Sub SolvedCompressorModel()
-        COMPDATA.LoadModuleStartDefaults()
-        COMPDATA.Initialize()
-        UNITS.SetUpUnitArray()
-        GlobalMod.LanguageObj = New CLanguage
-        GlobalMod.AllJctTypeObj = New CJctCommon
-        IOFILES.SetupGlobalPaths()
-        DefInternalDBFile = PathObj(4).FileNameAndPath
-        UserData_FileName = PathObj(1).FileNameAndPath
-        NetworkAvailDBFileName = PathObj(2).FileNameAndPath
-        UserAvailDBFileName = PathObj(3).FileNameAndPath
-        COMPDATA.DatabaseObj = {New CDatabaseObject}
-        WORKMOD.InitializeProjectObjects()
+        TestProgram.SetUp(2)
         ReDim Preserve JctObj(3)
         ReDim Preserve PipeObj(2)
         MaxJctIndex = 3
@@ -57,29 +45,25 @@ Public Class PumpSuggestTests
     ''' Other modal windows it opens meanwhile go to Answer. Errors are handed back.
     ''' </summary>
     Private Shared Sub Suggest(ByVal Drive As Action(Of PumpSuggestForm), Optional ByVal Answer As Action(Of Form) = Nothing)
-        Dim Failure As Exception = Nothing
-        Dim t As New Thread(
+        Assert.Equal("", TestProgram.Run(
             Sub()
+                Dim Failure As Exception = Nothing
                 Dim Driven As Boolean
                 Dim DriveTimer As New Windows.Forms.Timer With {.Interval = 100}
                 Dim AnswerTimer As New Windows.Forms.Timer With {.Interval = 100}
                 AddHandler DriveTimer.Tick,
                     Sub()
-                        For Each f As Form In Application.OpenForms
-                            Dim Form As PumpSuggestForm = TryCast(f, PumpSuggestForm)
-                            ' Loading lets messages through (DoEvents); the grid gets its header once it is done.
-                            If Form IsNot Nothing AndAlso Form.Visible AndAlso Not Driven AndAlso Form.GRD_Pumps.get_TextMatrix(0, 1) <> "" Then
-                                Driven = True
-                                DriveTimer.Stop()
-                                Try
-                                    Drive(Form)
-                                Catch ex As Exception
-                                    Failure = ex
-                                End Try
-                                Form.Close()
-                                Exit For
-                            End If
-                        Next
+                        Dim Form As PumpSuggestForm = Application.OpenForms.OfType(Of PumpSuggestForm).FirstOrDefault
+                        ' Loading lets messages through (DoEvents); the grid gets its header once it is done.
+                        If Form Is Nothing OrElse Not Form.Visible OrElse Driven OrElse Form.GRD_Pumps.get_TextMatrix(0, 1) = "" Then Exit Sub
+                        Driven = True
+                        DriveTimer.Stop()
+                        Try
+                            Drive(Form)
+                        Catch ex As Exception
+                            Failure = ex
+                        End Try
+                        Form.Close()
                     End Sub
                 AddHandler AnswerTimer.Tick,
                     Sub()
@@ -87,21 +71,14 @@ Public Class PumpSuggestTests
                             If f.Visible AndAlso f.Modal AndAlso TypeOf f IsNot PumpSuggestForm AndAlso Answer IsNot Nothing Then Answer(f)
                         Next
                     End Sub
+                SolvedCompressorModel()
                 DriveTimer.Start()
                 AnswerTimer.Start()
-                Try
-                    FORMMDI = New MDI_Form
-                    ShowSuggestCompressors()
-                Catch ex As Exception
-                    Failure = ex
-                End Try
+                FORMMDI.tb_Analysis_SuggestCompressors.PerformClick()
                 DriveTimer.Stop()
                 AnswerTimer.Stop()
-            End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        t.Join()
-        If Failure IsNot Nothing Then Throw New Exception("In the suggestion window", Failure)
+                If Failure IsNot Nothing Then Throw New Exception("In the suggestion window", Failure)
+            End Sub, False))
     End Sub
 
     ''' <summary>Types FileName into a file dialog and presses its Save/Open button.</summary>
@@ -122,7 +99,6 @@ Public Class PumpSuggestTests
 
     <Fact>
     Public Sub SearchFindsTheDatabaseCompressorsThatMeetTheOperatingPointInTheChosenOrder()
-        SolvedCompressorModel()
         Dim ByRise, ByBEP, Alphabetical, WithoutBEP As String() : ByRise = Nothing : ByBEP = Nothing : Alphabetical = Nothing : WithoutBEP = Nothing
         Dim RiseCF12, RiseRB75, PercentBEPCF12 As Double
         Suggest(
@@ -160,7 +136,6 @@ Public Class PumpSuggestTests
 
     <Fact>
     Public Sub CopyAndSaveWriteTheListWithTheBasisAndTheCriteria()
-        SolvedCompressorModel()
         Dim FileName As String = IO.Path.Combine(IO.Path.GetTempPath(), "suggested-compressors.txt")
         IO.File.Delete(FileName)
         Dim Copied As String = Nothing
@@ -188,7 +163,6 @@ Public Class PumpSuggestTests
 
     <Fact>
     Public Sub AnOtherDatabaseFileIsSearchedAndOneWithoutSectionsIsRefused()
-        SolvedCompressorModel()
         Dim Folder As String = IO.Path.GetTempPath()
         Dim Invalid As String = IO.Path.Combine(Folder, "not-a-database.dat")
         IO.File.WriteAllText(Invalid, "A text file" & vbCrLf & "with no sections" & vbCrLf)
@@ -235,13 +209,6 @@ Public Class PumpSuggestTests
         Assert.Equal("", TestProgram.Run(
             Sub()
                 TestProgram.SetUp(3)
-                ' The database files as start-up names them
-                IOFILES.SetupGlobalPaths()
-                DefInternalDBFile = PathObj(4).FileNameAndPath
-                UserData_FileName = PathObj(1).FileNameAndPath
-                NetworkAvailDBFileName = PathObj(2).FileNameAndPath
-                UserAvailDBFileName = PathObj(3).FileNameAndPath
-                COMPDATA.DatabaseObj = {New CDatabaseObject}
                 Assert.True(READMOD.OpenModelFile(TestProgram.Example("Fan Between Two Tanks")))
                 SolveMod.StartSolver()
                 Dim Look As New Windows.Forms.Timer With {.Interval = 100}
@@ -255,7 +222,7 @@ Public Class PumpSuggestTests
                         Form.Close()
                     End Sub
                 Look.Start()
-                ShowSuggestCompressors()
+                FORMMDI.tb_Analysis_SuggestCompressors.PerformClick()
                 ' The compressor's data (type data, configuration and curves) survive a save and open
                 Dim Saved As String = IO.Path.GetTempFileName(), Text As String = WRITEMOD.ModelFileText()
                 Assert.Equal("", WRITEMOD.WriteModelFile(Saved))

@@ -1,5 +1,9 @@
 Public Class ShapeDataTests
 
+    Public Sub New()
+        Assert.Equal("", TestProgram.Run(Sub() TestProgram.SetUp(1)))
+    End Sub
+
     <Fact>
     Public Sub PointsOfAPartCarryTheirDistanceFromThePreviousPoint()
         Dim sd As New ShapeData(New List(Of String) From {"ID"}, New List(Of String) From {"7"}, EGIS.ShapeFileLib.ShapeType.PolyLine, 0)

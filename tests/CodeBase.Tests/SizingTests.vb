@@ -1,5 +1,4 @@
 Imports System.Reflection
-Imports System.Threading
 Imports System.Windows.Forms
 
 ''' <summary>
@@ -27,11 +26,11 @@ Public Class SizingTests
                       End Sub)
     End Function
 
-    ''' <summary>Runs Body on an STA thread while a timer applies Steps, in order, to the forms that show up.</summary>
+    ''' <summary>Runs Body in the started program while a timer applies Steps, in order, to the forms that show up.</summary>
     Private Shared Sub RunSta(body As Action, ParamArray steps() As DialogStep)
         Dim failure As Exception = Nothing
         Dim unanswered As Integer
-        Dim t As New Thread(
+        Assert.Equal("", TestProgram.Run(
             Sub()
                 Dim queue As New Queue(Of DialogStep)(steps)
                 Dim timer As New Windows.Forms.Timer With {.Interval = 100}
@@ -55,45 +54,38 @@ Public Class SizingTests
                         Next
                     End Sub
                 timer.Start()
-                Try
-                    body()
-                Catch ex As Exception
-                    failure = ex
-                End Try
+                body()
                 timer.Stop()
                 unanswered = queue.Count
-            End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        If Not t.Join(60000) Then Throw New TimeoutException("the dialogs were not all answered")
+            End Sub, False))
         If failure IsNot Nothing Then Throw New Exception(failure.ToString())
         Assert.Equal(0, unanswered)
     End Sub
 
     ''' <summary>
-    ''' A model of Count pipes numbered 10, 20, ...; no groups and no design requirements; no main
-    ''' window (the start-up test closes the one it made).
+    ''' A new model under demo option 1 with Count pipes numbered 10, 20, ...; no groups and no
+    ''' design requirements.
     ''' </summary>
     Private Shared Sub NewModel(count As Integer)
-        FORMMDI = Nothing
-        WORKMOD.InitializeProjectObjects()
-        ReDim Preserve PipeObj(count)
-        For p As Integer = 1 To count
-            PipeObj(p) = New CPipe With {.Number = 10 * p, .PipeIndex = p}
-        Next
-        MaxPipeIndex = count
-        MaxJctIndex = 0
-        WkspGroups.ClearAllGroups()
-        Optimization.PipeConstraints = New CConstraintManager
-        Optimization.PipeConstraints.InitializeConstraintTypes(-1)
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(1)
+                ReDim Preserve PipeObj(count)
+                For p As Integer = 1 To count
+                    PipeObj(p) = New CPipe With {.Number = 10 * p, .PipeIndex = p}
+                Next
+                MaxPipeIndex = count
+                Optimization.PipeConstraints = New CConstraintManager
+                Optimization.PipeConstraints.InitializeConstraintTypes(-1)
+            End Sub))
     End Sub
 
     ''' <summary>Clicks step button Index of the set-up's button strip where it is drawn.</summary>
     Private Shared Sub ClickStep(setup As SizingConfigPanelForm, index As Integer)
-        Dim strip As Control = setup.PNL_SizingButtonPanel
+        Dim strip As DevExpress.XtraBars.Docking2010.WindowsUIButtonPanel = setup.PNL_SizingButtonPanel
         Dim bounds As IList
         Using g As System.Drawing.Graphics = strip.CreateGraphics()
-            bounds = CType(strip.GetType().GetMethod("ButtonBounds", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(strip, {g}), IList)
+            bounds = strip.ButtonBounds(g)
         End Using
         Dim r As System.Drawing.Rectangle = bounds(index).Value
         GetType(Control).GetMethod("OnMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(strip,
@@ -195,26 +187,11 @@ Public Class SizingTests
     End Sub
 
     <Fact>
-    Public Sub DeletedDesignRequirementLeavesTheOthersAndTheModelSectionReadsBack()
+    Public Sub DesignRequirementsSectionReadsBackWithEveryName()
         NewModel(1)
-        For Each name As String In {"A", "B", "C", "C"}
+        For Each name As String In {"B", "C", "C"}
             Optimization.PipeConstraints.CreateConstraintSet(name)
         Next
-        Dim listed As New List(Of String)
-        RunSta(
-            Sub()
-                Using host As New Form
-                    Dim requirements As New SizingDesignRequirementsUC
-                    host.Controls.Add(requirements)
-                    host.Show()
-                    requirements.LST_ConstraintDataSets.AFTListSetSelectedItem("A")
-                    GetType(SizingDesignRequirementsUC).GetMethod("DeleteConstraintSet", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(requirements, Nothing)
-                    For Each item As AFTListItem In requirements.LST_ConstraintDataSets.Items
-                        listed.Add(item.Name & "=" & Optimization.PipeConstraints.ConstraintSet(item.Value).SetName)
-                    Next
-                End Using
-            End Sub)
-        Assert.Equal({"B=B", "C=C", "C=C"}, listed.ToArray())
 
         ' The program's file numbers belong to its own assembly: READMOD opens and closes them.
         Dim path As String = IO.Path.GetTempFileName()

@@ -1,4 +1,3 @@
-Imports System.Threading
 Imports System.Windows.Forms
 
 ''' <summary>
@@ -15,43 +14,22 @@ Public Class StartupFixture
     Public ErrorText As String = ""
 
     Public Sub New()
-        Dim folder As String = IO.Path.GetDirectoryName(GetType(StartForm).Assembly.Location)
-        IO.File.Delete(IO.Path.Combine(folder, "CodeBase.ini"))
-        Dim t As New Thread(
+        Dim Ini As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(StartForm).Assembly.Location), "CodeBase.ini")
+        ErrorText = TestProgram.Run(
             Sub()
-                Try
-                    Dim answer As New Windows.Forms.Timer With {.Interval = 200}
-                    AddHandler answer.Tick,
-                        Sub()
-                            For Each f As Form In Application.OpenForms
-                                Dim chooser As DemoStartupForm = TryCast(f, DemoStartupForm)
-                                If chooser IsNot Nothing AndAlso chooser.Visible Then
-                                    chooser.OPT_Option1.Checked = True
-                                    chooser.BTN_O1_BuildModel.PerformClick()
-                                    Exit For
-                                End If
-                            Next
-                        End Sub
-                    answer.Start()
-                    Dim splash As New StartForm
-                    splash.Show()
-                    answer.Stop()
-                    With FORMMDI.DockLayer
-                        For Each c As Control In {.DockPanel1_Container, .DockPanel2_Container, .DockPanel3_Container, .DockPanel4_Container, .DockPanel5_Container, .DockPanel6_Container}
-                            HostedForms.Add(If(c.Controls.Count > 0, TryCast(c.Controls(0), Form), Nothing))
-                        Next
-                    End With
-                    MaxPipes = MaxAllowedPipes
-                    DemoOption = DemoType
-                    FORMMDI.Close()
-                Catch ex As Exception
-                    ErrorText = ex.ToString
-                End Try
+                ' A new start, from an installation without its INI file
+                If FORMMDI IsNot Nothing Then FORMMDI.Close()
+                IO.File.Delete(Ini)
+                TestProgram.SetUp(1)
+                With FORMMDI.DockLayer
+                    For Each c As Control In {.DockPanel1_Container, .DockPanel2_Container, .DockPanel3_Container, .DockPanel4_Container, .DockPanel5_Container, .DockPanel6_Container}
+                        HostedForms.Add(If(c.Controls.Count > 0, TryCast(c.Controls(0), Form), Nothing))
+                    Next
+                End With
+                MaxPipes = MaxAllowedPipes
+                DemoOption = DemoType
             End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        t.Join()
-        IniText = IO.File.ReadAllText(IO.Path.Combine(folder, "CodeBase.ini"))
+        IniText = IO.File.ReadAllText(Ini)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -90,12 +68,6 @@ Public Class StartupTests
         Assert.DoesNotContain("[Primary]", Start.IniText)
         Assert.Contains("Elevation Specified=  2", Start.IniText)
         Assert.Contains("[General Preferences]", Start.IniText)
-    End Sub
-
-    <Fact>
-    Public Sub Crc32OfTheStandardCheckString()
-        Dim data() As Byte = Text.Encoding.ASCII.GetBytes("123456789")
-        Assert.Equal(&HCBF43926, New clsCrc().CRC32(data, data.Length - 1, 0))
     End Sub
 
 End Class

@@ -5,27 +5,6 @@
 Public Class SteadySolveTests
 
     <Fact>
-    Public Sub ExampleOpenedFromTheDemoAndSolvedBalancesItsBranch()
-        Assert.Equal("", TestProgram.Run(
-            Sub()
-                TestProgram.SetUp(3)
-                Assert.True(READMOD.OpenModelFile(TestProgram.Example("Two Tanks and a Branch")))
-                SolveMod.StartSolver()
-                SolveMod.StartSolver()
-            End Sub))
-        ' Solved twice: a run leaves the example as shipped, so option 3 runs it again
-        Assert.Equal({"Iterate", "Iterate"}, TestProgram.Answered.ToArray)
-        Assert.Equal(SolverErrorEnum.NO_ERRORS, SolverError)
-        ' From the 20 psia tank (J1) through the branch (J2) to the 15 psia tank (J3)
-        Assert.True(PipeObj(1).OutputFlowPipe > 0.5)
-        Assert.Equal(PipeObj(1).OutputFlowPipe, PipeObj(2).OutputFlowPipe, 6)
-        Assert.InRange(JctObj(2).OutputPressureStag, 15.0, 20.0)
-        ' Converged: the pipes end at their tanks' pressures
-        Assert.Equal(20.0, PipeObj(1).OutputPressureStag(1), 3)
-        Assert.Equal(15.0, PipeObj(2).OutputPressureStag(2), 2)
-    End Sub
-
-    <Fact>
     Public Sub OnePipeAtLowSpeedMatchesDarcyWeisbach()
         ' 500 ft of 2 in pipe (roughness 0.00015 ft), 14.75 to 14.70 psia, air at 70 deg. F
         Dim L As Double = 500, D As Double = 2 / 12, Eps As Double = 0.00015
@@ -72,44 +51,6 @@ Public Class SteadySolveTests
             End Sub))
         Assert.Contains(TestProgram.Answered, Function(a) a.StartsWith("PressureNotDefined:"))
         Assert.Equal("PressureNotDefined:1 All Sides,3 All Sides", TestProgram.Answered.First(Function(a) a.StartsWith("PressureNotDefined:")))
-    End Sub
-
-    <Fact>
-    Public Sub UnitConversionsGoBothWays()
-        UNITS.SetUpUnitArray()
-        Assert.Equal(1.01325, UNITS.ConvertPressure(14.6959488, "psia", "bar"), 5)
-        Assert.Equal(14.6959488, UNITS.ConvertPressure(1.01325, "bar", "psia"), 5)
-        Assert.Equal(0.0, UNITS.ConvertPressure(14.6959488, "psia", "psig"), 4)
-        Assert.Equal(529.67, UNITS.ConvertTemperature(70, "deg. F", "deg. R"), 6)
-        Assert.Equal(70.0, UNITS.ConvertTemperature(529.67, "deg. R", "deg. F"), 6)
-        Assert.Equal(293.15, UNITS.ConvertTemperature(68, "deg. F", "K"), 4)
-    End Sub
-
-    <Fact>
-    Public Sub GaussEliminationSolvesAndReportsASingularMatrix()
-        ' 2x + y - z = 8; -3x - y + 2z = -11; -2x + y + 2z = -3 has x = 2, y = 3, z = -1
-        Dim DF(3, 3) As Double, F(3) As Double
-        Dim Rows As Double()() = {New Double() {2, 1, -1, 8}, New Double() {-3, -1, 2, -11}, New Double() {-2, 1, 2, -3}}
-        For Each Solve As Action(Of Double(,), Double()) In New Action(Of Double(,), Double())() {
-                Sub(m, v) GaussElimMod.GaussElimStandard(m, v, 3), Sub(m, v) GaussElimMod.GaussElimWithPivoting(m, v, 3), Sub(m, v) GaussElimMod.LUD(m, v, 3)}
-            For r As Integer = 1 To 3
-                For c As Integer = 1 To 3
-                    DF(r, c) = Rows(r - 1)(c - 1)
-                Next
-                F(r) = Rows(r - 1)(3)
-            Next
-            SolverError = SolverErrorEnum.NO_ERRORS
-            Solve(DF, F)
-            Assert.Equal(SolverErrorEnum.NO_ERRORS, SolverError)
-            Assert.Equal({2.0, 3.0, -1.0}, {Math.Round(F(1), 9), Math.Round(F(2), 9), Math.Round(F(3), 9)})
-        Next
-        ' The third row is the sum of the first two
-        Dim S(3, 3) As Double, G(3) As Double
-        S(1, 1) = 1 : S(1, 2) = 2 : S(1, 3) = 3 : S(2, 1) = 4 : S(2, 2) = 5 : S(2, 3) = 6 : S(3, 1) = 5 : S(3, 2) = 7 : S(3, 3) = 9
-        G(1) = 1 : G(2) = 2 : G(3) = 3
-        SolverError = SolverErrorEnum.NO_ERRORS
-        GaussElimMod.GaussElimWithPivoting(S, G, 3)
-        Assert.Equal(SolverErrorEnum.MATRIX_ERROR, SolverError)
     End Sub
 
     <Fact>

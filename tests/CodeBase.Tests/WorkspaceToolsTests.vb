@@ -1,40 +1,23 @@
 Imports System.Drawing
 Imports System.Reflection
-Imports System.Threading
 Imports System.Windows.Forms
 
 ''' <summary>
-''' The workspace tools (job 9) in the main window built as StartForm builds it, on a model of three
+''' The workspace tools (job 9) in the main window of the started program, on a model of three
 ''' junctions in a row (J1, J2, J3 at x 100, 300, 500, y 100) joined by pipes P1 (J1 to J2) and P2
 ''' (J2 to J3). Clicks go through the workspace's own mouse handlers.
 ''' </summary>
 Public Class WorkspaceToolsTests
 
     Private Shared Sub RunSta(ByVal Body As Action)
-        Dim Failure As Exception = Nothing
-        Dim t As New Thread(
+        Assert.Equal("", TestProgram.Run(
             Sub()
-                Try
-                    COMPDATA.LoadModuleStartDefaults()
-                    COMPDATA.Initialize()
-                    UNITS.SetUpUnitArray()
-                    BuildModel()
-                    FORMMDI = New MDI_Form
-                    FORMMenus = FORMMDI
-                    FORMMDI.Initiialize()
-                    FORMMDI.ShowMainForms()
-                    FORMMDI.Show()
-                    Body()
-                Catch ex As Exception
-                    Failure = ex
-                Finally
-                    If FORMMDI IsNot Nothing Then FORMMDI.Close()
-                End Try
-            End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        t.Join()
-        If Failure IsNot Nothing Then Throw New Exception(Failure.ToString)
+                TestProgram.SetUp(1)
+                BuildModel()
+                FORMWorkspace.Zoom = 1
+                FORMVisual.Zoom = 1
+                Body()
+            End Sub, False))
     End Sub
 
     Private Shared Sub BuildModel()
@@ -55,7 +38,6 @@ Public Class WorkspaceToolsTests
         MaxJctIndex = 3
         WkspGroups = New CGroupManager
         CurrentGraphSets.Clear()
-        DemoType = 1
     End Sub
 
     Private Shared Sub Click(ByVal x As Integer, ByVal y As Integer, Optional ByVal Button As MouseButtons = MouseButtons.Left)
