@@ -266,14 +266,15 @@ Public Class CJctCommon
     End Sub
 
     ''' <summary>
-    ''' The number of the Index-th connected pipe.
+    ''' The number of the Index-th connected pipe, with the sign of PipeIndexSigned (+ the pipe
+    ''' enters the junction, - it leaves).
     ''' </summary>
     Public ReadOnly Property PipeNumber(ByVal Index As Integer) As Integer
         Get
             Dim p As Integer = PipeIndex(Index)
             If p < 1 Or PipeObj Is Nothing Then Return 0
             If p > UBound(PipeObj) Then Return 0
-            Return PipeObj(p).Number
+            Return Math.Sign(PipeIndexSigned(Index)) * PipeObj(p).Number
         End Get
     End Property
 

@@ -22,10 +22,6 @@ Public Class CJctControlValve
     Public ValveFailureTime As Single
 
     ''' <summary>
-    ''' The pressure drop of the fully open valve at the given flow, where the valve's data give
-    ''' it (0 when they do not).
-    ''' </summary>
-    ''' <summary>
     ''' The loss factor K of the fully open valve: its K, or from its fully open Cv and the inlet
     ''' pipe's inner diameter d (inches) by K = 890.3 d^4 / Cv^2.
     ''' </summary>
@@ -45,8 +41,15 @@ Public Class CJctControlValve
         LastFlow = FlowControlSolver
     End Sub
 
+    ''' <summary>
+    ''' The pressure drop (psid) of the fully open valve at the given flow (lbm/sec), where the
+    ''' valve's data give it (0 when they do not): K m^2 / (2 rho A^2) from FullyOpenK and the
+    ''' inlet pipe's area and density at its end at the valve.
+    ''' </summary>
     Public Function GetFullOpenDP(ByVal Flow As Single) As Double
-        Return 0.0#
+        Dim p As Integer = Parent.PipeIndex(1)
+        If p < 1 Then Return 0.0#
+        Return FullyOpenK() * Flow ^ 2 * pCon / (2.0# * DensityStaticInPipe(p, 2, CDbl(Flow)) * PipeObj(p).Area(diaChangeEnum.diaSolver) ^ 2)
     End Function
 
     Public PressureControlSteady As Single

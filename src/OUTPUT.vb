@@ -398,19 +398,28 @@ Public Module OUTPUT
         AddParam(COMPDATA.PipeOptOutputParams, OutParamTypeEnum.paramOptPipeDuctHeight, "Sized Duct Height", COMPDATA.UnitsTypeEnum.diamunits)
         AddParam(COMPDATA.PipeOptOutputParams, OutParamTypeEnum.paramOptPipeContinuousDuctHeight, "Continuous Duct Height", COMPDATA.UnitsTypeEnum.diamunits)
         AddParam(COMPDATA.PipeOptOutputParams, OutParamTypeEnum.paramOptPipeCost, "Cost", COMPDATA.UnitsTypeEnum.costunits)
+        ' The axial point parameters shown by default (their IDs as GetPipeInternalVars reads them)
+        AddParam(COMPDATA.PipeInternalParams, 1, "Length", 0)
+        AddParam(COMPDATA.PipeInternalParams, 2, "T Static", 7)
+        AddParam(COMPDATA.PipeInternalParams, 3, "T Stag.", 7)
+        AddParam(COMPDATA.PipeInternalParams, 4, "P Static", 6)
+        AddParam(COMPDATA.PipeInternalParams, 5, "P Stag.", 6)
+        AddParam(COMPDATA.PipeInternalParams, 8, "Mach #", -1)
+        AddParam(COMPDATA.PipeInternalParams, 9, "Velocity", 3)
     End Sub
 
     ''' <summary>Adapts the slurry parameters to the slurry settings; slurry flow is not modelled here, so they stay as they are.</summary>
     Public Sub ChangeSlurryOutputParameters(ByVal Params() As COMPDATA.COutputParam)
     End Sub
 
-    ''' <summary>The pipe and junction tables a new model shows.</summary>
+    ''' <summary>The pipe, junction and axial point tables a new model shows.</summary>
     Public Sub SetDefaultOutputParameters()
         With COMPDATA.OutputData
             .SetDisplayOrder(.DisplayOrderPipe, .NumPipeParamsUsed, COMPDATA.PipeOutputParams,
                 {PipeFlowMass, PipeFlow, PipeVelocity, PipeVelocityEnd, PipeMaxPressure, PipeMaxPressureMid, PipeMinPressure, PipeMinPressureMid,
                  PipeMaxPressureDrop, PipeTempBeg, PipeTempEnd, PipeMachNumberBegin, PipeMachNumberEnd})
             .SetDisplayOrder(.DisplayOrderJct, .NumJctParamsUsed, COMPDATA.JctOutputParams, {3, 1, 14, 29})
+            .SetDisplayOrder(.DisplayOrderPipeInternal, .NumPipeInternalParamsUsed, COMPDATA.PipeInternalParams, {1, 4, 5, 2, 3, 9, 8})
             OutputParameterOrder(0) = New List(Of Integer)
             OutputParameterOrder(1) = New List(Of Integer)
             For i As Integer = 1 To .NumPipeParamsUsed

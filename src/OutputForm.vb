@@ -172,12 +172,13 @@ Public Class OutputForm
 
     ''' <summary>
     ''' Shows the tables a run has filled: the display routines hide the rows of tabs while they
-    ''' fill them.
+    ''' fill them (and the axial point grid, which takes its hidden page for its own state).
     ''' </summary>
     Friend Sub ArrangeOutput()
         TAB_GeneralOutput.Visible = True
         TAB_PipeOutput.Visible = True
         TAB_JunctionOutput.Visible = True
+        GRD_PipeInternal.Visible = True
         Refresh()
     End Sub
 

@@ -41,11 +41,11 @@ Public Module WORKMOD
         Return 0
     End Function
 
-    ''' <summary>The index of the pipe numbered Tag (0 when there is none).</summary>
+    ''' <summary>The index of the pipe numbered Tag, its sign aside (0 when there is none).</summary>
     Public Function PipeIndexFromTag(ByVal Tag As Integer) As Integer
         If PipeObj Is Nothing Then Return 0
         For i As Integer = 1 To UBound(PipeObj)
-            If PipeObj(i) IsNot Nothing AndAlso PipeObj(i).Number = Tag Then Return i
+            If PipeObj(i) IsNot Nothing AndAlso PipeObj(i).Number = Math.Abs(Tag) Then Return i
         Next
         Return 0
     End Function

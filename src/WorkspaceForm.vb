@@ -235,7 +235,7 @@ Partial Public Class WorkspaceForm
                 Lines.Add("Type: " & JunctionTypeText(.JctType))
                 Dim Pipes As New List(Of String)
                 For n As Integer = 1 To .NumberOfPipes
-                    If .PipeNumber(n) > 0 Then Pipes.Add("P" & .PipeNumber(n))
+                    If .PipeNumber(n) <> 0 Then Pipes.Add("P" & Math.Abs(.PipeNumber(n)))
                 Next
                 Lines.Add("Pipes: " & If(Pipes.Count > 0, String.Join(", ", Pipes), "none"))
                 Lines.Add("Elevation: " & ToSTR(.JctElevation(1)) & " feet")

@@ -84,6 +84,16 @@ Namespace C1.Win.C1Command
             ShowImage()
         End Sub
 
+        ''' <summary>
+        ''' Puts the page's controls in again when a control's window was made before the page's
+        ''' (one moved here from an earlier page): Mono leaves such a window outside the page.
+        ''' </summary>
+        Protected Overrides Sub OnHandleCreated(ByVal e As EventArgs)
+            MyBase.OnHandleCreated(e)
+            Dim kids As Control() = Controls.Cast(Of Control).ToArray
+            If kids.Any(Function(c) c.IsHandleCreated) Then Controls.Clear() : Controls.AddRange(kids)
+        End Sub
+
         Private Sub ShowImage()
             Dim tabs As TabControl = TryCast(Parent, TabControl)
             If _image Is Nothing OrElse tabs Is Nothing OrElse tabs.ImageList Is Nothing Then

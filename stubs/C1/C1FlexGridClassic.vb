@@ -95,6 +95,12 @@ Namespace C1.Win.C1FlexGrid.Classic
             End Set
         End Property
 
+        Public ReadOnly Property FixedRows As Integer
+            Get
+                Return _fixedRows
+            End Get
+        End Property
+
         Public ReadOnly Property ColumnCollection As ColumnCollection
             Get
                 Return MyBase.Cols

@@ -57,6 +57,50 @@ Public Class RunModelTests
     End Sub
 
     <Fact>
+    Public Sub TeeBalanceNetsToZeroAndAxialPointsAreShown()
+        Dim Balance As AFTGrid = Nothing, Axial As AFTGrid = Nothing, AxialShown As Boolean
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(2)
+                FORMMDI.Show()
+                Assert.True(READMOD.OpenModelFile(TestProgram.Example("Three Tanks with Losses")))
+                SolveMod.StartSolver()
+                With FORMOutput
+                    Balance = .GRDLST_Summary(OutputForm.summarygridEnum.summarygridBalanceSum)
+                    Axial = .GRD_PipeInternal
+                    .TAB_PipeOutput.SelectedTab = .TAB_PipeOutput.TabPages("Axial_Points_Table")
+                    AxialShown = Axial.Visible
+                End With
+            End Sub))
+        ' At the tee 1.454 lbm/sec enters through pipe 1 and leaves through pipes 2 and 3
+        Assert.Equal({"2 Branch", "1.454", "-0.7271", "-0.7269", "TOTAL"}, {Balance.get_TextMatrix(3, 0), Cell(Balance, 3, "Mass Flow"), Cell(Balance, 4, "Mass Flow"), Cell(Balance, 5, "Mass Flow"), Balance.get_TextMatrix(6, 1)})
+        Assert.InRange(CDbl(Cell(Balance, 6, "Mass Flow")), -0.0001, 0.0001)
+        ' Each pipe's sections from its inlet at the supply tank's 30 psia, folded under the pipe's first row
+        Assert.True(AxialShown And Axial.get_IsCollapsed(1))
+        Assert.Equal({"1 -- 0", "0.0", "30.00"}, {Cell(Axial, 1, "Pipe"), Cell(Axial, 1, "Length"), Cell(Axial, 1, "P Stag.")})
+        Assert.Equal(20, Axial.Rows)
+    End Sub
+
+    <Fact>
+    Public Sub EveryRunShowsTheGeneralList()
+        Dim Shown As New List(Of Boolean)
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(2)
+                FORMMDI.Show()
+                Assert.True(READMOD.OpenModelFile(TestProgram.Example("Two Tanks and a Branch")))
+                For Run As Integer = 1 To 2
+                    SolveMod.StartSolver()
+                    ' The list is filled and on screen inside its page
+                    With FORMOutput.LST_GeneralOutput
+                        Shown.Add(.Items.Count > 0 And .Parent.RectangleToScreen(.Parent.ClientRectangle).Contains(.PointToScreen(Drawing.Point.Empty)))
+                    End With
+                Next
+            End Sub))
+        Assert.Equal({True, True}, Shown.ToArray)
+    End Sub
+
+    <Fact>
     Public Sub ResultsAreInTheModelsUnits()
         Dim File As String = TestProgram.TwoTankFile(20, 15, 100, 0.25, 0.00015)
         Dim Lines As List(Of String) = IO.File.ReadAllLines(File).ToList
