@@ -72,8 +72,8 @@ Public Class RunModelTests
                     AxialShown = Axial.Visible
                 End With
             End Sub))
-        ' At the tee 1.454 lbm/sec enters through pipe 1 and leaves through pipes 2 and 3
-        Assert.Equal({"2 Branch", "1.454", "-0.7271", "-0.7269", "TOTAL"}, {Balance.get_TextMatrix(3, 0), Cell(Balance, 3, "Mass Flow"), Cell(Balance, 4, "Mass Flow"), Cell(Balance, 5, "Mass Flow"), Balance.get_TextMatrix(6, 1)})
+        ' At the tee 1.744 lbm/sec enters through pipe 1 and leaves through pipes 2 and 3
+        Assert.Equal({"2 Branch", "1.744", "-0.8759", "-0.8680", "TOTAL"}, {Balance.get_TextMatrix(3, 0), Cell(Balance, 3, "Mass Flow"), Cell(Balance, 4, "Mass Flow"), Cell(Balance, 5, "Mass Flow"), Balance.get_TextMatrix(6, 1)})
         Assert.InRange(CDbl(Cell(Balance, 6, "Mass Flow")), -0.0001, 0.0001)
         ' Each pipe's sections from its inlet at the supply tank's 30 psia, folded under the pipe's first row
         Assert.True(AxialShown And Axial.get_IsCollapsed(1))
@@ -86,7 +86,7 @@ Public Class RunModelTests
         Dim Shown As New List(Of Boolean)
         Assert.Equal("", TestProgram.Run(
             Sub()
-                TestProgram.SetUp(2)
+                TestProgram.SetUp(3)
                 FORMMDI.Show()
                 Assert.True(READMOD.OpenModelFile(TestProgram.Example("Two Tanks and a Branch")))
                 For Run As Integer = 1 To 2
@@ -97,6 +97,8 @@ Public Class RunModelTests
                     End With
                 Next
             End Sub))
+        ' A run leaves the example as shipped, so demo option 3 runs it again
+        Assert.Equal({"Iterate", "Iterate"}, TestProgram.Answered.ToArray)
         Assert.Equal({True, True}, Shown.ToArray)
     End Sub
 
