@@ -17,9 +17,26 @@ Public Class CJctControlValve
     Public FailureActionOutletSolver As Integer
     Public SolverFailureState As Integer
     Public TransientState As Integer
-    Public ValveAddedPressure As Boolean
-    Public ValveFailed As Boolean
     Public ValveFailureTime As Single
+
+    ''' <summary>
+    ''' Whether the solver had to add pressure for the valve to hold its set point (the junction's
+    ''' ModelStatus 11, "Failed - Had to add pressure", which an AlwaysControl valve takes).
+    ''' </summary>
+    Public ReadOnly Property ValveAddedPressure() As Boolean
+        Get
+            Return Parent IsNot Nothing AndAlso Parent.ModelStatus = 11
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Whether the valve lost control and failed closed or open (the junction's ModelStatus 5 or 6).
+    ''' </summary>
+    Public ReadOnly Property ValveFailed() As Boolean
+        Get
+            Return Parent IsNot Nothing AndAlso (Parent.ModelStatus = 5 Or Parent.ModelStatus = 6)
+        End Get
+    End Property
 
     ''' <summary>
     ''' The loss factor K of the fully open valve: its K, or from its fully open Cv and the inlet

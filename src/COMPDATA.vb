@@ -19,7 +19,8 @@ Public Module COMPDATA
         objtypeJctBranch = 1
         objtypeTank = 2
         objtypeJctFlowKnown = 3
-        objtypeValve = 8
+        ' The valve-summary output that ChkControlValveRange reads as the valve's open fraction
+        objtypeValve = OutputDataTypeEnum.outDataDavg
         objtypeIsoVlv = 8
         objtypeCntlVlv = 9
         objtypeCV = 10

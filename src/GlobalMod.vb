@@ -643,8 +643,10 @@ Public Module GlobalMod
     Public Enum PipeEndEnum
         UpstreamPipeEnd = 1
         DownstreamPipeEnd = 2
-        fromNode = 1
-        toNode = 2
+        ' Seen from a junction: the end of the pipe the flow comes in by (its downstream end) and
+        ' the end of the pipe it leaves by (its upstream end)
+        fromNode = 2
+        toNode = 1
         pipeendInput = 1
     End Enum
 
@@ -697,9 +699,9 @@ Public Module GlobalMod
     Public Enum CVFailedCause
         CVFailedNone = 0
         CVFailedInletAddPressureNeeded = 1
-        CVFailedOutletAddPressureNeeded = 2
-        CVFailedInletBacklowPressureDrops = 3
-        CVFailedInletBacklowAddPressureNeeded = 4
+        CVFailedInletBacklowPressureDrops = 2
+        CVFailedInletBacklowAddPressureNeeded = 3
+        CVFailedOutletAddPressureNeeded = 4
         CVFailedOutletBackflowPressureDrops = 5
         CVFailedOutletBackflowAddPressureNeeded = 6
         CVFailedSonicWhenFullyOpen = 7

@@ -260,7 +260,8 @@ Public Module JUNCTION
     End Enum
 
     Public Enum compControlEnum
-        controlControlValve = 1
+        ' NumberOfComponentTypes counts junctions by junction type: control valves are type 9
+        controlControlValve = 9
         controlPump = 2
         controlPRV = 3
         controlPSV = 4
@@ -317,10 +318,11 @@ Public Module JUNCTION
         Closed = 1
     End Enum
 
+    ' A control valve controls in ValveState 0, the state ClearModelStatus gives it
     Public Enum VALVESTATE
         Open = 0
         Closed = 1
-        Controlling = 2
+        Controlling = 0
     End Enum
 
     Public Enum CValveState

@@ -230,8 +230,9 @@ Partial Module SOLVMOD2
         BranchLeg = 3
     End Enum
 
+    ' The column of JctConstant holding a junction's fixed K (SetJctLossData writes column 0)
     Public Enum e_JndataColIndex
-        KData = 1
+        KData = 0
     End Enum
 
     Public Enum e_ExitStatus

@@ -184,4 +184,49 @@ Public Class RunModelTests
         Assert.Equal(0, PagesAfter)
     End Sub
 
+    <Fact>
+    Public Sub ControlValveHoldsItsSetPointOrReportsItsShortfallFromItsK()
+        ' Tank 30 psia - pipe 1 - PRV junction 3 (K 5 fully open, set by its control value) - pipe 2 - tank 15 psia
+        Dim T As Char = ControlChars.Tab
+        Dim File As String = TestProgram.TwoTankFile(30, 15, 100, 0.25, 0.00015)
+        Dim Lines As List(Of String) = IO.File.ReadAllLines(File).ToList
+        Lines(Lines.IndexOf("NumberOfJunctions = 2")) = "NumberOfJunctions = 3"
+        Lines.Insert(Lines.IndexOf("[PIPES]") - 1, "Junction 3 = Number=3" & T & "JctType=9" & T & "Data.ValveType=0" & T & "Data.ControlType=1" & T & "Data.ControlValue=20" & T & "Data.ControlUnits=psia" & T & "Data.LossType=1" & T & "Data.FullOpenLoss=5" & T & "Data.AlwaysControl=True")
+        Lines(Lines.IndexOf("NumberOfPipes = 1")) = "NumberOfPipes = 2"
+        Lines(Lines.Count - 1) = Lines(Lines.Count - 1).Replace("Downstream=2", "Downstream=3")
+        Lines.Add("Pipe 2 = Number=2" & T & "Upstream=3" & T & "Downstream=2" & T & "LengthTotalFeet=100" & T & "IDFeet=0.25" & T & "RoughnessFeet=0.00015")
+        IO.File.WriteAllLines(File, Lines)
+        Dim Message As String = "", Runs As New List(Of String()), Warnings As New List(Of String)
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(1)
+                Assert.True(READMOD.ReadModelFile(File, Message), Message)
+                ' PRV at 20 and 22 psia, at 22 again without AlwaysControl, then a PSV at 22 psia
+                For Each Run As Integer() In {({0, 20, 1}), ({0, 22, 1}), ({0, 22, 0}), ({1, 22, 1})}
+                    JctObj(3).JControlValve.ValveType = Run(0)
+                    JctObj(3).JControlValve.ControlValue = Run(1)
+                    JctObj(3).JControlValve.AlwaysControl = Run(2) = 1
+                    SolveMod.StartSolver()
+                    Dim Pipes As AFTGrid = FORMOutput.GRD_PipeOutput
+                    ' Pipe 2's static inlet pressure, the flow, the valve's drop (pipe 1 outlet - pipe 2 inlet)
+                    Runs.Add({Cell(Pipes, 2, "P Static Inlet"), Cell(Pipes, 1, "Mass Flow Rate"), CStr(CDbl(Cell(Pipes, 1, "P Stag. Outlet")) - CDbl(Cell(Pipes, 2, "P Stag. Inlet")))})
+                    Warnings.Add(String.Join("|", FORMOutput.LST_GeneralWarnings.Items.Cast(Of Object)))
+                Next
+            End Sub))
+        ' 20 psia is reached: the valve holds the static pressure at its outlet
+        Assert.Equal({"20.00", "No Warnings"}, {Runs(0)(0), Warnings(0)})
+        ' 22 psia is not: fully open the valve drops K m^2 / (2 rho A^2) at 1.454 lbm/sec (air at
+        ' pipe 1's outlet, 24.10 psia and 524.9 deg. R: rho = 0.12407 lbm/ft3; A = pi/4 0.25^2 ft2),
+        ' 3.816 psid, where it drops 2.03: short by 1.786 psid
+        Dim Area As Double = Math.PI / 4 * 0.25 ^ 2
+        Dim Shortfall As Double = 5 * CDbl(Runs(1)(1)) ^ 2 / (2 * 0.12407 * Area ^ 2) / (32.174 * 144) - CDbl(Runs(1)(2))
+        Assert.Equal(1.786, Shortfall, 2)
+        Assert.Contains("J3 PRV added pressure = 1.786 psid, Pressure loss when valve is fully open = 3.816, Actual pressure loss = 2.030", Warnings(1))
+        ' Without AlwaysControl it fails open and drops the same K m^2 / (2 rho A^2), 3.33 psid at 1.377 lbm/sec (rho 0.12745)
+        Assert.Contains("***WARNING*** PRV could not control pressure at Junction 3", Warnings(2))
+        Assert.Equal(5 * CDbl(Runs(2)(1)) ^ 2 / (2 * 0.12745 * Area ^ 2) / (32.174 * 144), CDbl(Runs(2)(2)), 1)
+        ' A PSV holding 22 psia at its inlet would have to raise the pressure: it reports what it adds
+        Assert.Contains("***CRITICAL WARNING*** J3 PSV added pressure = ", Warnings(3))
+    End Sub
+
 End Class
