@@ -54,6 +54,11 @@ Friend Module TestProgram
             t.SetApartmentState(ApartmentState.STA)
             t.Start()
             Ready.WaitOne()
+            ' The loop ends before the test domain goes, so that Mono's Windows Forms is not torn down under it
+            AddHandler AppDomain.CurrentDomain.DomainUnload, Sub()
+                                                                 UI.BeginInvoke(New MethodInvoker(AddressOf Application.ExitThread))
+                                                                 t.Join(10000)
+                                                             End Sub
         End If
         Dim ErrorText As String = ""
         Dim Done As New ManualResetEvent(False)
@@ -255,31 +260,22 @@ Public Class ModelFileTests
     End Sub
 
     <Fact>
-    Public Sub ChangeDemoOptionStartsANewModel()
+    Public Sub NoModelIsSavedInTheExamplesFolderAndChangeDemoOptionStartsANewModel()
+        Dim Before As String = IO.File.ReadAllText(TestProgram.Example("Three Tanks with Losses"))
         Assert.Equal("", TestProgram.Run(
             Sub()
                 TestProgram.SetUp(2)
                 Assert.True(READMOD.OpenModelFile(TestProgram.Example("Three Tanks with Losses")))
+                PipeObj(1).LengthTotalFeet = 150
+                WRITEMOD.SaveProjectDialog(Nothing)
                 TestProgram.Chosen = 1
                 FORMMDI.tb_Help_ChangeDemoOption.PerformClick()
             End Sub))
-        Assert.Equal(1, DemoType)
-        Assert.Equal(0, MaxPipeIndex)
-        Assert.Equal("Untitled", ProjectName)
-    End Sub
-
-    <Fact>
-    Public Sub NoModelIsSavedInTheExamplesFolder()
-        Dim Before As String = IO.File.ReadAllText(TestProgram.Example("Two Tanks and a Branch"))
-        Assert.Equal("", TestProgram.Run(
-            Sub()
-                TestProgram.SetUp(2)
-                Assert.True(READMOD.OpenModelFile(TestProgram.Example("Two Tanks and a Branch")))
-                PipeObj(1).LengthTotalFeet = 150
-                WRITEMOD.SaveProjectDialog(Nothing)
-            End Sub))
         Assert.Equal({AFTAppName}, TestProgram.Answered.ToArray)
-        Assert.Equal(Before, IO.File.ReadAllText(TestProgram.Example("Two Tanks and a Branch")))
+        Assert.Equal(Before, IO.File.ReadAllText(TestProgram.Example("Three Tanks with Losses")))
+        ' Option 1 on a new untitled model: the 3-pipe model opened under option 2 is gone
+        Assert.Equal({1, 0}, {DemoType, MaxPipeIndex})
+        Assert.Equal("Untitled", ProjectName)
     End Sub
 
 End Class
