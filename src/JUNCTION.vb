@@ -260,13 +260,14 @@ Public Module JUNCTION
     End Enum
 
     Public Enum compControlEnum
-        ' NumberOfComponentTypes counts junctions by junction type: control valves are type 9
+        ' NumberOfComponentTypes counts junctions by junction type: control valves are type 9,
+        ' compressors/fans 17, separators 19
         controlControlValve = 9
-        controlPump = 2
+        controlPump = 17
         controlPRV = 3
         controlPSV = 4
         controlJetPump = 5
-        controlSeparator = 6
+        controlSeparator = 19
     End Enum
 
     ' Relief valve types
