@@ -71,7 +71,7 @@ Public Class GISImportTests
                     Sub()
                         If Done < Steps.Length AndAlso Steps(Done)() Then Done += 1
                         If (Now - Started).TotalSeconds > 60 Then
-                            Err = "Stuck at step " & Done & ": " & String.Join(", ", Application.OpenForms.Cast(Of Form).Select(Function(f) f.GetType.Name & "/" & f.Visible & "/" & f.Modal & "/" & If(TypeOf f Is GISMainForm, CType(f, GISMainForm).GISFileGrid.Rows, -1)))
+                            Err = "Stuck at step " & Done
                             For Each f As Form In Application.OpenForms.Cast(Of Form).Reverse.Where(Function(x) x.TopLevel AndAlso x IsNot FORMMDI).ToList
                                 f.Close()
                             Next

@@ -54,7 +54,7 @@ Friend Module TestProgram
             t.SetApartmentState(ApartmentState.STA)
             t.Start()
             Ready.WaitOne()
-            ' The loop ends before the test domain goes, so that Mono's Windows Forms is not torn down under it
+            ' The loop ends before the test domain unloads (Mono's finalization would time out)
             AddHandler AppDomain.CurrentDomain.DomainUnload, Sub()
                                                                  UI.BeginInvoke(New MethodInvoker(AddressOf Application.ExitThread))
                                                                  t.Join(10000)
@@ -273,7 +273,7 @@ Public Class ModelFileTests
             End Sub))
         Assert.Equal({AFTAppName}, TestProgram.Answered.ToArray)
         Assert.Equal(Before, IO.File.ReadAllText(TestProgram.Example("Three Tanks with Losses")))
-        ' Option 1 on a new untitled model: the 3-pipe model opened under option 2 is gone
+        ' Option 1 on a new untitled model: the 3 pipes are gone
         Assert.Equal({1, 0}, {DemoType, MaxPipeIndex})
         Assert.Equal("Untitled", ProjectName)
     End Sub

@@ -119,7 +119,7 @@ Public Class PumpSuggestTests
                 Form.BTN_Search.PerformClick()
                 WithoutBEP = Names(Form)
             End Sub)
-        ' Rise / basis rise, folded to at most 1: CF-14 4.8/4 -> 0.833, RB-75 (mass flow curve)
+        ' Rise / basis rise, at most 1: CF-14 4.8/4 -> 0.833, RB-75 (mass flow curve)
         ' 0.1606 psid / 0.1445 -> 0.900, RB-4 (data points) 4.4/4 -> 0.909, CF-12 4.2/4 -> 0.952.
         Assert.Equal({"Centrifugal Fan CF-14", "Ring Blower RB-75", "Radial Blower RB-4", "Centrifugal Fan CF-12"}, ByRise)
         ' Basis flow / best efficiency flow: RB-4 1000/1300, RB-75 75/80 lbm/min, CF-12 1000/1050, CF-14 1000/1000.

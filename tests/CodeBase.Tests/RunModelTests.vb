@@ -215,9 +215,8 @@ Public Class RunModelTests
             End Sub))
         ' 20 psia is reached: the valve holds the static pressure at its outlet
         Assert.Equal({"20.00", "No Warnings"}, {Runs(0)(0), Warnings(0)})
-        ' 22 psia is not: fully open the valve drops K m^2 / (2 rho A^2) at 1.454 lbm/sec (air at
-        ' pipe 1's outlet, 24.10 psia and 524.9 deg. R: rho = 0.12407 lbm/ft3; A = pi/4 0.25^2 ft2),
-        ' 3.816 psid, where it drops 2.03: short by 1.786 psid
+        ' 22 psia is not: fully open the valve drops K m^2 / (2 rho A^2), rho = 0.12407 lbm/ft3 at
+        ' pipe 1's outlet, 3.816 psid, where it drops 2.03: short by 1.786 psid
         Dim Area As Double = Math.PI / 4 * 0.25 ^ 2
         Dim Shortfall As Double = 5 * CDbl(Runs(1)(1)) ^ 2 / (2 * 0.12407 * Area ^ 2) / (32.174 * 144) - CDbl(Runs(1)(2))
         Assert.Equal(1.786, Shortfall, 2)
@@ -225,7 +224,7 @@ Public Class RunModelTests
         ' Without AlwaysControl it fails open and drops the same K m^2 / (2 rho A^2), 3.33 psid at 1.377 lbm/sec (rho 0.12745)
         Assert.Contains("***WARNING*** PRV could not control pressure at Junction 3", Warnings(2))
         Assert.Equal(5 * CDbl(Runs(2)(1)) ^ 2 / (2 * 0.12745 * Area ^ 2) / (32.174 * 144), CDbl(Runs(2)(2)), 1)
-        ' A PSV holding 22 psia at its inlet would have to raise the pressure: it reports what it adds
+        ' A PSV holding 22 psia at its inlet would have to add pressure: it reports it
         Assert.Contains("***CRITICAL WARNING*** J3 PSV added pressure = ", Warnings(3))
     End Sub
 

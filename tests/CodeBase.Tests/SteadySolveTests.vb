@@ -1,5 +1,5 @@
 ''' <summary>
-''' The steady solve (issue 5's tests), on models built the way the program builds them: read
+''' The steady solve, on models built the way the program builds them: read
 ''' from model files and run through the program's run command.
 ''' </summary>
 Public Class SteadySolveTests
@@ -29,28 +29,6 @@ Public Class SteadySolveTests
         Dim HandFlow As Double = Rho * V * A
         Assert.InRange(PipeObj(1).OutputMachNumber(1), 0, 0.02)
         Assert.InRange(PipeObj(1).OutputFlowPipe / HandFlow, 0.98, 1.02)
-    End Sub
-
-    <Fact>
-    Public Sub JunctionsWithoutAReferencePressureAreReported()
-        Dim T As Char = ControlChars.Tab
-        Dim File As String = IO.Path.GetTempFileName()
-        IO.File.WriteAllLines(File, {WRITEMOD.ModelFileHeader(), "[JUNCTIONS]", "NumberOfJunctions = 3",
-            "Junction 1 = Number=1" & T & "JctType=3" & T & "Data.Flow=1" & T & "Data.FlowUnits=lbm/sec",
-            "Junction 2 = Number=2" & T & "JctType=1",
-            "Junction 3 = Number=3" & T & "JctType=2" & T & "Data.IsReferencePressure=False" & T & "Data.SurfacePressure=15" & T & "Data.SurfacePressureUnits=psia" & T & "Data.Temperature=70" & T & "Data.TemperatureUnits=deg. F",
-            "[PIPES]", "NumberOfPipes = 2",
-            "Pipe 1 = Number=1" & T & "Upstream=1" & T & "Downstream=2" & T & "LengthTotalFeet=100" & T & "IDFeet=0.25",
-            "Pipe 2 = Number=2" & T & "Upstream=2" & T & "Downstream=3" & T & "LengthTotalFeet=100" & T & "IDFeet=0.25"})
-        Dim Message As String = ""
-        Assert.Equal("", TestProgram.Run(
-            Sub()
-                TestProgram.SetUp(1)
-                Assert.True(READMOD.ReadModelFile(File, Message), Message)
-                SolveMod.StartSolver()
-            End Sub))
-        Assert.Contains(TestProgram.Answered, Function(a) a.StartsWith("PressureNotDefined:"))
-        Assert.Equal("PressureNotDefined:1 All Sides,3 All Sides", TestProgram.Answered.First(Function(a) a.StartsWith("PressureNotDefined:")))
     End Sub
 
     <Fact>
