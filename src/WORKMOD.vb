@@ -14,7 +14,7 @@ Public Module WORKMOD
     End Sub
 
     ''' <summary>
-    ''' An empty "Untitled" model with the settings a new model gets.
+    ''' An empty "Untitled" model with the settings a new model gets; the old model's results are cleared.
     ''' </summary>
     Public Sub SetupNewProject()
         InitializeProjectObjects()
@@ -23,6 +23,7 @@ Public Module WORKMOD
         ProjectDir = CurDir()
         ProjectPathName = ""
         ModelSavedFlag = True
+        GRAPHICS.ClearOutputWindows(True, True, True, True, True)
         FORMMDI.Text = AFTAppName & " - " & ProjectName
     End Sub
 

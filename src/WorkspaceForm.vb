@@ -243,6 +243,7 @@ Partial Public Class WorkspaceForm
         End If
         Popup.lblDesc.Text = String.Join(vbCrLf, Lines)
         Popup.AutoSizeMode = AutoSizeMode.GrowAndShrink
+        Popup.lblDesc.MinimumSize = New Size(Popup.lblTitle.PreferredWidth, 0)
         Popup.StartPosition = FormStartPosition.Manual
         Popup.Location = ScreenPt
         Popup.Show(TryCast(TopLevelControl, Form))

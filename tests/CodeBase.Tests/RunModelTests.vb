@@ -173,14 +173,14 @@ Public Class RunModelTests
                 SolveMod.StartSolver()
                 PagesBefore = FORMOutput.TAB_PipeOutput.TabPages.Count
                 Assert.True(READMOD.ReadModelFile(Isolated, Message), Message)
+                PagesAfter = FORMOutput.TAB_PipeOutput.TabPages.Count + FORMOutput.TAB_JunctionOutput.TabPages.Count + FORMOutput.LST_GeneralOutput.Items.Count
                 SolveMod.StartSolver()
-                PagesAfter = FORMOutput.TAB_PipeOutput.TabPages.Count + FORMOutput.TAB_JunctionOutput.TabPages.Count
             End Sub))
         Assert.Equal(2, PagesBefore)
         ' The form lists the group's junctions, Copy puts the list on the clipboard, OK closes it
         Assert.Equal({"Iterate", "PressureNotDefined:3 All Sides,4 All Sides"}, TestProgram.Answered.Take(2).ToArray)
         Assert.Contains("3" & vbTab & " Loose End" & vbTab & " All Sides", TestProgram.Answered(2))
-        ' The first model's tables are gone
+        ' Reading the second model took the first model's tables and list away
         Assert.Equal(0, PagesAfter)
     End Sub
 
