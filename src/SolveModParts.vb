@@ -95,19 +95,29 @@ Partial Module SolveMod
         Dim JctDone() As Boolean
         Dim J As Integer, N As Integer, PipeIndex As Integer, Pass As Integer, LegIndex As Integer
         Dim Reverse As Boolean = False
+        ' A tank (pressure boundary) with two or more pipes ends every leg at it: its pipes are
+        ' held from the walks, and legs start from it along them before any other.
+        Dim Holds As Func(Of Integer, Boolean) = Function(x) JctObj(x).NumberOfPipes > 1 AndAlso IsJctAPressTypeBoundary(x)
+        Dim Held(MaxPipeIndex) As Boolean
 
         ClearSolverLegObjs()
-        ReDim PipeDone(MaxPipeIndex)
         ReDim JctDone(MaxJctIndex)
+        For J = 1 To MaxJctIndex
+            For N = 1 To JctObj(J).NumberOfPipes
+                If Holds(J) Then Held(JctObj(J).PipeIndex(N)) = True
+            Next N
+        Next J
+        PipeDone = CType(Held.Clone(), Boolean())
 
         For Pass = 1 To 2
             ' Pass 1 takes open pipes only, so a leg never starts in a closed pipe while an open
             ' one could carry it.
-            For J = 1 To MaxJctIndex
-                If JctObj(J).NumberOfPipes <> 2 OrElse JctAtLegEndPoint(J, IncludeClosed) <> 0 Then
+            For Each J In Enumerable.Range(1, MaxJctIndex).OrderBy(Function(x) Not Holds(x))
+                If JctObj(J).NumberOfPipes <> 2 OrElse JctAtLegEndPoint(J, IncludeClosed) <> 0 OrElse Holds(J) Then
                     For N = 1 To JctObj(J).NumberOfPipes
                         PipeIndex = JctObj(J).PipeIndex(N)
-                        If PipeIndex > 0 AndAlso Not PipeDone(PipeIndex) AndAlso (Pass = 2 OrElse PipeObj(PipeIndex).PipeClosedBy = "") Then
+                        If PipeIndex > 0 AndAlso (Not PipeDone(PipeIndex) OrElse Held(PipeIndex) And Holds(J)) AndAlso (Pass = 2 OrElse PipeObj(PipeIndex).PipeClosedBy = "") Then
+                            Held(PipeIndex) = False
                             CreateLegsRecursive(J, PipeIndex, PipeDone, JctDone, IncludeClosed, Reverse)
                         End If
                     Next N

@@ -127,6 +127,36 @@ Public Class RunModelTests
     End Sub
 
     <Fact>
+    Public Sub TankWithTwoPipesHoldsItsPressureAndFeedsBoth()
+        ' Tank 1 at 20 psia feeds pipe 1 to tank 2 at 15 psia and pipe 2 to tank 3 at 16 psia
+        Dim T As Char = ControlChars.Tab
+        Dim Lines As List(Of String) = IO.File.ReadAllLines(TestProgram.TwoTankFile(20, 15, 100, 0.25, 0.00015)).ToList
+        Lines(Lines.IndexOf("NumberOfJunctions = 2")) = "NumberOfJunctions = 3"
+        Lines.Insert(Lines.IndexOf("[PIPES]") - 1, "Junction 3 = Number=3" & T & "JctType=2" & T & "Data.SurfacePressure=16" & T & "Data.SurfacePressureUnits=psia" & T & "Data.Temperature=70" & T & "Data.TemperatureUnits=deg. F")
+        Lines(Lines.IndexOf("NumberOfPipes = 1")) = "NumberOfPipes = 2"
+        Lines.Add("Pipe 2 = Number=2" & T & "Upstream=1" & T & "Downstream=3" & T & "LengthTotalFeet=100" & T & "IDFeet=0.25")
+        Dim File As String = IO.Path.Combine(IO.Path.GetTempPath(), "two-pipe-tank.mdl")
+        IO.File.WriteAllLines(File, Lines)
+        Dim Pipes As AFTGrid = Nothing, Jcts As AFTGrid = Nothing
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(2)
+                Assert.True(READMOD.OpenModelFile(File))
+                SolveMod.StartSolver()
+                Pipes = FORMOutput.GRD_PipeOutput
+                Jcts = FORMOutput.GRDLST_JunctionOutput(0)
+            End Sub))
+        Assert.Equal({"20.00", "20.00", "20.00"}, {Cell(Jcts, 1, "P Stag. Inlet"), Cell(Pipes, 1, "P Stag. Inlet"), Cell(Pipes, 2, "P Stag. Inlet")})
+        ' Both leave it: isothermal flow at Z = 0.7 with option 2's preset f (0.10 pipe 1, 0.08 pipe 2),
+        ' m^2 = A^2 gc (P1^2 - P2^2) / (Z R T (f L/D + 2 ln(P1/P2))), 0.592 and 0.601 lbm/sec
+        For Each Pipe As Integer() In {({1, 15, 10}), ({2, 16, 8})}
+            Dim P1 As Double = 20 * 144, P2 As Double = Pipe(1) * 144
+            Dim Hand As Double = Math.PI / 4 * 0.25 ^ 2 * Math.Sqrt(32.174 * (P1 ^ 2 - P2 ^ 2) / (0.7 * 53.35 * 529.67 * (Pipe(2) * 100 / 25 + 2 * Math.Log(P1 / P2))))
+            Assert.InRange(CDbl(Cell(Pipes, Pipe(0), "Mass Flow Rate")) / Hand, 0.99, 1.0)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub RunStoppedAtItsIterationLimitIsShownWithAWarning()
         Dim File As String = TestProgram.TwoTankFile(20, 15, 100, 0.25, 0.00015)
         Dim Lines As List(Of String) = IO.File.ReadAllLines(File).ToList
