@@ -279,6 +279,21 @@ Public Class CJctCommon
     End Property
 
     ''' <summary>
+    ''' Connects the pipe Signed (as PipeIndexSigned) to the junction: a pipe entering it goes after
+    ''' the entering pipes and before the leaving ones, as the solver takes a two-pipe junction's
+    ''' first pipe as its inlet; a pipe leaving it goes last.
+    ''' </summary>
+    Public Sub ConnectPipe(ByVal Signed As Integer)
+        NumberOfPipes += 1
+        Dim n As Integer = NumberOfPipes
+        Do While Signed > 0 AndAlso n > 1 AndAlso PipeIndexSigned(n - 1) < 0
+            PipeIndexSigned(n) = PipeIndexSigned(n - 1)
+            n -= 1
+        Loop
+        PipeIndexSigned(n) = Signed
+    End Sub
+
+    ''' <summary>
     ''' The design alert set IDs of the junction (1 to NumDesignAlerts).
     ''' </summary>
     Default Public Property DesignAlertSetID(ByVal Index As Integer) As Integer

@@ -199,8 +199,7 @@ Public Module READMOD
                     Dim JctNumber As Integer = CInt(RecordNumber(Data, Key))
                     Dim J As Integer = Jcts.FindIndex(Function(jj) jj.Number = JctNumber) + 1
                     If J = 0 Then Throw New FormatException("Pipe " & Pipe.Number & " connects to junction " & JctNumber & ", which the model does not have.")
-                    Jcts(J - 1).NumberOfPipes += 1
-                    Jcts(J - 1).PipeIndexSigned(Jcts(J - 1).NumberOfPipes) = If(Key = "Upstream", -1, 1) * (Pipes.Count + 1)
+                    Jcts(J - 1).ConnectPipe(If(Key = "Upstream", -1, 1) * (Pipes.Count + 1))
                     If Key = "Upstream" Then Pipe.UpstreamJctIndex = J Else Pipe.DownstreamJctIndex = J
                 Next
                 If Pipes.Exists(Function(pp) pp.Number = Pipe.Number) Then Throw New FormatException("Pipe " & Pipe.Number & " is given twice.")

@@ -139,14 +139,8 @@ Partial Public Class WorkspaceForm
                 .UpstreamJctIndex = FirstJct + NewJcts.IndexOf(PipeEnds(i)(0))
                 .DownstreamJctIndex = FirstJct + NewJcts.IndexOf(PipeEnds(i)(1))
                 ' At a junction a pipe arriving is listed with its index, one leaving it negated
-                With JctObj(.UpstreamJctIndex)
-                    .NumberOfPipes += 1
-                    .PipeIndexSigned(.NumberOfPipes) = -MaxPipeIndex
-                End With
-                With JctObj(.DownstreamJctIndex)
-                    .NumberOfPipes += 1
-                    .PipeIndexSigned(.NumberOfPipes) = MaxPipeIndex
-                End With
+                JctObj(.UpstreamJctIndex).ConnectPipe(-MaxPipeIndex)
+                JctObj(.DownstreamJctIndex).ConnectPipe(MaxPipeIndex)
                 .SetEndElevationsToJcts()
             End With
         Next

@@ -157,6 +157,25 @@ Public Class RunModelTests
     End Sub
 
     <Fact>
+    Public Sub FanFlowDoesNotDependOnTheOrderOfThePipeRecords()
+        ' The fan example with its pipe records swapped: the fan's first pipe in the file leaves it
+        Dim Example As String = TestProgram.Example("Fan Between Two Tanks"), Swapped As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllLines(Swapped, IO.File.ReadAllLines(Example).Select(Function(l) l.Replace("Pipe 1 =", "Pipe 0 =").Replace("Pipe 2 =", "Pipe 1 =").Replace("Pipe 0 =", "Pipe 2 =")))
+        Dim Message As String = "", Flows As New List(Of Double)
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                ' Option 1: option 2 presets each pipe's friction factor by its place in the file
+                TestProgram.SetUp(1)
+                For Each File As String In {Example, Swapped}
+                    Assert.True(READMOD.ReadModelFile(File, Message), Message)
+                    SolveMod.StartSolver()
+                    Flows.Add(PipeObj(1).OutputFlowPipe)
+                Next
+            End Sub))
+        Assert.Equal(Flows(0), Flows(1), 6)
+    End Sub
+
+    <Fact>
     Public Sub RunStoppedAtItsIterationLimitIsShownWithAWarning()
         Dim File As String = TestProgram.TwoTankFile(20, 15, 100, 0.25, 0.00015)
         Dim Lines As List(Of String) = IO.File.ReadAllLines(File).ToList
