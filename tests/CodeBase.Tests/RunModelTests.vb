@@ -158,20 +158,22 @@ Public Class RunModelTests
 
     <Fact>
     Public Sub FanFlowDoesNotDependOnTheOrderOfThePipeRecords()
-        ' The fan example with its pipe records swapped: the fan's first pipe in the file leaves it
-        Dim Example As String = TestProgram.Example("Fan Between Two Tanks"), Swapped As String = IO.Path.GetTempFileName()
+        ' The fan example with its pipe records swapped (a copy beside it): the fan's first pipe in the file leaves it
+        Dim Example As String = TestProgram.Example("Fan Between Two Tanks"), Swapped As String = TestProgram.Example("Swapped")
         IO.File.WriteAllLines(Swapped, IO.File.ReadAllLines(Example).Select(Function(l) l.Replace("Pipe 1 =", "Pipe 0 =").Replace("Pipe 2 =", "Pipe 1 =").Replace("Pipe 0 =", "Pipe 2 =")))
-        Dim Message As String = "", Flows As New List(Of Double)
-        Assert.Equal("", TestProgram.Run(
+        Dim Flows As New List(Of Double)
+        ' Option 3: option 2 presets each pipe's friction factor by its place in the file
+        Dim Failure As String = TestProgram.Run(
             Sub()
-                ' Option 1: option 2 presets each pipe's friction factor by its place in the file
-                TestProgram.SetUp(1)
+                TestProgram.SetUp(3)
                 For Each File As String In {Example, Swapped}
-                    Assert.True(READMOD.ReadModelFile(File, Message), Message)
+                    Assert.True(READMOD.OpenModelFile(File))
                     SolveMod.StartSolver()
                     Flows.Add(PipeObj(1).OutputFlowPipe)
                 Next
-            End Sub))
+            End Sub)
+        IO.File.Delete(Swapped)
+        Assert.Equal("", Failure)
         Assert.Equal(Flows(0), Flows(1), 6)
     End Sub
 
