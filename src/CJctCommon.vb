@@ -9,7 +9,6 @@ Public Class CJctCommon
     Public Enum JctTypeEnum
         jctTypeBranch = 1
         jctNORMAL = 1
-        JctTypeMixing = 1
         jctSOURCE = 3
         jctTypeTank = 2
         jctTypeReservoir = 2
@@ -33,6 +32,7 @@ Public Class CJctCommon
         jcttypeRodBaffle = 84
         jcttypeStart = 85
         jcttypeUserModel = 86
+        JctTypeMixing = 87
     End Enum
 
     Public Enum JunctionTypeEnum
@@ -569,6 +569,13 @@ Public Class CJctCommon
         End With
         With JSpray
             If UnitsExist(.ExitPressureUnits) Then .ExitPressureSolver = ConvertPressure(.ExitPressure, .ExitPressureUnits, "", -1)
+        End With
+        ' A control valve's failure actions (0 open, 1 closed; open by default) and its set volume
+        ' flow (ControlType 0) in ft3/sec
+        With JControlValve
+            .FailureActionInletSolver = If(.UseDefaultFailureAction, 0, .FailureActionInlet)
+            .FailureActionOutletSolver = If(.UseDefaultFailureAction, 0, .FailureActionOutlet)
+            If .ControlType = 0 And UnitsExist(.ControlUnits) Then .FlowControlSteady = CSng(.ControlValue * Convert_To_CFS(.ControlUnits))
         End With
     End Sub
 

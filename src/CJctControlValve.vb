@@ -30,11 +30,12 @@ Public Class CJctControlValve
     End Property
 
     ''' <summary>
-    ''' Whether the valve lost control and failed closed or open (the junction's ModelStatus 5 or 6).
+    ''' Whether the valve lost control and failed closed or open (the junction's ModelStatus 5 or 6;
+    ''' a steady run leaves a valve that failed closed at 3, closed by itself).
     ''' </summary>
     Public ReadOnly Property ValveFailed() As Boolean
         Get
-            Return Parent IsNot Nothing AndAlso (Parent.ModelStatus = 5 Or Parent.ModelStatus = 6)
+            Return Parent IsNot Nothing AndAlso (Parent.ModelStatus = 5 Or Parent.ModelStatus = 6 Or (Parent.ModelStatus = 3 AndAlso IsObjClosedByItself(COMPDATA.objtypesEnum.objtypeJct, Parent.Number, Parent.JctClosedBy)))
         End Get
     End Property
 

@@ -28,13 +28,14 @@ Public Class CLegObject
 
     ''' <summary>
     ''' The order in which leg flows are settled; a leg fed by others takes the lowest group of
-    ''' its feeders, so leggroupUnknown is the largest.
+    ''' its feeders, so leggroupUnknown is the largest. Summed and dependent legs are settled with
+    ''' the variable ones (ReCalcFlowGroups from leggroupDependent to leggroupInflow).
     ''' </summary>
     Public Enum leggroupEnum
         leggroupClosed = 0
         leggroupSummed = 1
         leggroupSetExternal = 2
-        leggroupDependent = 2
+        leggroupDependent = 1
         leggroupVariable = 3
         leggroupInflow = 3
         leggroupOutflow = 4

@@ -371,11 +371,12 @@ Public Module JUNCTION
         massflow = 4
     End Enum
 
-    ' Pump control types (JPump.ControlType): 0 discharge pressure, 1 suction pressure, 2 flow
+    ' The control valve control type (JControlValve.ControlType) of a set volume flow
     Public Enum ControlEnum
-        ControlFLOW = 2
+        ControlFLOW = 0
     End Enum
 
+    ' Pump control types (JPump.ControlType): 0 discharge pressure, 1 suction pressure, 2 flow
     Public Enum PumpControlTypeEnum
         ControlTypeFlowrate = 2
     End Enum

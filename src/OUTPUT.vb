@@ -406,13 +406,22 @@ Public Module OUTPUT
         AddParam(COMPDATA.PipeInternalParams, 5, "P Stag.", 6)
         AddParam(COMPDATA.PipeInternalParams, 8, "Mach #", -1)
         AddParam(COMPDATA.PipeInternalParams, 9, "Velocity", 3)
+        ' The valve and tank summary parameters shown by default (their IDs as GetValveSumOutputVars
+        ' and GetTankSumOutputVars read them)
+        AddParam(COMPDATA.ValveSumOutputParams, 1, "Mass Flow Rate", 5)
+        AddParam(COMPDATA.ValveSumOutputParams, 2, "dP Stag. Total", 11)
+        AddParam(COMPDATA.ValveSumOutputParams, 4, "P Static Inlet", 6)
+        AddParam(COMPDATA.ValveSumOutputParams, 5, "P Static Outlet", 6)
+        AddParam(COMPDATA.TankSumOutputParams, 5, "Pressure", 6)
+        AddParam(COMPDATA.TankSumOutputParams, 13, "Temperature", 7)
+        AddParam(COMPDATA.TankSumOutputParams, 10, "Net Mass Flow", 5)
     End Sub
 
     ''' <summary>Adapts the slurry parameters to the slurry settings; slurry flow is not modelled here, so they stay as they are.</summary>
     Public Sub ChangeSlurryOutputParameters(ByVal Params() As COMPDATA.COutputParam)
     End Sub
 
-    ''' <summary>The pipe, junction and axial point tables a new model shows.</summary>
+    ''' <summary>The pipe, junction, axial point, valve summary and tank summary tables a new model shows.</summary>
     Public Sub SetDefaultOutputParameters()
         With COMPDATA.OutputData
             .SetDisplayOrder(.DisplayOrderPipe, .NumPipeParamsUsed, COMPDATA.PipeOutputParams,
@@ -420,6 +429,8 @@ Public Module OUTPUT
                  PipeMaxPressureDrop, PipeTempBeg, PipeTempEnd, PipeMachNumberBegin, PipeMachNumberEnd})
             .SetDisplayOrder(.DisplayOrderJct, .NumJctParamsUsed, COMPDATA.JctOutputParams, {3, 1, 14, 29})
             .SetDisplayOrder(.DisplayOrderPipeInternal, .NumPipeInternalParamsUsed, COMPDATA.PipeInternalParams, {1, 4, 5, 2, 3, 9, 8})
+            .SetDisplayOrder(.DisplayOrderValveSum, .NumValveSumParamsUsed, COMPDATA.ValveSumOutputParams, {1, 2, 4, 5})
+            .SetDisplayOrder(.DisplayOrderTankSum, .NumTankSumParamsUsed, COMPDATA.TankSumOutputParams, {5, 13, 10})
             OutputParameterOrder(0) = New List(Of Integer)
             OutputParameterOrder(1) = New List(Of Integer)
             For i As Integer = 1 To .NumPipeParamsUsed

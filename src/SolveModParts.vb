@@ -151,17 +151,23 @@ Partial Module SolveMod
     End Sub
 
     ''' <summary>
-    ''' Gives a pressure equation to every leg end junction whose pressure is not known:
-    ''' JctNumOfEqn(1..NEQNS) holds the junctions and each junction its JctEqnNumber.
+    ''' Gives a pressure equation to every leg end junction whose pressure is not known and that
+    ''' has a leg of variable flow (type below legtypeDependentIndirect, the legs ReduceEquations
+    ''' keeps an equation for): JctNumOfEqn(1..NEQNS) holds the junctions and each junction its
+    ''' JctEqnNumber.
     ''' </summary>
     Public Sub SetNEQNS()
-        Dim J As Integer
+        Dim J As Integer, N As Integer, Variable As Boolean
         NEQNS = 0
         ReDim JctNumOfEqn(MaxJctIndex)
         For J = 1 To MaxJctIndex
             With JctObj(J)
                 .JctEqnNumber = 0
-                If .NumLegsAtJct > 0 AndAlso Not IsKnownPressure(J) AndAlso Not IsSetToppingJct(J) Then
+                Variable = False
+                For N = 1 To .NumLegsAtJct
+                    If SolverLegObj(.LegsAtJct(N)).LegType < CLegObject.legtypeEnum.legtypeDependentIndirect Then Variable = True
+                Next N
+                If Variable AndAlso Not IsKnownPressure(J) AndAlso Not IsSetToppingJct(J) Then
                     NEQNS = NEQNS + 1
                     JctNumOfEqn(NEQNS) = J
                     .JctEqnNumber = NEQNS

@@ -184,19 +184,27 @@ Public Class RunModelTests
         Assert.Equal(0, PagesAfter)
     End Sub
 
-    <Fact>
-    Public Sub ControlValveHoldsItsSetPointOrReportsItsShortfallFromItsK()
-        ' Tank 30 psia - pipe 1 - PRV junction 3 (K 5 fully open, set by its control value) - pipe 2 - tank 15 psia
+    ''' <summary>
+    ''' A model file of tank P1 psia - pipe 1 - junction 3 (Jct3: its data, ";" between fields) - pipe 2 - tank 15 psia.
+    ''' </summary>
+    Private Shared Function ValveFile(ByVal P1 As Double, ByVal Jct3 As String) As String
         Dim T As Char = ControlChars.Tab
-        Dim File As String = TestProgram.TwoTankFile(30, 15, 100, 0.25, 0.00015)
+        Dim File As String = TestProgram.TwoTankFile(P1, 15, 100, 0.25, 0.00015)
         Dim Lines As List(Of String) = IO.File.ReadAllLines(File).ToList
         Lines(Lines.IndexOf("NumberOfJunctions = 2")) = "NumberOfJunctions = 3"
-        Lines.Insert(Lines.IndexOf("[PIPES]") - 1, "Junction 3 = Number=3" & T & "JctType=9" & T & "Data.ValveType=0" & T & "Data.ControlType=1" & T & "Data.ControlValue=20" & T & "Data.ControlUnits=psia" & T & "Data.LossType=1" & T & "Data.FullOpenLoss=5" & T & "Data.AlwaysControl=True")
+        Lines.Insert(Lines.IndexOf("[PIPES]") - 1, "Junction 3 = Number=3" & T & Jct3.Replace(";", T))
         Lines(Lines.IndexOf("NumberOfPipes = 1")) = "NumberOfPipes = 2"
         Lines(Lines.Count - 1) = Lines(Lines.Count - 1).Replace("Downstream=2", "Downstream=3")
         Lines.Add("Pipe 2 = Number=2" & T & "Upstream=3" & T & "Downstream=2" & T & "LengthTotalFeet=100" & T & "IDFeet=0.25" & T & "RoughnessFeet=0.00015")
         IO.File.WriteAllLines(File, Lines)
-        Dim Message As String = "", Runs As New List(Of String()), Warnings As New List(Of String)
+        Return File
+    End Function
+
+    <Fact>
+    Public Sub ControlValveHoldsItsSetPointOrReportsItsShortfallFromItsK()
+        ' PRV junction 3: K 5 fully open, set by its control value
+        Dim File As String = ValveFile(30, "JctType=9;Data.ValveType=0;Data.ControlType=1;Data.ControlValue=20;Data.ControlUnits=psia;Data.LossType=1;Data.FullOpenLoss=5;Data.AlwaysControl=True")
+        Dim Message As String = "", Runs As New List(Of String()), Warnings As New List(Of String), Summary As String() = Nothing
         Assert.Equal("", TestProgram.Run(
             Sub()
                 TestProgram.SetUp(1)
@@ -211,6 +219,11 @@ Public Class RunModelTests
                     ' Pipe 2's static inlet pressure, the flow, the valve's drop (pipe 1 outlet - pipe 2 inlet)
                     Runs.Add({Cell(Pipes, 2, "P Static Inlet"), Cell(Pipes, 1, "Mass Flow Rate"), CStr(CDbl(Cell(Pipes, 1, "P Stag. Outlet")) - CDbl(Cell(Pipes, 2, "P Stag. Inlet")))})
                     Warnings.Add(String.Join("|", FORMOutput.LST_GeneralWarnings.Items.Cast(Of Object)))
+                    ' The Valve and Tank Summaries the added pressure warning sends the user to
+                    If Runs.Count = 2 Then
+                        Dim V As AFTGrid = FORMOutput.GRDLST_Summary(OutputForm.summarygridEnum.summarygridValve), Tk As AFTGrid = FORMOutput.GRDLST_Summary(OutputForm.summarygridEnum.summarygridTank)
+                        Summary = {V.get_TextMatrix(1, 0), Cell(V, 1, "Mass Flow Rate"), Cell(V, 1, "dP Stag."), Cell(V, 1, "P Static Outlet"), Tk.get_TextMatrix(2, 0), Cell(Tk, 2, "Pressure"), Cell(Tk, 2, "Net Mass Flow")}
+                    End If
                 Next
             End Sub))
         ' 20 psia is reached: the valve holds the static pressure at its outlet
@@ -221,11 +234,43 @@ Public Class RunModelTests
         Dim Shortfall As Double = 5 * CDbl(Runs(1)(1)) ^ 2 / (2 * 0.12407 * Area ^ 2) / (32.174 * 144) - CDbl(Runs(1)(2))
         Assert.Equal(1.786, Shortfall, 2)
         Assert.Contains("J3 PRV added pressure = 1.786 psid, Pressure loss when valve is fully open = 3.816, Actual pressure loss = 2.030", Warnings(1))
+        Assert.Equal({"3", Runs(1)(1), "2.030", "22.00", "2", "15.00", Runs(1)(1)}, Summary)
         ' Without AlwaysControl it fails open and drops the same K m^2 / (2 rho A^2), 3.33 psid at 1.377 lbm/sec (rho 0.12745)
         Assert.Contains("***WARNING*** PRV could not control pressure at Junction 3", Warnings(2))
         Assert.Equal(5 * CDbl(Runs(2)(1)) ^ 2 / (2 * 0.12745 * Area ^ 2) / (32.174 * 144), CDbl(Runs(2)(2)), 1)
         ' A PSV holding 22 psia at its inlet would have to add pressure: it reports it
         Assert.Contains("***CRITICAL WARNING*** J3 PSV added pressure = ", Warnings(3))
+    End Sub
+
+    <Fact>
+    Public Sub BoundaryOutflowAndSetFlowAreTakenAndAValveFailsClosedAsAsked()
+        ' Between tanks at 50 and 15 psia: a branch 0.3 lbm/sec flows out of, a flow control valve
+        ' set to 2 ft3/sec, a PRV at 40 psia that cannot control and is to fail closed
+        Dim Pipes As New List(Of Double()), Warnings As New List(Of String)
+        Assert.Equal("", TestProgram.Run(
+            Sub()
+                TestProgram.SetUp(2)
+                FORMMDI.Show()
+                For Each Jct3 As String In {"JctType=1;Data.IsThereBoundaryFlow=True;Data.BoundaryFlowType=1;Data.BoundaryFlow=-0.3;Data.BoundaryFlowUnits=lbm/sec;Data.FluidName=Air",
+                                             "JctType=9;Data.ValveType=2;Data.ControlType=0;Data.ControlValue=2;Data.ControlUnits=ft3/sec;Data.LossType=1;Data.FullOpenLoss=5;Data.AlwaysControl=True",
+                                             "JctType=9;Data.ValveType=0;Data.ControlType=1;Data.ControlValue=40;Data.ControlUnits=psia;Data.LossType=1;Data.FullOpenLoss=5;Data.FailureActionInlet=1;Data.FailureActionOutlet=1"}
+                    Assert.True(READMOD.OpenModelFile(ValveFile(50, Jct3)))
+                    SolveMod.StartSolver()
+                    Dim G As AFTGrid = FORMOutput.GRD_PipeOutput
+                    Pipes.Add({CDbl(Cell(G, 1, "Mass Flow Rate")), CDbl(Cell(G, 2, "Mass Flow Rate")), CDbl(Cell(G, 1, "Velocity Outlet")), CDbl(Cell(G, 2, "P Stag. Inlet"))})
+                    Warnings.Add(String.Join("|", FORMOutput.LST_GeneralWarnings.Items.Cast(Of Object)))
+                Next
+            End Sub))
+        ' 1.705 lbm/sec reach the branch, 1.405 go on
+        Assert.Equal({1.705, 1.405}, Pipes(0).Take(2).ToArray)
+        ' The valve passes 2 ft3/sec at its inlet (pipe 1's outlet velocity times its area) without
+        ' help, and pipe 2 from the valve to the 15 psia tank is solved for that flow
+        Assert.Equal(2.0, Pipes(1)(2) * Math.PI / 4 * 0.25 ^ 2, 2)
+        Assert.Equal(20.43, Pipes(1)(3))
+        Assert.Equal("No Warnings", Warnings(1))
+        ' The PRV closes: no flow, and the user is told
+        Assert.Equal({0.0, 0.0}, Pipes(2).Take(2).ToArray)
+        Assert.Contains("***WARNING*** PRV could not control pressure at Junction 3", Warnings(2))
     End Sub
 
 End Class
