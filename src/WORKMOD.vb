@@ -10,6 +10,7 @@ Public Module WORKMOD
         JctObj(0) = New CJctCommon
         MaxPipeIndex = 0
         MaxJctIndex = 0
+        ReDim NumberOfComponentTypes(29)
         WkspGroups.ClearAllGroups()
     End Sub
 
