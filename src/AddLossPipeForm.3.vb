@@ -400,6 +400,7 @@ Err_Renamed:
         Editor = New AddLossEditForm
 
         Editor.ShowDialog()
+        Editor.Dispose()
     End Sub
     Private Sub BTN_Help_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles BTN_Help.Click
 
