@@ -176,6 +176,7 @@ Partial Friend Class AddLossPipeForm
             For iRow = 1 To .Rows - 1
                 .TextMatrix(iRow, 1) = ""
                 .TextMatrix(iRow, 2) = ""
+                .Cell(CellPropertySettings.flexcpData, iRow, 2) = 0
             Next iRow
 
         End With
@@ -186,6 +187,7 @@ Partial Friend Class AddLossPipeForm
             For iRow = 1 To .Rows - 1
                 .TextMatrix(iRow, 1) = ""
                 .TextMatrix(iRow, 2) = ""
+                .Cell(CellPropertySettings.flexcpData, iRow, 2) = 0
             Next iRow
 
         End With
@@ -195,6 +197,7 @@ Partial Friend Class AddLossPipeForm
             For iRow = 1 To .Rows - 1
                 .TextMatrix(iRow, 1) = ""
                 .TextMatrix(iRow, 2) = ""
+                .Cell(CellPropertySettings.flexcpData, iRow, 2) = 0
             Next iRow
 
         End With
@@ -204,6 +207,7 @@ Partial Friend Class AddLossPipeForm
             For iRow = 1 To .Rows - 1
                 .TextMatrix(iRow, 1) = ""
                 .TextMatrix(iRow, 2) = ""
+                .Cell(CellPropertySettings.flexcpData, iRow, 2) = 0
             Next iRow
 
         End With
@@ -214,6 +218,7 @@ Partial Friend Class AddLossPipeForm
             For iRow = 1 To .Rows - 1
                 .TextMatrix(iRow, 1) = ""
                 .TextMatrix(iRow, 2) = ""
+                .Cell(CellPropertySettings.flexcpData, iRow, 2) = 0
             Next iRow
 
         End With
@@ -223,6 +228,7 @@ Partial Friend Class AddLossPipeForm
             For iRow = 1 To .Rows - 1
                 .TextMatrix(iRow, 1) = ""
                 .TextMatrix(iRow, 2) = ""
+                .Cell(CellPropertySettings.flexcpData, iRow, 2) = 0
             Next iRow
 
         End With
@@ -541,6 +547,7 @@ Partial Friend Class AddLossPipeForm
                 'Quantity is blank
                 LocalGrid.TextMatrix(LocalGrid.Row, 1) = ""
                 If vCategoryIndex <> 7 Then LocalGrid.TextMatrix(LocalGrid.Row, 2) = ""
+                LocalGrid.Cell(CellPropertySettings.flexcpData, LocalGrid.Row, 2) = 0
                 ' The hide path never reads the loss index, so RefNumber, which is not set in this
                 ' branch, is not used.
                 ShowHide3KLossFields(False, TAB_Losses.SelectedTab.Tag, RefNumber)
