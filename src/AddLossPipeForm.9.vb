@@ -667,7 +667,7 @@ Partial Friend Class AddLossPipeForm
             If Len(strAreaRatio) > 0 Then
 
                 CMB_AreaChangeAreaRatio.SelectedIndex = Find_ComboBox_ListIndex(CMB_AreaChangeAreaRatio, strAreaRatio)
-                CMB_AreaChangeAreaRatio.SelectedIndex = CMB_AreaChangeAreaRatio.AFTList.Count - 1
+                If CMB_AreaChangeAreaRatio.SelectedIndex < 0 Then CMB_AreaChangeAreaRatio.SelectedIndex = CMB_AreaChangeAreaRatio.AFTList.Count - 1
 
             Else
 
@@ -698,7 +698,7 @@ Partial Friend Class AddLossPipeForm
             If Len(strAreaRatio) > 0 Then
 
                 CMB_AreaChangeAreaRatio.SelectedIndex = Find_ComboBox_ListIndex(CMB_AreaChangeAreaRatio, strAreaRatio)
-                CMB_AreaChangeAreaRatio.SelectedIndex = CMB_AreaChangeAreaRatio.AFTList.Count - 1
+                If CMB_AreaChangeAreaRatio.SelectedIndex < 0 Then CMB_AreaChangeAreaRatio.SelectedIndex = CMB_AreaChangeAreaRatio.AFTList.Count - 1
 
             Else
 

@@ -145,4 +145,22 @@ Public Class AddLossPipeTests
         Assert.Equal("800:1:0.5:-1", Pipe.PipeLossString)
     End Sub
 
+    <Fact>
+    Public Sub AreaRatioChosenIsKeptWhenTheAreaChangeTypeIsSwitched()
+        Dim Pipe As CPipe = NewPipe("")
+        EditPipe(
+            Sub(Form)
+                Form.TAB_Losses.SelectedTab = Form.TAB_AreaChanges
+                Form.OPT_AreaChangeType_Cont_to_SmallArea.Checked = True
+                Form.CMB_AreaChangeAreaRatio.SelectedIndex = Form.CMB_AreaChangeAreaRatio.FindStringExact("0.50")
+                Form.OPT_AreaChangeType_Exp_to_PipeArea.Checked = True
+                Assert.Equal("0.50", Form.CMB_AreaChangeAreaRatio.Text)
+                Form.BTN_AddLoss.PerformClick()
+                Form.BTN_OK.PerformClick()
+            End Sub)
+        Assert.Equal("2:1:180:0.5", Pipe.PipeLossString)
+        ' An abrupt expansion from half the area, on the pipe's velocity: (1 / 0.5 - 1)^2 = 1.
+        Assert.Equal(1.0, Pipe.AddLossK(), 3)
+    End Sub
+
 End Class
