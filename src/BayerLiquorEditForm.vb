@@ -167,7 +167,7 @@ Friend Class BayerLiquorEditForm
         Exit Sub
 BTN_OKClick_Error:
 
-        ErrorString = "No name for the fluid was entered."
+        ErrorString = "An error occurred while checking the fluid properties: " & Err.Description
         MsgBox(ErrorString, MsgBoxStyle.Information, AFTAppName)
         Exit Sub
 
