@@ -67,7 +67,7 @@ Friend Class CGroupManager
         ' The duplicate check compares the trimmed name, matching the trimmed name stored below.
         If GetGroupNameIndex(NewName) > 0 Then
             AddGroup = False
-        ElseIf NewName = "" Then
+        ElseIf Trim(NewName) = "" Then
             'don't allow blank names to be added
             AddGroup = False
         Else
@@ -222,6 +222,7 @@ Friend Class CGroupManager
 
     Public Sub FillGroupNameCombo(ByRef LocalCombo As AFTComboBox, Optional ByRef WorkingGroup As Integer = 0)
 
+        Dim SubGroupSelected As Boolean
         Dim WorkingGroupName As String
         Dim i As Integer
         Dim j As Integer
@@ -241,7 +242,8 @@ Friend Class CGroupManager
                         For j = 1 To mvarGroup(WorkingGroup).NumSubGroups
                             If mvarGroup(WorkingGroup).SubGroupName(j) = mvarGroup(i).GroupName Then
                                 .BindEnd()
-                                .SelectedItem = .AFTListGetIndex(mvarGroup(i).GroupName)
+                                .SelectedIndex = .AFTListGetIndex(mvarGroup(i).GroupName)
+                                SubGroupSelected = True
 
                             End If
                         Next j
@@ -250,7 +252,7 @@ Friend Class CGroupManager
             Next
             .BindEnd()
 
-            .SelectedIndex = -1
+            If Not SubGroupSelected Then .SelectedIndex = -1
         End With
 
     End Sub
@@ -504,10 +506,10 @@ Friend Class CGroupManager
 
         ' Subgroup references in every group are renamed too, so the links to this group stay
         ' intact.
-        mvarGroup(GIndex).GroupName = NewName
+        mvarGroup(GIndex).GroupName = Trim(NewName)
 
         For i = 1 To mvarNumGroups
-            mvarGroup(i).RenameSubGroups(OldName, NewName)
+            mvarGroup(i).RenameSubGroups(OldName, Trim(NewName))
         Next i
 
         RenameGroup = 0
