@@ -276,6 +276,10 @@ Friend Module Graph
         Dim iPipeTagCount As Integer = 1
         Dim aPipeTags() As Integer
 
+        If SelectJctArray Is Nothing Then
+            Return aPipeTags
+        End If
+
         For Each j As Integer In SelectJctArray
             If j = 0 Then Continue For
             If JctObj(j).TransientOutput <> 0 Then
