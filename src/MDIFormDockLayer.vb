@@ -24,13 +24,15 @@ Public Class MDIFormDockLayer
         ' The gradient runs across the tabbed view's width. The designer's top padding of 2 leaves
         ' this 2-pixel band visible.
         Dim GradientEnd As New Point(TabbedView1.Bounds.Width, 2)
-        Dim TopBarBrush As New LinearGradientBrush(GradientStart, GradientEnd, ControlPaint.Dark(FORMMenus.MDIBackColor), FORMMDI.MDIBackColorLight)
-        e.Graphics.FillRectangle(TopBarBrush, e.ClipRectangle)
+        Using TopBarBrush As New LinearGradientBrush(GradientStart, GradientEnd, ControlPaint.Dark(FORMMenus.MDIBackColor), FORMMDI.MDIBackColorLight)
+            e.Graphics.FillRectangle(TopBarBrush, e.ClipRectangle)
+        End Using
 
         '2D DOCK (STUPID SKINNING DOESNT WORK)
         Dim RecRight As New Rectangle(TabbedView1.Bounds.Width, 0, Width - TabbedView1.Bounds.Width, 2)
-        Dim BrushRight As New SolidBrush(FORMMDI.MDIBackColorLight)
-        e.Graphics.FillRectangle(BrushRight, RecRight)
+        Using BrushRight As New SolidBrush(FORMMDI.MDIBackColorLight)
+            e.Graphics.FillRectangle(BrushRight, RecRight)
+        End Using
     End Sub
 
     Friend Function GetDocument(ByVal frm As PrimaryWindowEnum) As BaseDocument
