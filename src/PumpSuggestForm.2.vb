@@ -100,7 +100,7 @@ Partial Friend Class PumpSuggestForm
 		' The text is split one way, first on CRLF. Once no CRLF remains after CurrentStart,
 		' FirstReadDone turns False, and the rest of the text is split on XML-style tag boundaries
 		' instead.
-		Do While CurrentStart < IQXLength
+		Do While CurrentStart <= IQXLength
 			Select Case CurrentSeparatorType
 				Case sepTypeEnum.septypeCRLF
 					SeparatorPos = InStr(CurrentStart, IQXReturnStringLocal, vbCrLf)
@@ -319,7 +319,7 @@ Partial Friend Class PumpSuggestForm
         Dim HeadLow As Single
         Dim TmpIndex As Integer
         Dim CurrentPumpFound As Boolean
-        Dim LocalCursor As Cursor
+        Dim LocalCursor As Cursor = System.Windows.Forms.Cursor.Current
 
         ' With source option 5, no filtering is done and the current ValidDBPumps list is shown
         ' again as it is.
