@@ -114,12 +114,20 @@ Partial Friend Class PumpSuggestForm
 		With TempPump(NumTempPumps)(1)
 			'Set the head vs. flow curve data
 			For j = 0 To NumHeadCurvePoints - 1
-				' One loop bound, the head point count, indexes all three curves. The NPSH and
-				' efficiency arrays are read at the same indexes.
+				' Each curve is added with its own point count. The NPSH and efficiency curves
+				' are added only when found in the file.
 				.AddXYData(HeadCurveQ(j), HeadCurveH(j))
-				.AddXYData(NPSHCurveQ(j), NPSHCurveNPSH(j), 2)
-				.AddXYData(EfficiencyCurveQ(j), EfficiencyCurveEff(j), 3)
 			Next j
+			If NPSHCurveFound Then
+				For j = 0 To NumNPSHCurvePoints - 1
+					.AddXYData(NPSHCurveQ(j), NPSHCurveNPSH(j), 2)
+				Next j
+			End If
+			If EfficiencyCurveFound Then
+				For j = 0 To NumEfficiencyCurvePoints - 1
+					.AddXYData(EfficiencyCurveQ(j), EfficiencyCurveEff(j), 3)
+				Next j
+			End If
 			.XUnits = COMPDATA.ParameterData.PreferredUnits(4)
 			.YUnits(1) = COMPDATA.ParameterData.PreferredUnits(0)
 			.YUnits(2) = COMPDATA.ParameterData.PreferredUnits(0)
