@@ -265,9 +265,6 @@ Partial Module SOLVMOD2
                         Choked = False
                         LegWasSupplySide = False
                         Dim FlowLimit As Single = 0.0!
-                        ' Sign of the flow at the start of this pass. It orients the junction
-                        ' balance so that it matches the leg's current direction.
-                        Dim LegSign As Integer = System.Math.Sign(.FlowLeg)
                         For KnownLeg = 1 To 2
                             If Not IsKnownPressureAtEndOfLeg(LegCounter, KnownLeg) Then
                                 jct = SolverLegObj(LegCounter).JctIndexAtEndPoint(KnownLeg)
@@ -314,7 +311,6 @@ Partial Module SOLVMOD2
                                             ' exceeding the mdot choked clamp.
                                             ' If it exceeds the clamp, then set the mdot equal
                                             ' to the clamp.
-                                            FlowLeg = FlowLeg * LegSign
                                             If FlowLeg > Upper(LegCounter) Then FlowLeg = Upper(LegCounter)
                                             If FlowLeg < Lower(LegCounter) Then FlowLeg = Lower(LegCounter)
                                             .FlowLeg = FlowLeg
@@ -325,7 +321,7 @@ Partial Module SOLVMOD2
                                             ' exceeding the mdot choked clamp.
                                             ' If it exceeds the clamp, then set the mdot equal
                                             ' to the clamp.
-                                            FlowLeg = -FlowLeg * LegSign
+                                            FlowLeg = -FlowLeg
                                             ' When both ends balance, the leg takes their average.
                                             ' For example, 10 from end 1 and 12 from end 2 gives
                                             ' 11 before clamping.
@@ -676,6 +672,7 @@ Partial Module SOLVMOD2
 
                             'set number of heat exchanger section iterations.
                             NumSections = 1
+                            Ho2 = Ho1
 
                             'modify outlet conditions taking into account heat exchanger type specified.
                             Select Case .HexType
@@ -692,12 +689,14 @@ Partial Module SOLVMOD2
                                     T1 = .DischargeTemperatureR
                                     T1 = TemperatureLimit(T1)
                                     CalcProp_Known_T_Po(Pipe, mdot1, Po1, To1, Ho1, P1, T1, M1, Z1, GAMMA)
+                                    QDot = (Ho1 - Ho2) * mdot1
 
                                 Case 8 'VIII--Tstag2 specified
                                     NumSections = .NumThermalHexSections
                                     To1 = .DischargeTemperatureR
                                     To1 = TemperatureLimit(To1)
                                     CalcProp_Known_To_Po(Pipe, mdot1, Po1, To1, Ho1, P1, T1, M1, Z1, GAMMA)
+                                    QDot = (Ho1 - Ho2) * mdot1
 
                                 Case 10 'X--Tstag var heat
                                     NumSections = .NumThermalHexSections
@@ -705,6 +704,7 @@ Partial Module SOLVMOD2
                                     'If you know the rise, make sure you don't go past a limit.
                                     To1 = TemperatureLimit(To1)
                                     CalcProp_Known_To_Po(Pipe, mdot1, Po1, To1, Ho1, P1, T1, M1, Z1, GAMMA)
+                                    QDot = (Ho1 - Ho2) * mdot1
 
                                 Case 11 'XI--H rise specified
                                     NumSections = .NumThermalHexSections
