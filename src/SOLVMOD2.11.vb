@@ -21,6 +21,7 @@ Partial Module SOLVMOD2
         Dim EnthalpyLimit As Single
         Dim InvalidConditionFlag As Boolean
         Dim RepeatFlag As Boolean
+        Dim SaveRepeatFlag As Boolean
         Dim theJctObj As CLegObject
 
         Dim counter As Integer
@@ -98,6 +99,7 @@ Partial Module SOLVMOD2
                             ' enthalpy are compared with their values before the update.
                             UpdateLegWithKnownFlow(LegIndex, 0, OtherEndJctIndex)
 
+                            SaveRepeatFlag = RepeatFlag
                             RepeatFlag = True
 
                             ' Relative change in stagnation pressure at the far pipe end caused by
@@ -105,10 +107,10 @@ Partial Module SOLVMOD2
                             ' gives 5E-5, which is below Limit (1E-4).
                             C2o = (PipeObj(LastPipe).OutputPressureStag(PipeEndIndex) - P2o) / PipeObj(LastPipe).OutputPressureStag(PipeEndIndex)
                             ' If both the old and new pressures are zero, the ratio is 0/0 = NaN.
-                            ' The repeat is then cancelled so the outer loop cannot keep
-                            ' revisiting this leg.
+                            ' This leg's repeat request is then withdrawn so it alone cannot keep
+                            ' the outer loop revisiting this leg.
                             If Single.IsNaN(C2o) Then
-                                RepeatFlag = False
+                                RepeatFlag = SaveRepeatFlag
                                 Exit For
                             End If
                             ' A zero new enthalpy is treated as settled only if the old enthalpy
@@ -521,13 +523,12 @@ Partial Module SOLVMOD2
                                     StopMach = MachIsothermalFromfL_D(M_FRED, 2, Gamma_SI, StepH, MachFlag, -1, 1)
 
                                     TempAdu = Temp_Si
-                                    ' In method 7, TStag receives PressAdu before it is assigned
-                                    ' for this step.
-                                    tempout = TStag(pipeIndex, TempAdu, PressAdu, StopMach, Gamma_SI, PipeObj(pipeIndex).OutputRg(1), -1)
 
                                     ' Isothermal flow keeps p*M constant along the pipe, so p2 =
                                     ' p1*M1/M2.
                                     PressAdu = Pres_SO * M_FRED / StopMach
+                                    ' In method 7, TStag receives PressAdu for this step.
+                                    tempout = TStag(pipeIndex, TempAdu, PressAdu, StopMach, Gamma_SI, PipeObj(pipeIndex).OutputRg(1), -1)
                                     Jh = H_From_T(TempAdu, PressAdu, pipeIndex)
                                     isothermSpeedAdu = a_sonic(pipeIndex, TempAdu, PressAdu, Z_SI, Gamma_SI, PipeObj(pipeIndex).OutputRg(1))
                                     ' A steam property error ends the whole routine, so later
