@@ -119,11 +119,11 @@ Partial Module SOLVMOD2
                                             '         Get leg index
                                             ThisLegIndex = .LegsAtJct(NumLegsAtJct)
                                             If (SolverLegObj(ThisLegIndex).LegType < 8) Then
-                                                ' With no inflow, signed leg flows are summed, so
-                                                ' equal and opposite flows cancel to 0 and fall
-                                                ' through to the first-leg value. The result is
-                                                ' taken as absolute.
-                                                SumLegFlow = SumLegFlow + SolverLegObj(ThisLegIndex).FlowLeg
+                                                ' With no inflow, absolute leg flows are summed;
+                                                ' only when all are zero does it fall through to
+                                                ' the first-leg value. The result is taken as
+                                                ' absolute.
+                                                SumLegFlow = SumLegFlow + Math.Abs(SolverLegObj(ThisLegIndex).FlowLeg)
                                                 If .LegsAtJctSigned(NumLegsAtJct) > 0 Then
                                                     sPipeMainIndex = SolverLegObj(ThisLegIndex).LastPipeIndex
                                                     X1 = X1 + Math.Abs(PipeObj(sPipeMainIndex).OutputFlowPipe) * PipeObj(sPipeMainIndex).OutputConc(J)
@@ -427,7 +427,7 @@ Partial Module SOLVMOD2
         'Junction Data - Inlet Flow-Weighted Average Enthalpy
         For MaxJct_Renamed = 1 To MaxJctIndex
             With JctObj(MaxJct_Renamed)
-                SumFin = 0 : SumConc = 0
+                SumFin = 0 : SumConc = 0 : ThisPipeIndex = 0
                 'Don't need to do following if mixture modeling
                 'Note: Source junctions are set in CALCOpenLegVapor_Pressure()
                 If ((.NumOpenLegsAtJct > 1) And (Not JctFluidSource(MaxJct_Renamed) Or .JctType = 1) And Not .IsDynamicMixture) Then
@@ -454,7 +454,7 @@ Partial Module SOLVMOD2
                             SumConc = SumConc + Math.Abs(PipeObj(ThisPipeIndex).OutputFlowPipe) * PipeObj(ThisPipeIndex).OutputEnthalpyStag(h_Renamed)
 
                             ' Temp ends as the last inflowing leg's stagnation temperature. It is
-                            ' used only when exactly one inflow was counted, which avoids
+                            ' used only when that leg is the sole inflow, which avoids
                             ' converting enthalpy back to temperature.
                             Temp = PipeObj(ThisPipeIndex).OutputTemperatureStag(h_Renamed)
 
@@ -494,7 +494,7 @@ Partial Module SOLVMOD2
                         If .JctType = 9 Then
                             'do nothing.  the pipe has the stagnant cenditions
                         Else
-                            If (NumInLegs = 1) Then
+                            If (NumInLegs = 1) And Not (.JctType = 1 And JctObj(MaxJct_Renamed).FlowJct > 0) Then
                                 .OutputTemperatureStag = Temp
                             Else
                                 .OutputTemperatureStag = T_FROM_H_Arrow(.OutputEnthalpyStag, .OutputPressureStag, -MaxJct_Renamed)
@@ -519,7 +519,7 @@ Partial Module SOLVMOD2
                                 ThisLegIndex = .LegsAtJct(NumLegsAtJct)
 
                                 If SolverLegObj(ThisLegIndex).LegType < 8 Then
-                                    ' Unlike the concentration fallback, absolute leg flows are
+                                    ' As in the concentration fallback, absolute leg flows are
                                     ' summed here, so opposite flows do not cancel. Only enthalpy
                                     ' is set on this path; the temperature keeps its prior value.
                                     Tin = Tin + Math.Abs(SolverLegObj(ThisLegIndex).FlowLeg)

@@ -311,6 +311,10 @@ Public Class RunModelTests
                     Pipes.Add({CDbl(Cell(G, 1, "Mass Flow Rate")), CDbl(Cell(G, 2, "Mass Flow Rate")), CDbl(Cell(G, 1, "Velocity Outlet")), CDbl(Cell(G, 2, "P Stag. Inlet"))})
                     Warnings.Add(String.Join("|", FORMOutput.LST_GeneralWarnings.Items.Cast(Of Object)))
                 Next
+                ' Between tanks at 15 psia, a branch that 0.5 lbm/sec at 200 deg. F flow into
+                Assert.True(READMOD.OpenModelFile(ValveFile(15, "JctType=1;Data.IsThereBoundaryFlow=True;Data.BoundaryFlowType=1;Data.BoundaryFlow=0.5;Data.BoundaryFlowUnits=lbm/sec;Data.FluidName=Air;Data.BoundaryTemperature=200;Data.BoundaryTemperatureUnits=deg. F")))
+                SolveMod.StartSolver()
+                Pipes.Add({CDbl(Cell(FORMOutput.GRD_PipeOutput, 1, "Mass Flow Rate")), CDbl(Cell(FORMOutput.GRD_PipeOutput, 2, "Mass Flow Rate")), JctObj(3).OutputTemperatureStag})
             End Sub))
         ' 1.705 lbm/sec reach the branch, 1.405 go on
         Assert.Equal({1.705, 1.405}, Pipes(0).Take(2).ToArray)
@@ -322,6 +326,9 @@ Public Class RunModelTests
         ' The PRV closes: no flow, and the user is told
         Assert.Equal({0.0, 0.0}, Pipes(2).Take(2).ToArray)
         Assert.Contains("***WARNING*** PRV could not control pressure at Junction 3", Warnings(2))
+        ' The inflow leaves through both pipes, at its own temperature (659.67 R)
+        Assert.Equal(0.5, Pipes(3)(1) - Pipes(3)(0), 3)
+        Assert.Equal(659.67, Pipes(3)(2), 1)
     End Sub
 
 End Class
