@@ -85,6 +85,8 @@ Partial Module SOLVMOD2
                         HeadUnits = JctObj(JctIndex).JPump.ControlUnits
                         Head = JctObj(JctIndex).JPump.ControlValue
 
+                    Else
+                        Exit Select
                     End If
 
                     If IsStdNormFlow(HeadUnits) _
@@ -577,10 +579,10 @@ Partial Module SOLVMOD2
                 Dim POld As Double
                 Dim FofP As Double
                 Dim dFdP As Double
-                SaveP = P1Static
                 If (P1Static <= 0 Or P1Static > Dummya) Then
                     P1Static = Dummya * 0.9
                 End If
+                SaveP = P1Static
                 Dim Counter As Integer = 0
                 Do
                     Counter = Counter + 1
