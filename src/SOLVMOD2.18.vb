@@ -209,7 +209,7 @@ Partial Module SOLVMOD2
                 If Abs(PrevDPPrevX) < FlowRateMinAllowed Then
                     ' Keeps the guess away from zero, because the relative change test divides by
                     ' it.
-                    PrevDPPrevX = FlowDirectionLeg * FlowRateMinAllowed
+                    PrevDPPrevX = FlowRateMinAllowed
                 End If
             End If
             If CancelSolver() = True Then GoTo TheEnd
@@ -400,6 +400,7 @@ TheEnd:
 
                     dP = Abs(SlopeOld - M2_input)
                 End While
+                Call GetPandTStatic(PipeIndex, PStatic_Dwn1, TStatic_Dwn1, MachDwn, GammaUp, RgUp, PStatic_Dwn2, TStatic_Dwn2, -1.0#)
             End With
         End If
         'CALCULATE FLOW RATE AT UPSTREAM END - BASED ON MACH NUMBER FROM ITERATION
