@@ -419,7 +419,7 @@ Partial Module SOLVMOD2
 
                     SolverLegObj(Leg).LegDP_Hydro = 0.0#
                     PipeEndMach = MachChoke
-                    Call LegCalcKnownMdot_Adiabatic(PipeIndexS, Mdot_pipe, M1Last, M2Last, Gamma_pipe, GAMMA2, Cp_pipe, ZLast, ZLast_pipe, Po_old, PLast, To_1, To_old, tbsls, t2, Ho_1, HoLast, PRLast, p2, (Not SolutionData.UseLumpedMethodToInitialize))
+                    Call LegCalcKnownMdot_Adiabatic(PipeIndexS, Mdot_pipe, M1Last, M2Last, Gamma_pipe, GAMMA2, Cp_pipe, ZLast, ZLast_pipe, Po_old, PLast, To_1, To_old, tbsls, t2, Ho_1, HoLast, PRLast, p2, (SaveInternalResults And Not SolutionData.UseLumpedMethodToInitialize))
 
                 ElseIf SolutionData.SolutionMethod = 7 Then
                     'isothermal transition is always subsonic at the transition condition
@@ -428,7 +428,7 @@ Partial Module SOLVMOD2
                     ' Mach does not affect the isothermal lumped limit.
                     M_LumpedIsothermal = 1.0# / (Gamma_pipe ^ 0.5) * SONIC_MACH_NUMBER
                     PipeEndMach = M_LumpedIsothermal
-                    Call LegCalcKnownMdot_Isothermal(PipeIndexS, Mdot_pipe, M1Last, M2Last, Gamma_pipe, GAMMA2, Cp_pipe, ZLast, ZLast_pipe, Po_old, PLast, To_1, To_old, tbsls, t2, Ho_1, HoLast, PRLast, p2, (Not SolutionData.UseLumpedMethodToInitialize))
+                    Call LegCalcKnownMdot_Isothermal(PipeIndexS, Mdot_pipe, M1Last, M2Last, Gamma_pipe, GAMMA2, Cp_pipe, ZLast, ZLast_pipe, Po_old, PLast, To_1, To_old, tbsls, t2, Ho_1, HoLast, PRLast, p2, (SaveInternalResults And Not SolutionData.UseLumpedMethodToInitialize))
                 Else
                     If .HeatTransferModel = 1 Or AllPipesIsothermal Then 'isothermal heat transfer model: DT/DZ = 0; Ho/M <> const.
                         M_LumpedIsothermal = 1.0# / (Gamma_pipe ^ 0.5) * MachChoke
@@ -439,7 +439,7 @@ Partial Module SOLVMOD2
                     ' The mass flow is signed by both the pipe orientation and the march
                     ' direction. LegDP_Hydro accumulates with the opposite of that same sign, so
                     ' each pipe's hydrostatic term is added to the leg total in leg-flow terms.
-                    LegCalcKnownMdot_dxdM_Hybrid(PipeIndexS, PipeDirection * iStep * Mdot_pipe, M1Last, M2Last, Gamma_pipe, GAMMA2, Cp_pipe, ZLast, ZLast_pipe, Po_old, PLast, To_1, To_old, tbsls, t2, Ho_1, HoLast, PRLast, p2, PipeDP_Hydro, PipeEndMach, True)
+                    LegCalcKnownMdot_dxdM_Hybrid(PipeIndexS, PipeDirection * iStep * Mdot_pipe, M1Last, M2Last, Gamma_pipe, GAMMA2, Cp_pipe, ZLast, ZLast_pipe, Po_old, PLast, To_1, To_old, tbsls, t2, Ho_1, HoLast, PRLast, p2, PipeDP_Hydro, PipeEndMach, SaveInternalResults)
                     .PipeDP_Hydro = PipeDP_Hydro
                     SolverLegObj(Leg).LegDP_Hydro = SolverLegObj(Leg).LegDP_Hydro - PipeDirection * iStep * .PipeDP_Hydro
                 End If
@@ -545,7 +545,7 @@ Partial Module SOLVMOD2
                 HeatDoubleCheck = 0.0#
                 JctLoss = CType(Kjct(Jct2, PipeIndexS, JctQty, PHSource, lStat, HeatDoubleCheck) * DynPressureInPipe_Arrow(Jct2, PipeEndPoint, Mdot_pipe, False, True), Single)
                 If JctLoss < 0.0# Then
-                    SolverLegObj(Leg).AddedTYPressureInLeg = SolverLegObj(Leg).AddedTYPressureInLeg + Math.Abs(JctLoss)
+                    SolverLegObj(Leg).AddedTYPressureInLeg = JctLoss + SolverLegObj(Leg).AddedTYPressureInLeg
                 End If
                 Po_Last = PipeObj(PipeIndexS).OutputPressureStag(PipeEndPointUp) - JctLoss 'the pressure seen in the pipe is the pressure from the junction - the pressure drop added by ty
                 With JctObj(Jct2)
