@@ -134,7 +134,7 @@ Partial Module SOLVMOD2
                 End With
             Case 2, 4 'Constant (or Minimum) Mach_Number Delta
                 With GlobalMod.PipeObj(Pipe)
-                    If SolverMethodType = 4 Then
+                    If SolverMethodType = 4 And .NumCompSectionsMin > 0 Then
                         LastLength = .LengthTotalFeet / .NumCompSectionsMin
                     Else
                         LastLength = .LengthTotalFeet
@@ -529,7 +529,7 @@ DynamicIncrementSetUp:
                                     SolverMethodType = 4
                                     LocalError = 0.00001
                                     Local_PutilError = 0.000001
-                                    DeltaX = CommonNumbers.Interpolate_Y_Double(M1 + MachRate, M1, M2, TotalLegLength, TotalLegLength + DeltaX)
+                                    DeltaX = CommonNumbers.Interpolate_Y_Double(M1 + MachRate, M1, M2, 0, DeltaX)
                                     M2 = M1 + MachRate
                                     IterationConvergenceFlag = False
                                     Count = 0
