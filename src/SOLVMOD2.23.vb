@@ -83,7 +83,7 @@ Partial Module SOLVMOD2
                 If JctObj(JctFlowIndex).NumberOfPipes = 1 Then
                     GetChokedJctStagPressureDrop = PipeObj(PipeIndex).OutputPressureStag(PipeFlowIndex) - P_Exit(JctFlowIndex)
                 Else
-                    GetChokedJctStagPressureDrop = JctObj(JctFlowIndex).OutputPressureStag - P_Exit(JctPipeFlowIndex)
+                    GetChokedJctStagPressureDrop = JctObj(JctFlowIndex).OutputPressureStag - P_Exit(JctFlowIndex)
                 End If
                 Exit Function
 
@@ -562,7 +562,7 @@ Partial Module SOLVMOD2
             n = 1
           End If
           If SumGamma = 0 Then
-            SumGamma = 1.4
+            SumGamma = 1.4 * n
           End If
           GetGammaAtSprayJct = SumGamma / n
         End If
