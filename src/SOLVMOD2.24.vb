@@ -32,7 +32,7 @@ Partial Module SOLVMOD2
                             PR = PipeObj(Pipe).OutputPressureStag(2) / .OutputPressureStag
                         Else
                             Pump = .Pipeindex(GlobalMod.ValveLegEnum.downstreamPipe)
-                            PR = PipeObj(Pipe).OutputPressureStag(2) / PipeObj(Pipe).OutputPressureStag(1)
+                            PR = PipeObj(Pipe).OutputPressureStag(2) / PipeObj(Pump).OutputPressureStag(1)
                         End If
                         FlowParam = PipeObj(Pipe).OutputRg(2)
                         Z = PipeObj(Pipe).OutputZ(2)
