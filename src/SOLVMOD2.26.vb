@@ -373,9 +373,9 @@ Partial Module SOLVMOD2
             X = 1 - XC / (3 * N1 * XT)
         Else
             ' Past the limit the flow counts as choked. The factor is held at 0.667 and the ratio
-            ' at XT, so a further pressure drop adds no flow.
+            ' at N1*XT, so a further pressure drop adds no flow.
             X = (0.667)
-            XC = XT
+            XC = N1 * XT
         End If
         Qv = Cv * gS * FP * X * (Ps_p * XC * rho2) ^ 0.5 / 3600.0
 
