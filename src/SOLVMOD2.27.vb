@@ -73,6 +73,8 @@ Partial Module SOLVMOD2
                     If .JControlValve.LossType = PipeLossEstimateEnum.FromValveCvKv Then
                         If .JControlValve.CvKvFromTable Then
                             Cv_From_K_Arrow = Cv_or_Kv_From_ControlValveTable(JctIndex)
+                            CvIsEstimated = False
+                            Exit Function
                         Else
                             Cv_From_K_Arrow = .JControlValve.FullOpenLoss
                             CvIsEstimated = False
@@ -82,6 +84,8 @@ Partial Module SOLVMOD2
                         If .JControlValve.CvKvFromTable Then
                             Kv = Cv_or_Kv_From_ControlValveTable(JctIndex)
                             Cv_From_K_Arrow = UNITS.Kv_To_Cv(Kv)
+                            CvIsEstimated = False
+                            Exit Function
                         Else
                             Kv = .JControlValve.FullOpenLoss
                             Cv_From_K_Arrow = UNITS.Kv_To_Cv(Kv)
