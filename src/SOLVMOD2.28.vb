@@ -301,6 +301,7 @@ Error_Handler:
 
 
         Try
+            GridVisible = FORMOutput.GRD_PipeInternal.Visible
 
             FORMMDI.displayStatus("Preparing Output -- Pipe Axial Points")
             System.Windows.Forms.Application.DoEvents()
@@ -526,6 +527,9 @@ Error_Handler:
 
             Exit Sub
         Catch ex As Exception
+            FORMOutput.GRD_PipeInternal.SupressDrawing = False
+            FORMOutput.GRD_PipeInternal.Visible = GridVisible
+            CommonFiles.WriteLog(ex)
         End Try
     End Sub
 
