@@ -408,7 +408,7 @@ Partial Module SOLVMOD2
                             For k = 1 To MaxPipeIndex
                                 If (PipeObj(k).HeatTransferModel = XferModelEnum.XferType_INS Or PipeObj(k).HeatTransferModel = XferModelEnum.XferType_INS_PRES_NOT_CONSTANT) AndAlso PipeObj(k).HTResistance(1).Applied <> 0 Then
                                     ErrMsg = "Internal pipe convection was selected for pipe " & Trim(Str(PipeObj(k).Number)) & ","
-                                    ErrMsg = ErrMsg + " but no thermal conductivity has been entered for the fluid " + COMPDATA.SystemData.ProjectFluid(1).FluidName + "."
+                                    ErrMsg = ErrMsg + " but no thermal conductivity has been entered for the fluid " + COMPDATA.SystemData.ProjectFluid(nFluid).FluidName + "."
                                     ErrMsg = ErrMsg + " Cannot run model."
                                     Beep()
                                     ShowMessage(ErrMsg, 64, -1)
