@@ -476,7 +476,7 @@ Partial Module SOLVMOD2
                         With PipeObj(Pipe1)
                             inletEnthalpy = .OutputEnthalpyStag(JZ1)
 
-                            Call GetPandTStatic(Pipe1, .OutputPressureStag(JZ1), .OutputTemperatureStag(JZ1), .OutputMachNumber(JZ1), .OutputGamma(JZ1), Rg, P2, T2)
+                            Call GetPandTStatic(Pipe1, .OutputPressureStag(JZ1), .OutputTemperatureStag(JZ1), .OutputMachNumber(JZ1), .OutputGamma(JZ1), .OutputRg(JZ1), P2, T2)
 
                             Z2 = .OutputZ(JZ1)
                             Rg = .OutputRg(JZ1)
@@ -494,7 +494,7 @@ Partial Module SOLVMOD2
                         With PipeObj(Pipe2)
                             outletEnthalpy = .OutputEnthalpyStag(JZ2)
 
-                            Call GetPandTStatic(Pipe2, .OutputPressureStag(JZ2), .OutputTemperatureStag(JZ2), .OutputMachNumber(JZ2), .OutputGamma(JZ2), Rg, P2, T2)
+                            Call GetPandTStatic(Pipe2, .OutputPressureStag(JZ2), .OutputTemperatureStag(JZ2), .OutputMachNumber(JZ2), .OutputGamma(JZ2), .OutputRg(JZ2), P2, T2)
 
                             Z2 = .OutputZ(JZ2)
                             Rg = .OutputRg(JZ2)
@@ -502,7 +502,7 @@ Partial Module SOLVMOD2
                             M2 = .OutputMachNumber(JZ2)
                         End With
 
-                        a2 = a_sonic(Pipe1, T2, P2, Z2, GAMMA, Rg)
+                        a2 = a_sonic(Pipe2, T2, P2, Z2, GAMMA, Rg)
                         If SolverError = SolverErrorEnum.STMCALC_ERROR Then Exit Function
 
                         outletEnthalpy = outletEnthalpy - (0.5 * Pow(a2, 2) * Pow(M2, 2)) / 25036.849038259825
