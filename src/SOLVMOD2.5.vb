@@ -815,7 +815,7 @@ Partial Module SOLVMOD2
                     Case 1
                         Po_Local += 100
                     Case 2
-                        Po_Local = 0.9 * To_Local
+                        To_Local = 0.9 * To_Local
                 End Select
 
                 MwT = Chempak.AFTGetChempakPropertyPT(9, Po_Local, To_Local, 0, property_unit, 0, True, 1)
