@@ -329,7 +329,7 @@ Partial Module SOLVMOD2
                         .C_Total = SolveMod.TotalCIterations
                         If SolveMod.HistoryNumber > 1 Then
                             .P_Local = SolveMod.History(SolveMod.HistoryNumber - 1).P_Local
-                            .TH_Total = SolveMod.History(SolveMod.HistoryNumber - 1).TH_Total
+                            .TH_Local = SolveMod.History(SolveMod.HistoryNumber - 1).TH_Local
                         End If
 
                         .MaxResAbs = MaxResidualAbs
@@ -337,9 +337,13 @@ Partial Module SOLVMOD2
 
                         If MaxJctAbs > 0 Then
                             .MaxJctAbs = GlobalMod.JctObj(MaxJctAbs).Number
+                        Else
+                            .MaxJctAbs = 0
                         End If
                         If MaxJctRel > 0 Then
                             .MaxJctRel = GlobalMod.JctObj(MaxJctRel).Number
+                        Else
+                            .MaxJctRel = 0
                         End If
 
                         .MaxPipeAbs = -1
