@@ -292,6 +292,10 @@ Partial Module SOLVMOD2
                     R = .OutputRg(EndType.StartPoint)
                     GetPandTStatic(JctObj(JctIndex).PipeIndex(JunctionLocationType.Output), Ppipe, Tpipe, mjct, gammajct, R, DPpipe, DTpipe, -1)
                 End With
+            Else
+                'No outlet pipe state to take the head from
+                CalcCompressorHead = 0
+                Exit Function
             End If
 
             ' Gamma is averaged across the inlet end and the outlet start.
