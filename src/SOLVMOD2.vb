@@ -66,7 +66,7 @@ Partial Module SOLVMOD2
             Vel_Mean = Flow / rho_local / pip.Area(diaChangeEnum.diaSolverReduced)
             Mach_Mean = Vel_Mean / a_Local
             'COMPUTE MEAN STATIC TEMPERATURE USING STAGNATION INPUT TEMPERATURE
-            TMean = TStag(Pipe, T1, P1, Mach_Mean, gamma_Local, Rg1, -1.0)
+            TMean = TStatic(Pipe, T1, P1, Mach_Mean, gamma_Local, Rg1, -1.0)
             pip = Nothing
             ' On this branch Mu1, rho_local, gamma_Local and a_Local are ByRef and are written
             ' back to the caller.
@@ -294,7 +294,7 @@ ExitFn:
                             Else
                                 UnitsPart = CSng(.OutputPressureStag - P_Exit(J))
                             End If
-                            If UnitsPart <> 0.0 Then
+                            If UnitsPart <> 0.0 And .JSpray.RSpray > 0.0 Then
                                 ' Flow follows dP = RSpray * W^2, carrying the sign of the
                                 ' pressure difference. For example, dP = 8 and RSpray = 2 give a
                                 ' flow of 2; dP = -8 gives -2.
@@ -540,7 +540,7 @@ ExitFn:
 
                 ' The normal state uses 491.67 R (32 F) at the STP pressure.
                 Z_ = CSng(Z(1, STP_PRESSURE, 491.67)) ' ======== THIS SHOULD USE 491.67 EXACTLY
-                If SolverError = SolverErrorEnum.STMCALC_ERROR Then Exit Sub
+                If SolverError = SolverErrorEnum.STMCALC_ERROR Then IgnoreTPLimits = False : Exit Sub
                 'DENSITY AT NORMAL STATE
                 NORMAL_DENSITY = STP_PRESSURE / 491.67 / (Z_ * RgS1_) / CONVERT_RHO_FT_SLUG_TO_LBM_SCFT
             Case AFT_DATABASE_SOURCE
@@ -548,7 +548,7 @@ ExitFn:
                 Z_ = CSng(Z(1, STP_PRESSURE, STP_TEMPERATURE))
                 STP_DENSITY = STP_PRESSURE / STP_TEMPERATURE / (Z_ * RgS1_) / CONVERT_RHO_FT_SLUG_TO_LBM_SCFT
                 Z_ = CSng(Z(1, STP_PRESSURE, 491.67)) ' ======== THIS SHOULD USE 491.67 EXACTLY
-                If SolverError = SolverErrorEnum.STMCALC_ERROR Then Exit Sub
+                If SolverError = SolverErrorEnum.STMCALC_ERROR Then IgnoreTPLimits = False : Exit Sub
                 'DENSITY AT NORMAL STATE
                 NORMAL_DENSITY = STP_PRESSURE / 491.67 / (Z_ * RgS1_) / CONVERT_RHO_FT_SLUG_TO_LBM_SCFT
         End Select
