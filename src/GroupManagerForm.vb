@@ -75,8 +75,8 @@ Friend Class GroupManagerForm
     End Sub
 
     ''' <summary>
-    ''' Mono keeps the message boxes a closed dialog showed as its owned forms; this dialog, left to
-    ''' the collector by its callers, would then lay them out from the finalizer thread.
+    ''' Mono keeps the message boxes a closed dialog showed as its owned forms; a dialog left to the
+    ''' collector would then lay them out from the finalizer thread.
     ''' </summary>
     Private Sub GroupManagerForm_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
         For Each Owned As Form In OwnedForms
