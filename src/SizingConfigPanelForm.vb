@@ -43,7 +43,7 @@ Public Class SizingConfigPanelForm
     End Sub
 
     Private Sub BTN_ButtonPanelLeft_Click(sender As Object, e As EventArgs) Handles BTN_ButtonPanelLeft.Click
-        SCL_SizingButtons.HorizontalScroll.Value = SCL_SizingButtons.HorizontalScroll.Value - 30
+        SCL_SizingButtons.HorizontalScroll.Value = Math.Max(0, SCL_SizingButtons.HorizontalScroll.Value - 30)
         PNL_SizingButtonPanel.Invalidate()
     End Sub
 
@@ -63,7 +63,12 @@ Public Class SizingConfigPanelForm
         Next
 
 
+        Dim oldControls(Me.SplitContainerControl1.Panel1.Controls.Count - 1) As Control
+        Me.SplitContainerControl1.Panel1.Controls.CopyTo(oldControls, 0)
         Me.SplitContainerControl1.Panel1.Controls.Clear()
+        For Each oldControl As Control In oldControls
+            oldControl.Dispose()
+        Next
         ' Tag holds the button index set in Load.
         Dim a As String = Me.PNL_SizingButtonPanel.Buttons(CInt(e.Button.Properties.Tag)).Properties.Caption
         ' Captions are split over lines for the buttons, so the panel header joins them. For
