@@ -217,7 +217,11 @@ Partial Module SolveMod
                                     ' end of its first pipe minus the exit pressure P_Exit, always
                                     ' in that order.
                                     CurrentValue = PipeObj(PipeIndex).OutputPressureStag(PipeEnd) - P_Exit(JctIndex)
-                                    TempArray(i) = ConvertPressure(CurrentValue, "", Units, -1)
+                                    If ConvertUnits = True Then
+                                        TempArray(i) = ConvertPressure(CurrentValue, "", Units, -1)
+                                    Else
+                                        TempArray(i) = CurrentValue
+                                    End If
                                 Else
                                     TempArray(i) = GetSpecialOutputFlags(3, False)
                                 End If
@@ -777,7 +781,7 @@ Partial Module SolveMod
                                     TempFloat2 = Cv_To_Kv(TempFloat1)
                                 ElseIf JctObj(JctIndex).JReliefValve.LossType = ValveLossTypeEnum.valveLossKv Then
                                     'Take the multiplier into account for the input values
-                                    TempFloat2 = JctObj(JctIndex).JReliefValve.LossValue(diaChangeEnum.diaSolver) * JctObj(JctIndex).JReliefValve.LossMultiplierValue
+                                    TempFloat2 = JctObj(JctIndex).JReliefValve.LossValue(diaChangeEnum.diaInput) * JctObj(JctIndex).JReliefValve.LossMultiplierValue
                                 Else
                                     If JctObj(JctIndex).JReliefValve.RSpray < 0.0 Then
                                         TempFloat2 = GetSpecialOutputFlags(3, False)
@@ -1136,6 +1140,7 @@ Partial Module SolveMod
                                 Else
                                     PipeIndex = JctObj(JctIndex).PipeIndex(3)
                                 End If
+                                TempFloat3 = 0.0
                             End If
                             ' Only a positive final K can give an orifice area. A K of zero or
                             ' less gives the flag.
@@ -1187,6 +1192,7 @@ Partial Module SolveMod
                                 Else
                                     PipeIndex = JctObj(JctIndex).PipeIndex(3)
                                 End If
+                                TempFloat3 = 0.0
                             End If
                             ' The orifice area is computed from the final K and the pipe's reduced
                             ' solver area, with the same 0.6 argument passed to
