@@ -173,7 +173,7 @@ Partial Friend Module SolveMod
                                     'add to summary output statements
                                     Select Case FORMMDI.AnalysisType
 
-                                        Case analysisTypeEnum.analysisTypeSteady
+                                        Case analysisTypeEnum.analysisTypeSteady, analysisTypeEnum.analysisTypeTransientWH
 
                                             'Get outvar values
                                             If DAOutputParamID >= 0 Then
