@@ -316,8 +316,8 @@ Partial Module SolveMod
 
         ' The error needs at least one flag from the first group set and neither flag from the
         ' second group set.
-        If (HasConvHEx = True Or HasPipeHeat = True) And _
-        (HasConvPipe = False And HasHExHeat = False) Then
+        If (HasHExHeat = True Or HasPipeHeat = True) And _
+        (HasConvPipe = False And HasConvHEx = False) Then
             ErrorString = "Applied heat rates exist for pipe or heat exchangers "
             ErrorString &= "in the model,"
             ErrorString &= " however, no compensating convective pipes or heat "
