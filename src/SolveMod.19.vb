@@ -157,7 +157,7 @@ Partial Module SolveMod
                 Call .InitCellDataStructForRow(RowCount)
                 ' RowData keeps the scenario object index. The grouping loop below compares it row
                 ' by row.
-                .RowData(RowCount) = MSPipeOutput.CurrentScenarioObjIndex(RowCount)
+                .RowData(RowCount) = MSOptPipeOutput.CurrentScenarioObjIndex(RowCount)
             Next RowCount
 
             .Row = 0
@@ -223,7 +223,7 @@ Partial Module SolveMod
                 Else
                     SetGridColAlignment(FORMOutput.GRD_PipeOptOutput, C1.Win.C1FlexGrid.TextAlignEnum.LeftBottom, Index, 1, C1.Win.C1FlexGrid.TextAlignEnum.CenterTop)
                 End If
-                With PipeOutputParams(OptIndex(Index))
+                With PipeOptOutputParams(OptIndex(Index))
                     'If the units have values set for Units type, get the selected index in the unit system
                     If Not .UnitType < 0 Then
                         Unit_index = GetUnitIndex(.UnitType, UnitNames(Index))
