@@ -284,7 +284,7 @@ Partial Module SolveMod
             k = JctObj(JctIndex).PipeIndex(i)
             If k Then
                 With PipeObj(k)
-                    If Math.Abs(.OutputFlowPipe) > MaxFlow Then
+                    If FlowType = 0 Or Math.Abs(.OutputFlowPipe) > MaxFlow Then
                         If FlowType = 0 Then
                             ' With FlowType 0, density is taken at the pipe end on the jct side,
                             ' chosen by the sign as in MaxFlowEnergyIntoJct.
@@ -296,7 +296,7 @@ Partial Module SolveMod
                         Else
                             Flow = Math.Abs(.OutputFlowPipe)
                         End If
-                        MaxFlow = Flow
+                        If Flow > MaxFlow Then MaxFlow = Flow
                     End If
                 End With
             End If
