@@ -122,7 +122,7 @@ Partial Module SolveMod
 			JctPipeLines(NumDataLines) = 1 'Junction
 			JctPipeLineIndexes(NumDataLines) = i
 			If i > 1 Then
-				If MSPipeOutput.ObjTag(JctPipeLineIndexes(NumDataLines)) <> MSPipeOutput.ObjTag(JctPipeLineIndexes(NumDataLines - 1)) Then CostLevelID = CostLevelID + 1
+				If MSJctOutput.ObjTag(JctPipeLineIndexes(NumDataLines)) <> MSJctOutput.ObjTag(JctPipeLineIndexes(NumDataLines - 1)) Then CostLevelID = CostLevelID + 1
 			Else
 				' The first junction always opens a new group, so junctions never share a group
 				' with the last pipe.
@@ -139,7 +139,7 @@ Partial Module SolveMod
 					NumDataLines = NumDataLines + 1
 					JctPipeLines(NumDataLines) = 5 'Add'nl Loss
 					JctPipeLineIndexes(NumDataLines) = i
-					If i > 1 Then
+					If JctPipeLines(NumDataLines - 1) = 5 Then
 						If MSPipeOutput.ObjTag(JctPipeLineIndexes(NumDataLines)) <> MSPipeOutput.ObjTag(JctPipeLineIndexes(NumDataLines - 1)) Then CostLevelID = CostLevelID + 1
 					Else
 						CostLevelID = CostLevelID + 1
