@@ -335,12 +335,12 @@ Partial Module SolveMod
                 Select Case .RoughnessTypeSelect(GlobalMod.diaChangeEnum.diaSolver)
                     Case 2 ' 'smooth pipe friction (all other criteria for smooth flag already handeled)
                         If UseAlternateSmoothFriction Then
-                            ' This test uses the signed Re, while the formulas use XScale, which
+                            ' This test uses the size of Re, while the formulas use XScale, which
                             ' inside the transition range has been raised to ReTransTurb. This
                             ' path returns before the interpolation and before any value is saved,
                             ' and reads DesignFactor with diaInput. Example: Re 10000 gives 0.3164
                             ' / 10 = 0.03164, and Re 100000 gives 0.184 / 10 = 0.0184.
-                            If Re > 20000 Then
+                            If Math.Abs(Re) > 20000 Then
                                 f_factor = .DesignFactor(GlobalMod.diaChangeEnum.diaInput) * 0.184 / (XScale ^ 0.2)
                             Else
                                 f_factor = .DesignFactor(GlobalMod.diaChangeEnum.diaInput) * 0.3164 / (XScale ^ 0.25)
