@@ -536,6 +536,13 @@ Partial Module SolveMod
         '
         If TimeStep < 0 Then
             mdotOutPipe = Abs(PipeObj(PipeIndex).OutputFlowPipe)
+            If TransientFlow Then
+                ReDim PipeFlows(MaxPipeIndex)
+                For i = 1 To 3
+                    JctPipeIndex = JctObj(JctIndex).get_PipeIndex(i)
+                    PipeFlows(JctPipeIndex) = PipeObj(JctPipeIndex).OutputFlowPipe
+                Next i
+            End If
         Else 'transient results stored in output form already...... assume pipe with
             'drops as outppipe  :::-----<-|-----::::
             ReDim PipeFlows(MaxPipeIndex)
