@@ -1109,7 +1109,8 @@ Partial Module SolveMod
 
                     ' The Reynolds number and friction factor come from the first pipe, using its
                     ' flow and its static state at end 0.
-                    PINT = JctObj(JI).PipeIndex(1)
+                    PINT = 0
+                    If JI > 0 Then PINT = JctObj(JI).PipeIndex(1)
                     If PINT > 0 Then
                         With PipeObj(PINT)
                             CurrentRe = Re_Arrow(PINT, .OutputFlowPipe, TemperatureStaticInPipe(PINT, 0), PressureStaticInPipe(PINT, 0), False, False, 0, 0, 0, 0)
@@ -1160,6 +1161,8 @@ Partial Module SolveMod
                                 End If
                             End With
                         End If
+                    Else
+                        TempArray(j) = OutFileValue
                     End If
 
 
