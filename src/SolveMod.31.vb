@@ -256,9 +256,9 @@ Partial Module SolveMod
                 Case CJctCommon.jcttypeEnum.jcttypePump
                     ' Needs a pump control state at or above control-pressure.
                     If PumpCtrlState(JctIndex) >= CJctPump.PumpCtrlStateEnum.pumpCtrlStateControlPressure Then
-                        ' Only the leg holding pipe 2 reaches the inner discharge and suction
-                        ' tests.
-                        If LegIndex = PipeObj(.PipeIndex(2)).PipeInWhichLeg Then
+                        ' Only the legs holding pipe 1 or pipe 2 reach the inner discharge and
+                        ' suction tests.
+                        If LegIndex = PipeObj(.PipeIndex(2)).PipeInWhichLeg OrElse LegIndex = PipeObj(.PipeIndex(1)).PipeInWhichLeg Then
                             If JctIsControlDischargePressurePump(JctIndex) Then
                                 If LegIndex = PipeObj(.PipeIndex(2)).PipeInWhichLeg Then
                                     JctCanSetLegPressure = True
