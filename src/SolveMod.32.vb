@@ -67,9 +67,9 @@ Partial Module SolveMod
                         ElseIf .SolutionStatus = 9 Then    'end1 inlet choked
                             MaxMinVal = Pstag1
                         ElseIf Range = MaxMinEnum.RangeMinPipe Then
-                            MaxMinVal = CSng(Maximum(PStatic1, PStatic2))
-                        Else
                             MaxMinVal = CSng(Minimum(PStatic1, PStatic2))
+                        Else
+                            MaxMinVal = CSng(Maximum(PStatic1, PStatic2))
                         End If
                     End If
             End Select
@@ -247,6 +247,7 @@ Partial Module SolveMod
             End If
         End If
         If BatchFlagSavePDFFile Then
+            Err.Clear()
             PDFFileType = "pdf"
             LenPathFileName = Len(ProjectPathName)
             Do Until Mid(ProjectPathName, LenPathFileName, 1) = "\"
@@ -359,7 +360,7 @@ Partial Module SolveMod
             For n = 1 To NumSolverLegObjs
                 If FilePrint Then
                     Print(FileNum, "Leg=" & CStr(n) & ", Junctions: ")
-                    PrintLine(FileNum, CStr(JctObj(SolverLegObj(n).FirstJctIndex).Number) & CStr(JctObj(SolverLegObj(n).LastJctIndex).Number))
+                    PrintLine(FileNum, CStr(JctObj(SolverLegObj(n).FirstJctIndex).Number) & ", " & CStr(JctObj(SolverLegObj(n).LastJctIndex).Number))
                 End If
             Next
             If FilePrint Then PrintLine(FileNum, " ")
