@@ -90,9 +90,11 @@ Partial Module SolveMod
                 PipeIndex = 0 'Not used in this case
             Else
                 TransValue = 0
-                ' No value is read in this case. The row is mapped to the object index of the
-                ' loaded scenario, so the caller reads it from PipeObj.
-                PipeIndex = MSPipeOutput.CurrentScenarioObjIndex(CInt(OutputRow))
+                ' No value is read in this case. With Index = -1 the row is mapped to the object
+                ' index of the loaded scenario, so the caller reads it from PipeObj.
+                If Index = -1 Then
+                    PipeIndex = MSPipeOutput.CurrentScenarioObjIndex(CInt(OutputRow))
+                End If
             End If
         Else 'PipeIndex <= 0, no value so give missing value
             TransValue = COMMON.GetSpecialOutputFlags(3, False)
