@@ -255,6 +255,7 @@ Partial Module SolveMod
                                 JctObj(JctIndex).OutputPressureStatic = JctObj(JctIndex).OutputPressureStag
                                 JctObj(JctIndex).OutputTemperatureStag = ConvertTemperature(.BackTemperature, .BackTemperatureUnits, "")
                                 JctObj(JctIndex).OutputTemperatureStag = TemperatureLimit(JctObj(JctIndex).OutputTemperatureStag)
+                                JctObj(JctIndex).OutputTemperatureStatic = JctObj(JctIndex).OutputTemperatureStag
                             End If
                         End With
                     Case JUNCTION.JctTypeEnum.PressureKnownJct
