@@ -113,9 +113,6 @@ Partial Friend Module SolveMod
 
         If SolutionData.TemperatureEnthalpyType <> 0 Then
             RelTemperatureEnthalpyTolerance = SolutionData.RelTemperatureEnthalpy
-        Else
-            ' A zero enthalpy type is treated as a solution control error.
-            SolverError = SolverErrorEnum.SOLUTION_CONTROL_ERROR
         End If
 
         ' Any type other than RELATIVE sets the absolute tolerance and any other than ABSOLUTE
