@@ -160,6 +160,9 @@ Partial Module SolveMod
             ' Cancelled is read after the dialog closes and decides all result handling below.
             SolverCancelFlag = .Cancelled
             Cancel_Op = .Cancelled
+            ' Disposed through the With reference, as ExitSolverRun may have set FORMIterate to
+            ' Nothing after closing it.
+            .Dispose()
         End With
 
         If GeneralDebugFlag = gendebugEnum.gendebugModelRun Then _
