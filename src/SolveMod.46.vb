@@ -459,11 +459,12 @@ Partial Module SolveMod
 
                         ' paragraph 8b
                         ' ---------
-                        EndPoint = FindPipeEndpoint(ref_pipe, JctIndex)
-                        Area = CSng(FlowPipeTee(3) / (PipeObj(ref_pipe).Area(diaChangeEnum.diaSolverReduced) * DensityStaticInPipe(ref_pipe, EndPoint, FlowPipeTee(3))))
+                        RefEndPoint = FindPipeEndpoint(ref_pipe, JctIndex)
+                        Area = CSng(FlowPipeTee(3) / (PipeObj(ref_pipe).Area(diaChangeEnum.diaSolverReduced) * DensityStaticInPipe(ref_pipe, RefEndPoint, FlowPipeTee(3))))
 
                         ' paragraph 8c
                         ' ------------
+                        EndPoint = FindPipeEndpoint(PipeIndex, JctIndex)
                         If PipeIndex = straight_pipe Then  ' we need to change the reference
                             ' returning line(straigt pipe ref.)
 
