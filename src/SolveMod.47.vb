@@ -325,9 +325,10 @@ Partial Module SolveMod
                         TeeStraightLossRounded = 0.0#
                     Else
                         PipeRunOut = PipeBranch
-                        EndPoint = FindPipeEndpoint(PipeRunOut, JctIndex)
+                        EndPointRunOut = FindPipeEndpoint(PipeRunOut, JctIndex)
                         'ratio of diverging pipes (#2 diverging pipes across from run)
-                        VRBranch = FlowPipeTee(3) / (PipeObj(PipeRunOut).Area(diaChangeEnum.diaSolverReduced) * SOLVMOD2.DensityStaticInPipe(PipeRunOut, EndPoint, FlowPipeTee(3)))
+                        VRBranch = FlowPipeTee(3) / (PipeObj(PipeRunOut).Area(diaChangeEnum.diaSolverReduced) * SOLVMOD2.DensityStaticInPipe(PipeRunOut, EndPointRunOut, FlowPipeTee(3)))
+                        EndPoint = FindPipeEndpoint(PipeIndex, JctIndex)
 
                         'if runout is an inlet pipe.
                         If PipeIndex = InletP Then
