@@ -90,6 +90,7 @@ Partial Module SolveMod
                 End If
             Case 3
 
+                S = ArchiveObj.Data
                 If IsAutomatedSizingUsedAny() Then
                     If Optimization.OptimizationData.OptimizeLevel > 0 Then
                         Optimization.UnarchiveGeneralOptInfo(S)
@@ -107,6 +108,7 @@ Partial Module SolveMod
                             ' The time is the last space-separated word before the localized word
                             ' for seconds.
                             TimeRatioPos = LenStr.IndexOf(LanguageObj.GetLangString(LangGroupEnum.langgroupGENERAL, "seconds", "", "", "", ""))
+                            If TimeRatioPos < 0 Then TimeRatioPos = LenStr.Length
                             S1 = LenStr.Substring(0, TimeRatioPos).Trim
                             ArchiveItems = S1.Split(" "c)
                             S1 = ArchiveItems(ArchiveItems.GetLength(0) - 1)
@@ -134,7 +136,7 @@ Partial Module SolveMod
                     JctIndex = CommonNumbers.CInteger(LenStr, False)
                     If JctIndex > 0 Then
                         i = WORKMOD.JctIndexFromTag(JctIndex)
-                        JctObj(i).TransientDataExtrapolated = True
+                        If i > 0 Then JctObj(i).TransientDataExtrapolated = True
                     End If
                 Loop
 
