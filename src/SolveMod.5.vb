@@ -445,11 +445,11 @@ Partial Module SolveMod
         'do mod rather than remainder to handle floats(REM works for longs only)
         GetRepeatTransientTime = CurrentTime
         With TransientData
-            ' The time is compared with the span MaxXSolver - MinXSolver, not with MaxXSolver.
+            ' The time is compared with MaxXSolver and wrapped over the span MaxXSolver - MinXSolver.
             ' With MinXSolver 2 and MaxXSolver 12, a time of 11 passes unchanged. Times at or
-            ' below the span, including negative ones, are never wrapped.
-            If CurrentTime > .MaxXSolver - .MinXSolver Then
-                GetRepeatTransientTime = Remainder(CurrentTime, .MaxXSolver - .MinXSolver) + .MinXSolver
+            ' below MaxXSolver, including negative ones, are never wrapped.
+            If CurrentTime > .MaxXSolver Then
+                GetRepeatTransientTime = Remainder(CurrentTime - .MinXSolver, .MaxXSolver - .MinXSolver) + .MinXSolver
             End If
         End With
     End Function
