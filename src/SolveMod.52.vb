@@ -215,7 +215,7 @@ Partial Module SolveMod
                 If JctBal(i) > 0.0R Then
                     'compute inflow boundary energy for jct enthalpy
                     'calculation.
-                    If JctObj(i).JctType <> 1 Then
+                    If JctObj(i).JctType = 1 Then
                         Call GetJctOutputVars(JctH, 19, "BTU/lbm", i, True, -1, False, 3)
                     End If
                 Else
@@ -548,7 +548,7 @@ Partial Module SolveMod
 
         'store value for the next calc.
         PipeObj(PipeIndex).PreviousKCorrection = KCorrectionK
-        GetPipeKFactor = KCorrectionK
+        GetPipeKFactor = KCorrectionK + KCorrection3K
 
     End Function
     ''' <summary>
