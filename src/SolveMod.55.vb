@@ -45,7 +45,6 @@ Partial Module SolveMod
         End If
         'Lower relaxation if flow change hasn't gone down recently
         If NumIterationsSinceFlowChangeLowered > COMPDATA.SolutionData.MaxIterBetweenFlowChangeLowering Then
-            NumIterationsSinceFlowChangeLowered = 0
             If COMPDATA.SolutionData.RelaxationType = eRelaxationType.AUTO_RELAX Or COMPDATA.SolutionData.UseAutoRelaxWhenFixed Then
                 'Lower the relaxation and RelFlowTolerance
                 If FlowRelax > 0.10001 Then
@@ -85,6 +84,7 @@ Partial Module SolveMod
 
                 ' Len of an unset string is 0, so the label only changes when a step was actually
                 ' taken.
+                If Len(RelaxMsg) > 0 Then NumIterationsSinceFlowChangeLowered = 0
                 If ShowFormIterateMessages And Len(RelaxMsg) > 0 Then
                     FORMIterate.LBL_Relaxation.Text = "Automatic: " & RelaxMsg
                     ' Lets the progress form repaint while the solver loop keeps the UI thread
