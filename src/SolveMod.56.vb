@@ -391,7 +391,7 @@ Partial Module SolveMod
                ' True is stored as -1, so the test after this loop reads JctStatus as still True.
                For N = 1 To JctObj(JctIndex).NumLegsAtJct
                   OPI = JctObj(JctIndex).LegsAtJct(N)
-                  If LegIndex <> OPI And SolverLegObj(LegIndex).LegType <> CLegObject.legtypeEnum.legtypeClosed Then
+                  If LegIndex <> OPI And SolverLegObj(OPI).LegType <> CLegObject.legtypeEnum.legtypeClosed Then
                      'There is another open leg at this junction, so junction will be calculated
                      'the old way.  It will also be set to an unsolved status.
                      JctStatus = False
