@@ -495,12 +495,13 @@ ErrorHandler:
                 FORMOutput.TAB_Warnings.Image = My.Resources.aft16_warning_blueCircle
             Case 3 'Only cautions
                 'C1 converts the triangle icon to a circle 
-                Dim bmpLargeImage As Bitmap = My.Resources.aft16_warning_blueTriangle
-                ' The triangle resource is redrawn at 16x16 before it is assigned. A new bitmap is
-                ' created each time this case runs.
-                Dim sz As New System.Drawing.Size(16, 16)
-                Dim bmpSmallImage As New Bitmap(bmpLargeImage, sz)
-                FORMOutput.TAB_Warnings.Image = bmpSmallImage
+                Using bmpLargeImage As Bitmap = My.Resources.aft16_warning_blueTriangle
+                    ' The triangle resource is redrawn at 16x16 before it is assigned. A new bitmap is
+                    ' created each time this case runs.
+                    Dim sz As New System.Drawing.Size(16, 16)
+                    Dim bmpSmallImage As New Bitmap(bmpLargeImage, sz)
+                    FORMOutput.TAB_Warnings.Image = bmpSmallImage
+                End Using
             Case 2 'Only important warnings
                 FORMOutput.TAB_Warnings.Image = My.Resources.aft16_warning_redTriangle
             Case Else  'Show blank icon if none of the above conditions apply to the warnings
