@@ -207,13 +207,13 @@ Partial Module SolveMod
                 .Tag = GlobalMod.FORMOutput.GridTagSummary(OutputForm.summarygridEnum.summarygridHex)
                 .Dock = DockStyle.Fill
                 .InitAFTGrid(GlobalMod.FORMOutput.Name, True)
-                ' From here on, Index holds the previous row's RowData for the group-border check
-                ' below.
-                Index = 0
                 ' With at least one object, setup always gives two or more rows.
                 .Rows = ParamCount
                 .Cols = SumIndex + 1
             End If
+            ' From here on, Index holds the previous row's RowData for the group-border check
+            ' below.
+            Index = 0
 
             For objno = 1 To NumberOfObj
 
