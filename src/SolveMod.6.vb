@@ -98,6 +98,7 @@ Partial Module SolveMod
 		Dim NumParamsDisplayed As Integer
         Dim CellString(MaxPipeIndex) As String
 		Dim CellIndex(MaxPipeIndex) As Integer
+		Dim RowPipeIndex(MaxPipeIndex) As Integer
 		Dim NumPipesDisplayed As Integer
 		Dim HTOutput() As Double
 		Dim MaxHTOutput As Double
@@ -153,6 +154,7 @@ Partial Module SolveMod
 				'ADD THE PIPE NUMBER TO THE LIST ONLY IF IT IS SET TO SHOW IN THE OUTPUT
 				NumPipesDisplayed = NumPipesDisplayed + 1
                 CellIndex(NumPipesDisplayed) = PipeObj(PipeIndex).Number
+                RowPipeIndex(NumPipesDisplayed) = PipeIndex
                 CellString(NumPipesDisplayed) = VB6.Format(CellIndex(NumPipesDisplayed), "###0")
                 If PipeObj(PipeIndex).SpecialConditionSolver = PipeSpecialConditionSolverEnum.Closed_Pipe Then
                     CellString(NumPipesDisplayed) = Trim(COMPDATA.WorkspacePref.ClosedJctSymbol) & CellString(NumPipesDisplayed)
@@ -302,7 +304,7 @@ Partial Module SolveMod
                 ' UseUnits already ends with a tab, so each row ends with an empty trailing field.
                 .AddItem(CellString(RowIndex) & vbTab & UseUnits(RowIndex))
                 .InitCellDataStructForRow(RowIndex)
-                .RowData(RowIndex) = PipeIndexFromRow(RowIndex) 'STORE THE PIPE INDEX IN THE RowData ARRAY
+                .RowData(RowIndex) = RowPipeIndex(RowIndex) 'STORE THE PIPE INDEX IN THE RowData ARRAY
             Next RowIndex
 
             For ParamNum = 1 To i
