@@ -166,22 +166,26 @@ Partial Module SolveMod
                                             End If
 
                                         Else
-                                            If i <= UBound(PipeSizeRange(PSRNum).DiscreteWidthList) Then
-                                                AnyMoreData = True
-                                                OutString = OutString & dbgSepChar _
-                                                          & Format(PipeSizeRange(PSRNum).DiscreteWidthList(i).TrueDuctWidth _
-                                                          * ConvFac, "####0.0000")
-                                            Else
-                                                OutString = OutString & dbgSepChar
+                                            If PipeToPrint.RectWidthOptimized Then
+                                                If i <= UBound(PipeSizeRange(PSRNum).DiscreteWidthList) Then
+                                                    AnyMoreData = True
+                                                    OutString = OutString & dbgSepChar _
+                                                              & Format(PipeSizeRange(PSRNum).DiscreteWidthList(i).TrueDuctWidth _
+                                                              * ConvFac, "####0.0000")
+                                                Else
+                                                    OutString = OutString & dbgSepChar
+                                                End If
                                             End If
 
-                                            If i <= UBound(PipeSizeRange(PSRNum).DiscreteHeightList) Then
-                                                AnyMoreData = True
-                                                OutString = OutString & dbgSepChar _
-                                                          & Format(PipeSizeRange(PSRNum).DiscreteHeightList(i).TrueDuctHeight _
-                                                          * ConvFac, "####0.0000")
-                                            Else
-                                                OutString = OutString & dbgSepChar
+                                            If PipeToPrint.RectHeightOptimized Then
+                                                If i <= UBound(PipeSizeRange(PSRNum).DiscreteHeightList) Then
+                                                    AnyMoreData = True
+                                                    OutString = OutString & dbgSepChar _
+                                                              & Format(PipeSizeRange(PSRNum).DiscreteHeightList(i).TrueDuctHeight _
+                                                              * ConvFac, "####0.0000")
+                                                Else
+                                                    OutString = OutString & dbgSepChar
+                                                End If
                                             End If
                                         End If
                                     End If
@@ -333,10 +337,10 @@ Partial Module SolveMod
                                       & Format(PipeToPrint.IDFeet(GlobalMod.diaChangeEnum.diaSolver) _
                                       * ConvFac, "####0.0000")
                         Else  'Rectangular Duct
-                            OutString = OutString & dbgSepChar _
+                            If PipeToPrint.RectWidthOptimized Then OutString = OutString & dbgSepChar _
                                         & Format(PipeToPrint.DuctWidthFeet(GlobalMod.diaChangeEnum.diaSolver) _
                                         * ConvFac, "####0.0000")
-                            OutString = OutString & dbgSepChar _
+                            If PipeToPrint.RectHeightOptimized Then OutString = OutString & dbgSepChar _
                                         & Format(PipeToPrint.DuctHeightFeet(GlobalMod.diaChangeEnum.diaSolver) _
                                         * ConvFac, "####0.0000")
                         End If
