@@ -469,7 +469,6 @@ Partial Module SolveMod
                                         'TO ACCOUNT FOR SPRINKLER FLOWAREA RATIO VERSUS OPEN AREA WITH SPRAY ORIFICE
                                         '2.54**2/30.48**2 = 1/144
                                         .RSpray = 1.0! / (2.0! * CDA ^ 2 * RhoL * 32.17404 / 0.0069444438888889)
-                                        If GlobalMod.JctObj(l).JctEqnNumber > 0 Then .RSpray = GlobalMod.JctObj(l).DesignFactor * .RSpray
                                     Else
                                         .RSpray = 1.0!
                                         'DEFAULT TO 1 TO AVOID DIVIDE BY ZERO
