@@ -540,6 +540,7 @@ Partial Module SolveMod
                                     Case 2
 
                                         .PumpFlowSolver = GetControlParameterValue(jctI, TimePlusDeltaT, .SteadyFlowOnePump, 1, -1, False, False, False, 1, 0.0#) * .NumberParallelPumps
+                                        .PumpFlowSolver = .PumpFlowSolver * .SlurryFlowMultiplier
                                         ArgTemp56 = JctObj(jctI).FlowJct
                                         ArgTemp58 = 0.99999
                                         If Not NearRealNumbers(ArgTemp56, .PumpFlowSolver, ArgTemp58) Then
