@@ -74,7 +74,7 @@ Partial Module SolveMod
                             If (JctObj(JctIndex).SpecialCondition = specialconditionNone) Or (.TransientExists = True) Then
 
                                 'first pressure to flow
-                                If JctObj(JctIndex).SpecialConditionSolver = specialconditionsolverRegulating Then
+                                If JctObj(JctIndex).SpecialConditionSolver = specialconditionsolverClosing Then
                                     PrevFlow = 0
                                 Else
                                     PipeIndex1 = (JctObj(JctIndex).PipeIndex(1))
@@ -499,9 +499,9 @@ Partial Module SolveMod
             End Select
 
             If Not OutputIsOK Then
-                If Not WarningsOK Then
+                If WarningsOK Then
                     Call AddBlankLineIfNeeded(FORMOutput.LST_GeneralWarnings)
-                    WarningsOK = True
+                    WarningsOK = False
                 End If
                 'generate common part of warning msg
                 TempStr = "***" _
