@@ -244,6 +244,7 @@ Partial Module SolveMod
                             max1 = Maximum(max1, InternalPipeResults(I, J).ReNum)
                         Next
                     End With
+                    TempArray(I) = max1
                 Next
             Case 39
                 For I = StartItem To EndItem
@@ -253,6 +254,7 @@ Partial Module SolveMod
                             min2 = Minimum(min2, InternalPipeResults(I, J).ReNum)
                         Next
                     End With
+                    TempArray(I) = min2
                 Next
             Case 44
                 For I = StartItem To EndItem
@@ -262,6 +264,7 @@ Partial Module SolveMod
                             max1 = Maximum(max1, InternalPipeResults(I, J).M)
                         Next
                     End With
+                    TempArray(I) = max1
                 Next
             Case 45
                 For I = StartItem To EndItem
@@ -271,6 +274,7 @@ Partial Module SolveMod
                             min2 = Minimum(min2, InternalPipeResults(I, J).M)
                         Next
                     End With
+                    TempArray(I) = min2
                 Next
 
         End Select
@@ -324,7 +328,7 @@ Partial Module SolveMod
                         If VaporDataExists(JctObj(I).FluidIndex) Then
                             dblUnits = "feet2"
                             JL(1) = I
-                            GetValveSumOutputVars(1, JL, TempArray1, 10, Units, 1, True, -1, False)
+                            GetValveSumOutputVars(1, JL, TempArray1, 10, dblUnits, 1, True, -1, False)
                             TempArray(I) = TempArray1(1)
 
                             dblAns = TempArray(I)
@@ -427,6 +431,8 @@ Partial Module SolveMod
                             ' A zero NPSHR leaves 0 instead of dividing by zero.
                             If TempArray(I) = 0 Then
                                 Continue For
+                            ElseIf TempArray1(1) <= GetSpecialOutputFlags(0, True) Then
+                                TempArray(I) = TempArray1(1)
                             Else
                                 ' This is a fractional margin, positive when NPSHA exceeds NPSHR.
                                 ' With NPSHR 8, an NPSHA of 12 gives 0.5 and an NPSHA of 6 gives
