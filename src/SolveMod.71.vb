@@ -172,7 +172,7 @@ Partial Module SolveMod
                 prevjct.SolutionStatus =
                     GetSpecCondAndStatus(
                         objtypesEnum.objtypePumpSummary,
-                        iSystemElm,
+                        jctRow(iSystemElm),
                         pumpsumOutputEnum.SpecCondAndStatus,
                         CInt(time))
             Next iSystemElm
