@@ -112,7 +112,7 @@ Partial Module SolveMod
                 With GlobalMod.JctObj(Math.Abs(RowJunctions(Index)))
                     ' The status is refreshed for each reported time, so the "No Solution" test
                     ' below reflects this time and not an earlier one.
-                    .SolutionStatus = GetSpecCondAndStatus(COMPDATA.objtypesEnum.objtypeHexSummary, Index, 60, CurrentTime)
+                    .SolutionStatus = GetSpecCondAndStatus(COMPDATA.objtypesEnum.objtypeHexSummary, TagJctHex(Index), 60, CurrentTime)
                 End With
             Next Index
 
