@@ -89,8 +89,7 @@ Partial Module SolveMod
                 TankIndex(RowCount) = JctObj(ArrayIndex).Number
                 TankNumber(RowCount) = VB6.Format(TankIndex(RowCount), "###0")
                 ' This row from the tank summary output, for the current scenario, is what the
-                ' per-row status lookup below uses. The list position in ArrayIndex is used for
-                ' SolutionStatus above.
+                ' status lookups below use.
                 TankTag(RowCount) = MSTankSumOutput.GetRowFromTag(JctObj(ArrayIndex).Number,
                                  COMPDATA.ScenarioMgr.CurrentNumber)
             End If
@@ -120,7 +119,7 @@ Partial Module SolveMod
             For ArrayIndex = 1 To RowCount
                 ' Status must be set for every listed tank before any variable is read at this
                 ' step, because the "No Solution" test below reads it.
-                JctObj(Math.Abs(TankRowIndex(ArrayIndex))).SolutionStatus = GetSpecCondAndStatus(objtypesEnum.objtypeTankSummary, ArrayIndex, 60, RowCounter)
+                JctObj(Math.Abs(TankRowIndex(ArrayIndex))).SolutionStatus = GetSpecCondAndStatus(objtypesEnum.objtypeTankSummary, TankTag(ArrayIndex), 60, RowCounter)
             Next
             For VarCtr = 1 To HeaderCount
                 ' Text?
@@ -269,7 +268,7 @@ Partial Module SolveMod
                 .Col = -1
                 .TopRow = 1
                 .LeftCol = 1
-                .Visible = False
+                .Visible = True
             End If
         End With
     End Sub
