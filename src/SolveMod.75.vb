@@ -129,7 +129,7 @@ Partial Module SolveMod
                     ElseIf .JControlValve.LossType >= 0 Or .JControlValve.LossType = -2 Then
                         Dim KValue As Single = GetCtrlVlvKValue(JctIndex)
                         If KValue < .JControlValve.FullyOpenK(JctIndex, FlowToUse) And .JControlValve.ValveState = 0 Then
-                            ValveFailedFlag = 2
+                            ValveFailedFlag = 1
                             ControlValveStateChange = True
                             SolverFailureState = GlobalMod.CVFailedCause.CVFailedInletAddPressureNeeded
                             PressureDeficit = DeficitDP
