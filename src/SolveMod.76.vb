@@ -474,6 +474,7 @@ Partial Module SolveMod
                     Case eJunctionObj.Spray
 
                         With JctObj(J).JSpray
+                            RSpray = 0
                             Select Case .LossType
                                 Case eJctSprayLossValueOptions.CdA
                                     RSpray = .CdASolver
