@@ -68,6 +68,7 @@ Partial Module SolveMod
             If NumDataSeries = 1 Then
                 .Height = 15
                 .Enabled = False
+                .Redraw = C1.Win.C1FlexGrid.Classic.RedrawSettings.flexRDDirect
                 Exit Sub
             End If
             If GSCManager.NumAppliedVariables(False) > 0 Then
