@@ -87,6 +87,7 @@ Partial Module SolveMod
             If AppliedGoalCount = 1 Then
                 .Height = 15
                 .Enabled = False
+                If SetupOutput = False Then .Redraw = C1.Win.C1FlexGrid.Classic.RedrawSettings.flexRDDirect
                 Exit Sub
             Else
                 If GSCManager.NumAppliedGoals(False) > 0 Then
