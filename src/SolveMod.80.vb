@@ -420,7 +420,7 @@ Partial Module SolveMod
                                 JctObj(JctIndex).OutputPressureStag = PipeObj(CurrentPipeIndex).OutputPressureStag(PipeEndindx1) + DP_JctHydro(JctIndex)
                                 CurrentPressure = JctObj(JctIndex).OutputPressureStag
                             Else
-                                JctObj(JctIndex).OutputPressureStag = PipeObj(CurrentPipeIndex).OutputPressureStag(PipeEndindx2) - HToP(CurrentPipeIndex, G, True, False) * (JctObj(JctIndex).PipeElevationFeet(PipeObj(CurrentPipeIndex).Number) - JctObj(JctIndex).JctElevation(1))
+                                JctObj(JctIndex).OutputPressureStag = PipeObj(CurrentPipeIndex).OutputPressureStag(PipeEndindx1) + HToP(CurrentPipeIndex, G, True, False) * (JctObj(JctIndex).PipeElevationFeet(PipeObj(CurrentPipeIndex).Number) - JctObj(JctIndex).JctElevation(1))
                                 CurrentPressure = JctObj(JctIndex).OutputPressureStag
                             End If
                         End If
