@@ -60,7 +60,7 @@ Public Class WrkspaceRenumberUC
                 ' Keeps next number plus increment within -99999 to 99999; with next number 99990
                 ' and increment 20 the field becomes 9.
                 If CLong(.Text, False) + CLong(TXT_NextNumber.Text, False) < -99999 Then
-                    .Text = ToSTR(-99999 + CLong(TXT_NextNumber.Text, False))
+                    .Text = ToSTR(-99999 - CLong(TXT_NextNumber.Text, False))
                 ElseIf CLong(.Text, False) + CLong(TXT_NextNumber.Text, False) > 99999 Then
                     .Text = ToSTR(99999 - CLong(TXT_NextNumber.Text, False))
                 End If
