@@ -35,6 +35,7 @@ Friend Class ZoomForm
 		' Percent becomes a factor, so "150" gives 1.5. It is then held to 0.05–2, so "3" becomes
 		' 0.05 and "250" becomes 2.
 		TempSingle = CommonNumbers.CSingle(ZoomInput, TempBoolean, TempBoolean2) / 100
+		If TempSingle = 0 AndAlso Not IsNumeric(ZoomInput) Then Exit Sub
 		
 		Select Case TempSingle
 			Case Is < 0.05
