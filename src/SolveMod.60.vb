@@ -142,13 +142,13 @@ Partial Module SolveMod
                         .Dock = DockStyle.Fill
 
                         .InitAFTGrid(FORMOutput.Name, True)
-                        iPrevRowParamtValu = 0
                         .Rows = 1 ' it actually makes 2 rows
 
                         .Rows = RowCount
                         ' Column 0 holds the row label; parameter columns start at 1.
                         .Cols = TimeStepIndex + 1
                     End If
+                    iPrevRowParamtValu = 0
 
                     For T1 = 1 To TimeStepCount
 
