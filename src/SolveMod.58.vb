@@ -185,7 +185,7 @@ Partial Module SolveMod
                 JctFlow = JctObj(JctIndex).FlowJct
             Case JunctionTypeEnum.Spray
                 TmpP = P_Exit(JctIndex) - JctObj(JctIndex).OutputPressureStag
-                If SprayJctIsOpen(JctIndex) And JctObj(JctIndex).JSpray.RSpray <> 0.0# And JctObj(JctIndex).JctEqnNumber > 0 Then
+                If SprayJctIsOpen(JctIndex) And JctObj(JctIndex).JSpray.RSpray > 0.0# And JctObj(JctIndex).JctEqnNumber > 0 Then
                     ' The spray flow takes its sign from the pressure difference and its size from
                     ' sqrt(|dP| / R), e.g. dP = 400 and R = 4 gives 10.
                     JctFlow = Math.Sign(TmpP) * Math.Sqrt(Math.Abs(TmpP) / JctObj(JctIndex).JSpray.RSpray)
