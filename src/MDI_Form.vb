@@ -18,7 +18,7 @@ Partial Public Class MDI_Form
     Friend WithEvents tb_Edit_PipeFittings As New ToolStripMenuItem("Pipe &Fittings && Losses...")
     Friend tb_View As New ToolStripMenuItem("&View")
     Friend WithEvents tb_View_Zoom As New ToolStripMenuItem("&Zoom...")
-    ' Enabled after a run (SolveMod.50); nothing selects graph data, so it is not in the View menu.
+    ' Enabled after a run (SolveMod.ViewResults); nothing selects graph data, so it is not in the View menu.
     Friend tb_View_SelectGraphData As New ToolStripMenuItem("Select &Graph Data...") With {.Enabled = False}
     Friend tb_Analysis As New ToolStripMenuItem("&Analysis")
     Friend WithEvents tb_Analysis_RunModel As New ToolStripMenuItem("&Run Model", Nothing, Nothing, Keys.Control Or Keys.R)
