@@ -986,8 +986,7 @@ Partial Module SolveMod
     End Function
 
     ''' <summary>
-    ''' True when pipes of the scenario have additional losses; the program keeps none (the loss
-    ''' items come with a later issue).
+    ''' True when pipes of the scenario have additional losses; the program keeps none.
     ''' </summary>
     Public Function AddnlLossExist(ByVal ScenarioIndex As Integer) As Boolean
         Return False
