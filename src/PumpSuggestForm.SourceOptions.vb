@@ -112,10 +112,10 @@ Partial Friend Class PumpSuggestForm
 		TempPump(NumTempPumps).CustomName = PumpModel
 		
 		With TempPump(NumTempPumps)(1)
+			' Each curve is added with its own point count. The NPSH and efficiency curves are
+			' added only when found in the file.
 			'Set the head vs. flow curve data
 			For j = 0 To NumHeadCurvePoints - 1
-				' Each curve is added with its own point count. The NPSH and efficiency curves
-				' are added only when found in the file.
 				.AddXYData(HeadCurveQ(j), HeadCurveH(j))
 			Next j
 			If NPSHCurveFound Then
