@@ -45,21 +45,21 @@ Public Class AFTFile
 
         Try
             Using aFTtextComplete As StreamReader = New StreamReader(path, System.Text.Encoding.Default)
-                Dim lineslist As Generic.List(Of String) = New Generic.List(Of String)
-                Dim aux As String
-                Dim cont As Integer
+            Dim lineslist As Generic.List(Of String) = New Generic.List(Of String)
+            Dim aux As String
+            Dim cont As Integer
 
-                ' A non-Nothing seed lets the loop run until ReadLine returns Nothing at end of file.
-                aux = " "
-                cont = 0
-                While Not aux Is Nothing
-                    aux = aFTtextComplete.ReadLine()
-                    If Not aux Is Nothing Then
-                        lineslist.Add(aux.ToString)
-                    End If
-                End While
-                aFTtextComplete.Close()
-                mLines = lineslist.ToArray
+            ' A non-Nothing seed lets the loop run until ReadLine returns Nothing at end of file.
+            aux = " "
+            cont = 0
+            While Not aux Is Nothing
+                aux = aFTtextComplete.ReadLine()
+                If Not aux Is Nothing Then
+                    lineslist.Add(aux.ToString)
+                End If
+            End While
+            aFTtextComplete.Close()
+            mLines = lineslist.ToArray
             End Using
 
             mName = path

@@ -30,21 +30,21 @@ Public Class SizingComSizeGroupUC
     Private Sub BTN_CreateCSG_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTN_CreateCSG.Click
         Using GroupMgr As New GroupManagerForm
 
-            ' This blocks only when there are no pipes and no junctions at all.
-            If MaxPipeIndex + MaxJctIndex = 0 Then
-                MsgBox("There are no pipes or junctions for a group.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, AFTAppName)
-                Exit Sub
-            End If
+        ' This blocks only when there are no pipes and no junctions at all.
+        If MaxPipeIndex + MaxJctIndex = 0 Then
+            MsgBox("There are no pipes or junctions for a group.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, AFTAppName)
+            Exit Sub
+        End If
 
-            Call GroupMgr.SetUpGroupManagerForm(True, CGroup.grouptypeEnum.grouptypeCommonSize)
-            ' If the dialog is cancelled, links and the tree are left unchanged.
-            If GroupMgr.DialogResult <> DialogResult.OK Then Exit Sub
+        Call GroupMgr.SetUpGroupManagerForm(True, CGroup.grouptypeEnum.grouptypeCommonSize)
+        ' If the dialog is cancelled, links and the tree are left unchanged.
+        If GroupMgr.DialogResult <> DialogResult.OK Then Exit Sub
 
-            ' Reset links.
-            Call ResetLinksFromCustomSizeGroups()
+        ' Reset links.
+        Call ResetLinksFromCustomSizeGroups()
 
-            ' Just reload the TreeView.
-            Call LoadCommonSizeGroupTree()
+        ' Just reload the TreeView.
+        Call LoadCommonSizeGroupTree()
         End Using
 
     End Sub
@@ -52,14 +52,14 @@ Public Class SizingComSizeGroupUC
     Private Sub BTN_EditCSG_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTN_EditCSG.Click
         Using GroupMgr As New GroupManagerForm
 
-            Call GroupMgr.SetUpGroupManagerForm(False, CGroup.grouptypeEnum.grouptypeCommonSize)
-            If GroupMgr.DialogResult <> DialogResult.OK Then Exit Sub
+        Call GroupMgr.SetUpGroupManagerForm(False, CGroup.grouptypeEnum.grouptypeCommonSize)
+        If GroupMgr.DialogResult <> DialogResult.OK Then Exit Sub
 
-            ' Reset links.
-            Call ResetLinksFromCustomSizeGroups()
+        ' Reset links.
+        Call ResetLinksFromCustomSizeGroups()
 
-            ' Just reload the TreeView.
-            Call LoadCommonSizeGroupTree()
+        ' Just reload the TreeView.
+        Call LoadCommonSizeGroupTree()
         End Using
 
     End Sub

@@ -166,26 +166,24 @@ Partial Module SolveMod
                                             End If
 
                                         Else
-                                            If PipeToPrint.RectWidthOptimized Then
-                                                If i <= UBound(PipeSizeRange(PSRNum).DiscreteWidthList) Then
-                                                    AnyMoreData = True
-                                                    OutString = OutString & dbgSepChar _
-                                                              & Format(PipeSizeRange(PSRNum).DiscreteWidthList(i).TrueDuctWidth _
-                                                              * ConvFac, "####0.0000")
-                                                Else
-                                                    OutString = OutString & dbgSepChar
-                                                End If
+                                            If Not PipeToPrint.RectWidthOptimized Then
+                                            ElseIf i <= UBound(PipeSizeRange(PSRNum).DiscreteWidthList) Then
+                                                AnyMoreData = True
+                                                OutString = OutString & dbgSepChar _
+                                                          & Format(PipeSizeRange(PSRNum).DiscreteWidthList(i).TrueDuctWidth _
+                                                          * ConvFac, "####0.0000")
+                                            Else
+                                                OutString = OutString & dbgSepChar
                                             End If
 
-                                            If PipeToPrint.RectHeightOptimized Then
-                                                If i <= UBound(PipeSizeRange(PSRNum).DiscreteHeightList) Then
-                                                    AnyMoreData = True
-                                                    OutString = OutString & dbgSepChar _
-                                                              & Format(PipeSizeRange(PSRNum).DiscreteHeightList(i).TrueDuctHeight _
-                                                              * ConvFac, "####0.0000")
-                                                Else
-                                                    OutString = OutString & dbgSepChar
-                                                End If
+                                            If Not PipeToPrint.RectHeightOptimized Then
+                                            ElseIf i <= UBound(PipeSizeRange(PSRNum).DiscreteHeightList) Then
+                                                AnyMoreData = True
+                                                OutString = OutString & dbgSepChar _
+                                                          & Format(PipeSizeRange(PSRNum).DiscreteHeightList(i).TrueDuctHeight _
+                                                          * ConvFac, "####0.0000")
+                                            Else
+                                                OutString = OutString & dbgSepChar
                                             End If
                                         End If
                                     End If
