@@ -1011,8 +1011,8 @@ Friend Class EGISWrapper
     ''' </summary>
     Private Sub SetSavedDataFlag()
 
-        If SelectedLabelIndexPipes = -1 And FrictionArray(0) = -1 _
-                And FrictionArray(1) = -1 And FrictionArray(2) = "-1" _
+        If SelectedLabelIndexPipes = -1 And GetFrictionDataIndex() = -1 _
+                And GetFrictionMethodSelection() = -1 And GetFrictionUnits() = "-1" _
                 And LengthDictionary Is Nothing _
                 And InnerDiameterDictionary Is Nothing _
                 And SelectedLabelIndexJunctions = -1 _

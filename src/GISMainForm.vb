@@ -185,6 +185,8 @@ Partial Public Class GISMainForm
                         FileCounter += 1
                         ' Each new file starts with the first preferred unit.
                         ShapeFileReader.SelectedUnits = COMPDATA.ParameterData.PreferredUnits(0).ToString 'Set the default units to the first unit for each object type.
+                        ' A new file takes the current grid points/scale points; files already listed keep their own.
+                        ShapeFileReader.ScalePipeLengths(UserGridPoints, UserScalePoints)
 
                         ' A zero object type marks the pipe file. It sets the one-pipe flag and
                         ' records the pipe key so the rebuild below can place it first.
@@ -317,17 +319,18 @@ Partial Public Class GISMainForm
             Select Case EGISWrapperDictionary(FileCounter).ShapeFileObjectType 'Load the grid based upon the objecttype.
                 Case objtypesEnum.objtypePipe
                     'Load the object type into the grid.
-                    .AddItem(ShortFileName & vbTab & "Pipes" & vbTab & UserGridPoints & "/" & UserScalePoints & " " & EGISWrapperDictionary(FileCounter).SelectedUnits)
+                    .AddItem(ShortFileName & vbTab & "Pipes" & vbTab & EGISWrapperDictionary(FileCounter).UserGridPoints & "/" & EGISWrapperDictionary(FileCounter).UserScalePoints & " " & EGISWrapperDictionary(FileCounter).SelectedUnits)
                 Case objtypesEnum.objtypeJct
-                    ' New junction files always show "Branches" until the user picks another type.
-                    .AddItem(ShortFileName & vbTab & "Branches" & vbTab & UserGridPoints & "/" & UserScalePoints & " " & EGISWrapperDictionary(FileCounter).SelectedUnits)
+                    ' The type stored on the file, as named in the combo list: new junction files
+                    ' are Branches until the user picks another type.
+                    .AddItem(ShortFileName & vbTab & Split(LoadJunctionTypesIntoComboBox(), "|")(Array.IndexOf({JunctionTypeEnum.BRANCH, JunctionTypeEnum.PUMP, JunctionTypeEnum.TANK, JunctionTypeEnum.VALVE}, EGISWrapperDictionary(FileCounter).JunctionObjectType)) & vbTab & EGISWrapperDictionary(FileCounter).UserGridPoints & "/" & EGISWrapperDictionary(FileCounter).UserScalePoints & " " & EGISWrapperDictionary(FileCounter).SelectedUnits)
             End Select
 
             'Call the addButtonToRow sub in order to a button to the scaling row(CG_Gis_Gis_0001)
             AddButtonToRow(FileCounter, 3)
 
-            'Scale the pipe lengths with the current grid points/scale points
-            EGISWrapperDictionary(FileCounter).ScalePipeLengths(UserGridPoints, UserScalePoints)
+            'Scale the pipe lengths with the file's own grid points/scale points
+            EGISWrapperDictionary(FileCounter).ScalePipeLengths(EGISWrapperDictionary(FileCounter).UserGridPoints, EGISWrapperDictionary(FileCounter).UserScalePoints)
 
             .ShowCellLabels = True 'Prevent a bug from caused by cell label when adding new item 
         End With
@@ -537,12 +540,12 @@ Partial Public Class GISMainForm
     Private Sub RemoveFile_Click(sender As System.Object, e As EventArgs) Handles RemoveFile.Click
         'Backup EGISWrapperDocument
         Dim TempEGISWrapperDocument As New Dictionary(Of Integer, EGISWrapper)(EGISWrapperDictionary)
-        EGISWrapperDictionary.Clear()
 
         'Set the current row
         With Me.GISFileGrid
             Dim CurrentRow As Integer = .Row
             If CurrentRow > 0 Then
+                EGISWrapperDictionary.Clear()
                 RemoveCellButtons()
                 FileCounter = 0
                 .Rows = 1

@@ -106,8 +106,6 @@ Partial Friend Class NameForm
 		
 		Call SetFonts(Me)
 		
-		' Load runs on first show, so a value set before that is reset to False.
-		DontAllowOnlyNumeric = False
 		LBL_Phone.Visible = False
 		TXT_Phone.Visible = False
 		LBL_Location.Visible = False

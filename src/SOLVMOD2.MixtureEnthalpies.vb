@@ -457,6 +457,7 @@ Partial Module SOLVMOD2
                                                 ' loop after this pass.
                                                 If MaxVariation_M = LastCmprFuncValue_M(2) Then
                                                     MaxVariation_M = 0.0#
+                                                    SecantInterpolation_M = TempStatOut
                                                 Else
                                                     ' This gives the temperature where the straight line
                                                     ' through the current (residual, temperature) point
@@ -467,6 +468,7 @@ Partial Module SOLVMOD2
                                             Else
                                                 If MaxVariation_M = LastCmprFuncValue_M(1) Then
                                                     MaxVariation_M = 0.0#
+                                                    SecantInterpolation_M = TempStatOut
                                                 Else
                                                     SecantInterpolation_M = Interpolate_Y_Double(0.0#, MaxVariation_M, LastCmprFuncValue_M(1), TempStatOut, JctState_MaxTemp(1))
                                                 End If
@@ -790,7 +792,7 @@ Partial Module SOLVMOD2
                                     '' -------------------------------------------------------------------
                                 End If
                             End If
-
+                        End If
 
                             ' All concentrations are restored before the junction temperature is
                             ' derived. T_FROM_H_Arrow must see the mixture, not a single
@@ -852,7 +854,6 @@ Partial Module SOLVMOD2
                                 End If
 
                             End If
-                        End If
 
                     End If
                 End If

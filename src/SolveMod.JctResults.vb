@@ -973,7 +973,7 @@ NextPortion:
                                 End If
 
                                 CompParamID(CompRows) = CurParamID
-                                CompDisplayUnits(CompRows) = FluidNum
+                                CompDisplayUnits(CompRows) = TempStr2
 
                                 Find_MaxMin_AbsoluteValues_In_Array(OutputArray, NumRows, _
                                                                     MinOfArray, _
@@ -1009,6 +1009,7 @@ NextPortion:
             ' load the composition table data/grid...
             With FORMOutput.GRD_JctComposition
                 .Tag = FORMOutput.GridTagJctComposition
+                .Visible = True
                 .Dock = DockStyle.Fill
                 .InitAFTGrid(FORMOutput.Name, True)
 
@@ -1117,7 +1118,7 @@ NextPortion:
                         If .UnitType >= 0 Then
                             SelectedRow = UNITS.GetUnitIndex( _
                                                .UnitType, _
-                                               OutputParamDisplayUnits(Col))
+                                               CompDisplayUnits(Col))
                         Else
                             SelectedRow = -1
 

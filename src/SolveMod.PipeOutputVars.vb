@@ -763,7 +763,7 @@ Partial Module SolveMod
                 For i = StartIndex To EndIndex
                     Call GetPipeIndexOrValueFromOutFile(Index, i, OutType, TimeStep, OraOut, ID, ActualP)
                     If (ID > 0) Then
-                        TempArray(i) = ConversionFactor * EnthalpyInPipe(ID, END_PIPE)
+                        TempArray(i) = ConversionFactor * EnthalpyInPipe(ID, MID_PIPE)
                     Else
                         TempArray(i) = ConversionFactor * ActualP
                     End If
@@ -775,7 +775,7 @@ Partial Module SolveMod
                 For i = StartIndex To EndIndex
                     Call GetPipeIndexOrValueFromOutFile(Index, i, OutType, TimeStep, OraOut, ID, ActualP)
                     If (ID > 0) Then
-                        TempArray(i) = ConversionFactor * EnthalpyInPipe(ID, MID_PIPE)
+                        TempArray(i) = ConversionFactor * EnthalpyInPipe(ID, END_PIPE)
                     Else
                         TempArray(i) = ConversionFactor * ActualP
                     End If

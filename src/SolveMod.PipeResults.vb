@@ -632,6 +632,7 @@ EndOfPipeOutput:
 			'***CREATE THE GRID AND RELEVANT OUTPUT TABLE
 			With FORMOutput.GRD_PipeComposition
 				.Tag = FORMOutput.GridTagPipeComposition
+				.Visible = True
 				.Dock = System.Windows.Forms.DockStyle.Fill
 				.InitAFTGrid(FORMOutput.Name, True)
 				If SetupOutput Then

@@ -774,15 +774,16 @@ ProcessEnd:
             Case PressureTypeEnum.PressureTypeRel
                 PConvergenceFlag = PRelConvFlag
 
-            ' The Or and And cases only ever set the flag to True, so on failure the caller's
-            ' value stands. Only the Abs and Rel cases can turn it to False. An unlisted
-            ' PressureType leaves it untouched.
+            ' As in UpdatePressures, the Or and And cases start from False. An unlisted
+            ' PressureType leaves the caller's value untouched.
             Case PressureTypeEnum.PressureTypeOr
+                PConvergenceFlag = False
                 If (PAbsConvFlag Or PRelConvFlag) Then
                     PConvergenceFlag = True
                 End If
 
             Case PressureTypeEnum.PressureTypeAnd
+                PConvergenceFlag = False
                 If (PAbsConvFlag And PRelConvFlag) Then
                     PConvergenceFlag = True
                 End If

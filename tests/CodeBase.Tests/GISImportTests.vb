@@ -138,6 +138,26 @@ Public Class GISImportTests
                End Function
     End Function
 
+    ''' <summary>The scaling cell button of Row, answered with GridPoints grid points to 1 meter.</summary>
+    Private Shared Function ScaleRow(ByVal Row As Integer, ByVal GridPoints As String) As Func(Of Boolean)()
+        Return {Function()
+                    Dim f As GISMainForm = Main(3)
+                    If f Is Nothing Then Return False
+                    Dim r As Drawing.Rectangle = f.GISFileGrid.GetCellRect(Row, 2, False)
+                    Dim Down As Reflection.MethodInfo = GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                    Return Post(f, Sub() Down.Invoke(f.GISFileGrid, {New MouseEventArgs(MouseButtons.Left, 1, r.Right - 4, r.Y + r.Height \ 2, 0)}))
+                End Function,
+                Function()
+                    Dim s As GISScalingForm = Shown(Of GISScalingForm)()
+                    If s Is Nothing Then Return False
+                    s.GisFileScalingUserControl1.TXT_GridPoints.Text = GridPoints
+                    s.GisFileScalingUserControl1.TXT_ScalePoints.Text = "1"
+                    s.GisFileScalingUserControl1.CMB_Units.Text = "meters"
+                    s.BTN_OK.PerformClick()
+                    Return True
+                End Function}
+    End Function
+
     '------------------------------------------------------------ tests
 
     <Fact>
@@ -157,23 +177,12 @@ Public Class GISImportTests
                       m.BTN_OK.PerformClick()
                       Return True
                   End Function)
-        ' The pipe row's scaling cell button: 2 grid points are 1 meter
-        Steps.Add(Function()
-                      Dim f As GISMainForm = Main(3)
-                      If f Is Nothing Then Return False
-                      Dim r As Drawing.Rectangle = f.GISFileGrid.GetCellRect(1, 2, False)
-                      Dim Down As Reflection.MethodInfo = GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                      Return Post(f, Sub() Down.Invoke(f.GISFileGrid, {New MouseEventArgs(MouseButtons.Left, 1, r.Right - 4, r.Y + r.Height \ 2, 0)}))
-                  End Function)
-        Steps.Add(Function()
-                      Dim s As GISScalingForm = Shown(Of GISScalingForm)()
-                      If s Is Nothing Then Return False
-                      s.GisFileScalingUserControl1.TXT_GridPoints.Text = "2"
-                      s.GisFileScalingUserControl1.TXT_ScalePoints.Text = "1"
-                      s.GisFileScalingUserControl1.CMB_Units.Text = "meters"
-                      s.BTN_OK.PerformClick()
-                      Return True
-                  End Function)
+        ' The pipe row's scaling cell button: 2 grid points are 1 meter; the point row's: 3 are 1 meter
+        Steps.AddRange(ScaleRow(1, "2"))
+        Steps.AddRange(ScaleRow(2, "3"))
+        ' Adding the pipe file again is refused, and the pipe file keeps its own scaling
+        Steps.AddRange(AddFile(3, Lines))
+        Steps.Add(AddressOf AnswerInfo)
         Steps.Add(Click(3, Function(f) f.ImportButton, Function(f) f.GISFileGrid.TextMatrix(1, 2) = "2/1 meters"))
         RunImport(Steps.ToArray)
 
@@ -206,8 +215,13 @@ Public Class GISImportTests
             Steps.AddRange(AddFile(2, Path))
             Steps.Add(AddressOf AnswerInfo)
         Next
-        ' Removing the pipe file leaves the point file with the one mapping button of its row
+        ' Remove File with no file row chosen removes nothing; removing the pipe file then leaves
+        ' the point file with the one mapping button of its row
         Steps.AddRange(AddFile(2, WritePoints()))
+        Steps.Add(Click(3, Function(f) f.RemoveFile, Function(f)
+                                                          f.GISFileGrid.Row = 0
+                                                          Return True
+                                                      End Function))
         Steps.Add(Click(3, Function(f) f.RemoveFile, Function(f)
                                                           f.GISFileGrid.Row = 1
                                                           Return True

@@ -23,7 +23,7 @@ Public Class RunModelTests
 
     <Fact>
     Public Sub ExampleRunFromTheMenuShowsPipeAndJunctionResults()
-        Dim Shown As Boolean, Pipes As AFTGrid = Nothing, Jcts As AFTGrid = Nothing, General As New List(Of String)
+        Dim Shown As Boolean, Pipes As AFTGrid = Nothing, Jcts As AFTGrid = Nothing, General As New List(Of String), HeatLoss As New List(Of Double)
         Assert.Equal("", TestProgram.Run(
             Sub()
                 TestProgram.SetUp(3)
@@ -37,8 +37,16 @@ Public Class RunModelTests
                     Jcts = CType(.TAB_JunctionOutput.SelectedTab.Controls(0), AFTGrid)
                     General.AddRange(.LST_GeneralOutput.Items.Cast(Of Object).Select(Function(i) CStr(i)))
                 End With
+                For Each Param As Integer In {PipeHeatLoss, PipeHeatLossMid, PipeHeatLossEnd}
+                    Dim Values(1) As Double
+                    SolveMod.GetPipeOutputVars(Values, Param, "Btu/lbm", 1)
+                    HeatLoss.Add(Values(1))
+                Next
             End Sub))
         Assert.Equal({"Iterate"}, TestProgram.Answered.ToArray)
+        ' Pipe 1's heat loss values: inlet, average (the mean of the two ends) and outlet, which the faster gas at the outlet lowers
+        Assert.Equal((HeatLoss(0) + HeatLoss(2)) / 2, HeatLoss(1), 6)
+        Assert.True(HeatLoss(2) < HeatLoss(0))
         Assert.True(Shown)
         Assert.Contains("Input File: " & TestProgram.Example("Two Tanks and a Branch"), General)
         Assert.Contains("Total Number Of Flow Iterations= 8", General)
